@@ -1,0 +1,118 @@
+Imports System.Collections.Generic
+Imports Newtonsoft.Json
+Imports System.Data.SqlClient
+
+
+Imports CysaTix.AllatiaOFM.AllatiaService.Util
+Imports System.Net.Http
+Imports CysaTix.AllatiaOFM.AllatiaService
+Imports CysaTix.AllatiaOFM.AllatiaService.MediaServices
+Imports CysaTix.AllatiaOFM.AllatiaService.Dataset
+Imports CysaTix.AllatiaOFM.AllatiaService.UserServices
+Imports CysaTix.BEADatabaseMgr
+Imports CysaTix.AllatiaOFM.AllatiaService.ModuleServices
+Imports CysaTix.AllatiaOFM.AllatiaService.ListingServices
+Imports System.Windows.Forms
+
+
+Imports System.Reflection
+
+
+Module clsUtil
+
+    ''' <summary>
+    ''' Nothing, DBNull and any value that cannot convert to String all give "", so callers never
+    ''' get an exception.
+    ''' </summary>
+    Public Function myCStr(ByVal vObj As Object) As String
+        If vObj Is Nothing Then
+            Return ""
+        End If
+
+        If vObj Is DBNull.Value Then
+            Return ""
+        End If
+
+        Try
+            Return CType(vObj, String)
+        Catch ex As Exception
+            Return ""
+        End Try
+
+    End Function
+
+
+    ''' <summary>
+    ''' Nothing, DBNull, non-numeric text and out-of-range values give 0; fractions round to even,
+    ''' so 2.5 gives 2.
+    ''' </summary>
+    Public Function myCInt(ByVal vObj As Object) As Integer
+        If vObj Is Nothing Then
+            Return 0
+        End If
+
+        If vObj Is DBNull.Value Then
+            Return 0
+        End If
+
+        Try
+            Return CType(vObj, Integer)
+        Catch ex As Exception
+            Return 0
+        End Try
+
+    End Function
+    Public Function myVStr(ByVal rObj As Object) As String
+        If rObj Is Nothing Then
+            Return ""
+        End If
+
+        If rObj Is DBNull.Value Then
+            Return ""
+        End If
+
+        Try
+            Return CType(rObj, String)
+        Catch ex As Exception
+            Return ""
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' Fills attr with a Count x 2 array: column 0 is the key and column 1 the value. Row order
+    ''' follows Hashtable enumeration, not insertion. An empty table gives zero rows.
+    ''' </summary>
+    Public Sub ConvertHT_2_ObjectArray(ByRef attr As Object, ByVal seriesAttributeInfo As Hashtable)
+        Dim ict As Integer = seriesAttributeInfo.Count
+        Dim i As Integer = 0
+        attr = New Object(ict - 1, 1) {}
+        For Each de As DictionaryEntry In seriesAttributeInfo
+            attr(i, 0) = de.Key
+            attr(i, 1) = de.Value
+            i = i + 1
+        Next
+
+    End Sub
+    ''' <summary>
+    ''' ids(i) and vals(i) always come from the same entry. Numeric text becomes a Double, and
+    ''' anything else stays a String.
+    ''' </summary>
+    Public Sub ConvertHT_2_ObjectArray(ByRef seriesObservationInfo As Dictionary(Of String, String), ByRef vals As Object, ByRef ids As Object)
+        Dim i As Integer = 0
+
+        Dim ict As Integer = seriesObservationInfo.Count
+        ids = New Object(ict - 1) {}
+        vals = New Object(ict - 1) {}
+        For Each kvp As KeyValuePair(Of String, String) In seriesObservationInfo
+            ids(i) = kvp.Key
+            If IsNumeric(kvp.Value) Then
+                vals(i) = CDbl(kvp.Value)
+            Else
+                vals(i) = kvp.Value
+            End If
+            i = i + 1
+        Next
+    End Sub
+
+End Module

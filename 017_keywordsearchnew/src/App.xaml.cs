@@ -1,0 +1,8 @@
+using System.Windows;
+
+namespace keyword_search_new
+{
+    public partial class App : Application
+    {
+    }
+}

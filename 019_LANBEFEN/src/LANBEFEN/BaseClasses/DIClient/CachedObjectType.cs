@@ -1,0 +1,16 @@
+namespace LANBEFEN.BaseClasses.DIClient
+{
+	/// <summary>
+	/// Sets if an object should be cached or not.
+	/// </summary>
+	public enum CachedObjectType
+	{
+		/// <summary>
+		/// Explicit values keep the numbers stable if members are reordered.
+		/// </summary>
+		Unspecified		=0,
+		Classification	=1,
+	}
+
+
+}

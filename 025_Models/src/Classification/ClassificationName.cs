@@ -1,0 +1,16 @@
+namespace Models.Classification
+{
+    /// <summary>
+    /// Explicit values start at 1, so default(ClassificationName) is not a member.
+    /// </summary>
+    public enum ClassificationName
+    {
+        Geography = 1,
+        Source = 2,
+        Concept = 3,
+        Industry = 4,
+        Frequency = 5,
+        Bank = 6,
+        SeriesType = 7
+    }
+}
