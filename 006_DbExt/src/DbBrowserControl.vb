@@ -12,7 +12,7 @@ Implements IDatabaseBrowser
 Public Event BrowserEvent(ByVal commandId As MessageId, ByVal commandArgs As Object, ByRef Result As Object)
 
 
-Public Function SendMessage(commandId As MessageId, Optional commandArgs As Object = Nothing) As Object Implements IDatabaseBrowser.SendMessage
+Public Function SendMessage(commandId As MessageId, Optional commandArgs As Object = Nothing) As Object
     Dim Test = Nothing
 
     ' Replies follow the same rule as DbBrowser.SendMessage: Nothing unless a handler sets
@@ -22,16 +22,16 @@ Public Function SendMessage(commandId As MessageId, Optional commandArgs As Obje
     Return Test
 End Function
 
-Public Sub SendActivateMessage() Implements IDatabaseBrowser.SendActivateMessage
-    Me.SendMessage(MessageId.MsgActivate)
+Public Sub SendActivateMessage()
+    Me.SendMessage(MessageId.Activate)
 End Sub
 
-Public Sub SendExitMessage() Implements IDatabaseBrowser.SendExitMessage
-    Me.SendMessage(MessageId.MsgExit)
+Public Sub SendExitMessage()
+    Me.SendMessage(MessageId.Exit)
 End Sub
 
-Public Sub SendAddSelectedMessage() Implements IDatabaseBrowser.SendAddSelectedMessage
-    Me.SendMessage(MessageId.MsgAddSelected, "OK")
+Public Sub SendAddSelectedMessage()
+    Me.SendMessage(MessageId.AddSelected, "OK")
 End Sub
 
 Public Function EViewsEvent(commandId As MessageId, commandArgs As Object) As Object Implements IDatabaseBrowser.EViewsEvent

@@ -11,5 +11,11 @@ Public Enum MessageId
     ''' Members above are 0 to 3; these values cross COM, so never renumber.
     ''' </summary>
     Activate = 10
+    PreviewSelected = 11
+    HideDbWin = 12
+    RestoreDbWin = 13
+    UserControlSize = 14
+    ExportToWorkfile = 15
+    DragSelectedAsLink = 16
 End Enum
 End Namespace

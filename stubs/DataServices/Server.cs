@@ -1,0 +1,136 @@
+// Stand-in for the web data services that the database extensions and the browser call. It is
+// not any service's code: ONE small HttpListener program on 127.0.0.1 that serves each service
+// under its own path prefix (/bea/, /bls/, ...). Each ServiceHandler subclass (one file a
+// service) computes its answers from the request and its small data files under data/<service>/.
+// Start by hand: mono DataServices.exe <port>
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Net;
+using System.Net.Sockets;
+using System.Text;
+using System.Threading;
+
+namespace DataServices
+{
+    public abstract class ServiceHandler
+    {
+        /// <summary>The path prefix it serves, e.g. "/bea/".</summary>
+        public abstract string Prefix { get; }
+
+        /// <summary>Answers one request; path is what follows the prefix.</summary>
+        public abstract void Handle(HttpListenerContext context, string path);
+
+        protected string DataPath(string name)
+        {
+            return Path.Combine(Server.DataFolder, Prefix.Trim('/'), name);
+        }
+
+        protected string ReadData(string name)
+        {
+            return File.ReadAllText(DataPath(name));
+        }
+
+        protected static string ReadBody(HttpListenerContext context)
+        {
+            using (var reader = new StreamReader(context.Request.InputStream, context.Request.ContentEncoding ?? Encoding.UTF8))
+                return reader.ReadToEnd();
+        }
+
+        protected static void Reply(HttpListenerContext context, int status, string contentType, string body)
+        {
+            var bytes = Encoding.UTF8.GetBytes(body ?? "");
+            context.Response.StatusCode = status;
+            context.Response.ContentType = contentType;
+            context.Response.ContentLength64 = bytes.Length;
+            context.Response.OutputStream.Write(bytes, 0, bytes.Length);
+        }
+
+        protected static void ReplyFile(HttpListenerContext context, string contentType, string path)
+        {
+            context.Response.StatusCode = 200;
+            context.Response.ContentType = contentType;
+            using (var file = File.OpenRead(path))
+            {
+                context.Response.ContentLength64 = file.Length;
+                file.CopyTo(context.Response.OutputStream);
+            }
+        }
+    }
+
+    public static class Server
+    {
+        public static string DataFolder = Path.Combine(Path.GetDirectoryName(typeof(Server).Assembly.Location), "data");
+
+        static readonly List<ServiceHandler> Handlers = typeof(Server).Assembly.GetTypes()
+            .Where(t => t.IsSubclassOf(typeof(ServiceHandler)) && !t.IsAbstract)
+            .Select(t => (ServiceHandler)Activator.CreateInstance(t)).ToList();
+
+        /// <summary>Starts serving on 127.0.0.1:port (a free one when port is 0) and returns the base address.</summary>
+        public static string Start(int port = 0)
+        {
+            if (port == 0)
+            {
+                var probe = new TcpListener(IPAddress.Loopback, 0);
+                probe.Start();
+                port = ((IPEndPoint)probe.LocalEndpoint).Port;
+                probe.Stop();
+            }
+            var address = "http://127.0.0.1:" + port + "/";
+            var listener = new HttpListener();
+            listener.Prefixes.Add(address);
+            listener.Start();
+            new Thread(() => Serve(listener)) { IsBackground = true }.Start();
+            return address;
+        }
+
+        static void Serve(HttpListener listener)
+        {
+            while (listener.IsListening)
+            {
+                var context = listener.GetContext();
+                ThreadPool.QueueUserWorkItem(_ => Answer(context));
+            }
+        }
+
+        static void Answer(HttpListenerContext context)
+        {
+            var path = context.Request.Url.AbsolutePath;
+            Console.WriteLine("{0} {1}", context.Request.HttpMethod, context.Request.Url.PathAndQuery);
+            try
+            {
+                var handler = Handlers.FirstOrDefault(h => path.StartsWith(h.Prefix, StringComparison.OrdinalIgnoreCase));
+                if (handler == null)
+                {
+                    context.Response.StatusCode = 404;
+                }
+                else
+                {
+                    handler.Handle(context, path.Substring(handler.Prefix.Length));
+                }
+            }
+            catch (Exception ex)
+            {
+                Console.WriteLine(ex);
+                try { context.Response.StatusCode = 500; } catch (InvalidOperationException) { }
+            }
+            finally
+            {
+                context.Response.Close();
+            }
+        }
+
+        public static int Main(string[] args)
+        {
+            if (args.Length != 1)
+            {
+                Console.WriteLine("usage: DataServices <port>");
+                return 2;
+            }
+            Console.WriteLine("listening on " + Start(int.Parse(args[0])));
+            Thread.Sleep(Timeout.Infinite);
+            return 0;
+        }
+    }
+}
