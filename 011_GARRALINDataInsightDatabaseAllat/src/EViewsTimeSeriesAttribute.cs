@@ -20,6 +20,20 @@ namespace GARRALIN.DataInsight.Database.Allatia.Contracts
         Units,
         Remarks,
         History,
-        LinkId
+        LinkId,
+        Frequency,
+        StartDate,
+        EndDate,
+        LastUpdate,
+        Conversion,
+        Distribution,
+        ShortLabel,
+        Unit,
+        LongLabel,
+        GARRALIN_SPECIFIC,
+        PkType,
+        Name,
+        DescriptionLine2,
+        DescriptionLine3
     }
 }

@@ -7,6 +7,8 @@ namespace GARRALIN.DataInsight.Database.Allatia.Contracts
     {
         Banks,
         Scale,
-        ExplorerLabel
+        ExplorerLabel,
+        ExplorerScale,
+        Label
     }
 }

@@ -6,6 +6,11 @@ namespace GARRALIN.DataInsight.Database.Allatia.Contracts
     public enum MnemonicPreference
     {
         GaltavexMnemonic,
-        BelrobexMnemonic
+        BelrobexMnemonic,
+        GALTAVEX,
+        BELROBEX,
+        Auto,
+        Mnemonic,
+        Frequency
     }
 }
