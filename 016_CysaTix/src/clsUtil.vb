@@ -3,22 +3,14 @@ Imports Newtonsoft.Json
 Imports System.Data.SqlClient
 
 
-Imports CysaTix.AllatiaOFM.AllatiaService.Util
-Imports System.Net.Http
-Imports CysaTix.AllatiaOFM.AllatiaService
-Imports CysaTix.AllatiaOFM.AllatiaService.MediaServices
-Imports CysaTix.AllatiaOFM.AllatiaService.Dataset
-Imports CysaTix.AllatiaOFM.AllatiaService.UserServices
 Imports CysaTix.BEADatabaseMgr
-Imports CysaTix.AllatiaOFM.AllatiaService.ModuleServices
-Imports CysaTix.AllatiaOFM.AllatiaService.ListingServices
 Imports System.Windows.Forms
 
 
 Imports System.Reflection
 
 
-Module clsUtil
+Public Module clsUtil
 
     ''' <summary>
     ''' Nothing, DBNull and any value that cannot convert to String all give "", so callers never

@@ -1,6 +1,6 @@
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
-Imports BEADatabaseMgr
+Imports CysaTix.BEADatabaseMgr
 Imports System.Collections.Generic
 Imports System.Linq
 Imports System.ComponentModel

@@ -1,7 +1,7 @@
 Imports System.Net
 Imports System.IO
 Imports System.Threading
-Imports BEADatabase
+Imports CysaTix.BEADatabase
 Imports EViewsAllatia
 Imports Newtonsoft.Json
 

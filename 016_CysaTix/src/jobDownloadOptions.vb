@@ -2,8 +2,8 @@ Imports System.Net
 Imports System.IO
 Imports System.Threading
 Imports EViewsAllatia
-Imports BEADatabase
-Imports BEADatabaseMgr
+Imports CysaTix.BEADatabase
+Imports CysaTix.BEADatabaseMgr
 
 
 ''' <summary>
@@ -54,7 +54,7 @@ Public Class jobDownloadOptions
 
         wiCurrentWorkUnit = 0
 
-        For Each oItem In mParamsList
+        For Each oItem In mParamsList.Keys
             Dim sUrl As String
             Dim ParamValues As New List(Of KeyValuePair(Of String, String))
             Dim dskey As String

@@ -213,5 +213,7 @@ End Class
 
 Public Class DownloadInputData
     Public surl As String
+    Public vURL As String
     Public vRegKey As String
+    Public lseriesList As List(Of String)
 End Class
