@@ -4,7 +4,7 @@ Imports System.IO.Compression
 Imports System.Net
 Imports System.Windows.Forms
 Imports System.Data
-Imports NOAADatabaseMgr
+Imports ZallaTor.NOAADatabaseMgr
 Imports System.Text.RegularExpressions
 Imports System.Runtime.InteropServices
 
@@ -448,11 +448,11 @@ Public Class clsJsonResponseReader
         Dim siteInfo As Hashtable = ReadStationInfo(oId.stationID)
         seriesAttributeInfo.Add("description", oId.stationID)
         If siteInfo.Count > 0 Then
-            seriesAttributeInfo.Add("station name", siteInfo.Item("name"))
-            seriesAttributeInfo.Add("elevation", siteInfo.Item("elevation"))
-            seriesAttributeInfo.Add("latitude", siteInfo.Item("latitude"))
-            seriesAttributeInfo.Add("longitude", siteInfo.Item("longitude"))
-            seriesAttributeInfo.Add("datacoverage", siteInfo.Item("datacoverage"))
+            seriesAttributeInfo.Add("station name", CStr(siteInfo.Item("name")))
+            seriesAttributeInfo.Add("elevation", CDbl(siteInfo.Item("elevation")))
+            seriesAttributeInfo.Add("latitude", CDbl(siteInfo.Item("latitude")))
+            seriesAttributeInfo.Add("longitude", CDbl(siteInfo.Item("longitude")))
+            seriesAttributeInfo.Add("datacoverage", CDbl(siteInfo.Item("datacoverage")))
 
         End If
 
@@ -606,7 +606,7 @@ Public Class clsJsonResponseReader
     End Function
 
     ''' <summary>
-    ''' This uses a fixed host rather than mPrefs.ServerURL. It returns an empty table when nothing
+    ''' It returns an empty table when nothing
     ''' is parsed. If no key equals vStationId, the last entry seen is returned, so callers test
     ''' Count.
     ''' </summary>
@@ -619,7 +619,7 @@ Public Class clsJsonResponseReader
 
         'first get all the stations for this dataset and category
         ' read the data and parse out the content to have a list of stations
-        Dim uri As String = "https://www.ncdc.noaa.gov/cdo-web/api/v2/stations/" & vStationId
+        Dim uri As String = mPrefs.ServerURL & "/stations/" & vStationId
         msContents = DownloadData(frmParent, uri, msContentType, "Station Info", msErrorMsg)
 
         ' parse the station information to get the liust of stations to choose from
@@ -650,7 +650,7 @@ Public Class clsJsonResponseReader
     ''' </summary>
     Public Function ReadDataSetInfo(vDataSetId As String) As Hashtable 'format search
 
-        Dim uri As String = "https://www.ncdc.noaa.gov/cdo-web/api/v2/datasets/"
+        Dim uri As String = mPrefs.ServerURL & "/datasets/"
         Dim msContents As String = ""
         Dim msContentType As String = ""
         Dim msErrorMsg As String = ""

@@ -1,4 +1,4 @@
-Imports NOAADatabaseMgr
+Imports ZallaTor.NOAADatabaseMgr
 Imports System.Data.SqlClient
 Imports System.Windows.Forms
 Imports System.Environment

@@ -1,4 +1,4 @@
-Imports NOAADatabaseMgr
+Imports ZallaTor.NOAADatabaseMgr
 Imports Newtonsoft.Json.Linq
 Imports Newtonsoft.Json
 ''' <summary>

@@ -1,7 +1,7 @@
 Imports System.Runtime.InteropServices
 Imports System.ComponentModel
 Imports System.Threading
-Imports NOAADatabaseMgr
+Imports ZallaTor.NOAADatabaseMgr
 Imports System.Security.Cryptography
 Imports Newtonsoft.Json
 

@@ -107,4 +107,19 @@ Public Module clsUtil
         Next
     End Sub
 
+    ''' <summary>
+    ''' Plural of a location category name for labels: City gives Cities, Zip Code gives Zip Codes,
+    ''' and a name that already ends in s (Stations) stays as it is.
+    ''' </summary>
+    Public Function MakePluralLocationCategoryName(ByVal vName As String) As String
+        Dim s As String = myCStr(vName)
+        If s.Length = 0 OrElse s.EndsWith("s", StringComparison.OrdinalIgnoreCase) Then
+            Return s
+        End If
+        If s.Length > 1 AndAlso s.EndsWith("y", StringComparison.OrdinalIgnoreCase) AndAlso "aeiou".IndexOf(Char.ToLower(s(s.Length - 2))) < 0 Then
+            Return s.Substring(0, s.Length - 1) & "ies"
+        End If
+        Return s & "s"
+    End Function
+
 End Module
