@@ -76,6 +76,8 @@ Public Class clsJsonResponseReader
         'get the years of data that we need to download
 
         Dim yearDiff As Integer = Convert.ToDateTime(endTime).Year - Convert.ToDateTime(startTime).Year
+        ' A part year left after the whole years counts as one more, so the last slice reaches the end.
+        If Convert.ToDateTime(startTime).AddYears(yearDiff) < Convert.ToDateTime(endTime) Then yearDiff += 1
         ' Integer / gives a Double and CInt rounds half to even. So 15 years at 10 per query gives
         ' 2 intervals, and 25 years also gives 2. The value is only used when yearDiff exceeds
         ' mYearsPerQuery.
@@ -394,10 +396,10 @@ Public Class clsJsonResponseReader
                 Dim found As Boolean = False
                 If InStr(searchExpression, "*") > 0 Then
                     ' The rebuilt id is station.datatype.dataset.location.from, with .to appended
-                    ' when present. It is lower-cased before Like compares it, and Like also
-                    ' treats ?, # and [ ] as pattern characters.
+                    ' when present. It and the pattern are lower-cased before Like compares them,
+                    ' and Like also treats ?, # and [ ] as pattern characters.
                     Dim searchId As String = newId.ToLower()
-                    found = searchId Like searchExpression
+                    found = searchId Like searchExpression.ToLower()
                     If found Then
                         searched.Add(newId, stationAttributes)
                     End If
