@@ -19,7 +19,7 @@ Module modEV_OLEDB
     Public Const gbDebug As Boolean = True
     Public mfrmGD As frmGetData
 
-    Public mdrdr As OleDbDataReader
+    Public mdrdr As System.Data.Common.DbDataReader
     Public mbCancelThread As Boolean
     Public mbInThread As Boolean
     Public mdFrequencies As Dictionary(Of String, String)
