@@ -790,7 +790,8 @@ Public Class clsJsonResponseReader
                 strKeyDate = startDate.Year & "M" & startDate.Month.ToString.PadLeft(2, "0")
             Case "Q"
                 qStartDate = Me.GetQuarterStartDate(firstKey)
-                qEndDate = Me.GetQuarterEndDate(lastKey)
+                ' The loop stops at the start of the last quarter, so it adds nothing after it.
+                qEndDate = Me.GetQuarterStartDate(lastKey)
                 ' The quarter comes from the start month. For example, July gives (7 - 1) \ 3 + 1
                 ' = 3, so the key is "2018Q3".
                 strKeyDate = qStartDate.Year & "Q" & ((qStartDate.Month - 1) \ 3 + 1)
@@ -1185,8 +1186,9 @@ Public Class clsJsonResponseReader
 
 
         ' AddMissingData appends its "NA" entries after the existing keys, so the dictionary is
-        ' re-sorted to keep the first and last keys chronological.
-        If valsList.Count < numObs Then
+        ' re-sorted to keep the first and last keys chronological. numObs counts the steps between
+        ' the ends, so a full series holds numObs + 1 periods.
+        If valsList.Count <= numObs Then
             Me.AddMissingData(attrHt("freq"), valsList)
             valsList = valsList.OrderBy(Function(entry) entry.Key) _
                  .ToDictionary(Function(pair) pair.Key, Function(pair) pair.Value)
