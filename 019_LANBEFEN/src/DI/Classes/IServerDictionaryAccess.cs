@@ -1,4 +1,3 @@
-using DI.Data;
 
 namespace DI.Classes
 {

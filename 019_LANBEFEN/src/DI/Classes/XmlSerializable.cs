@@ -15,15 +15,10 @@ using ICSharpCode.SharpZipLib.GZip;
 
 using LANBEFEN.Timeseries;
 using LANBEFEN.Timeseries.Utility;
-using LANBEFEN.Timeseries.Units;
-using LANBEFEN.Timeseries.Classifications;
 using LANBEFEN.Timeseries.Auxiliary;
-using LANBEFEN.Timeseries.Calendar;
 using LANBEFEN.Persistence;
 using LANBEFEN.Persistence.Search;
-using LANBEFEN.Persistence.SI;
 using LANBEFEN.Application;
-using LANBEFEN.Xml;
 
 namespace DI.Classes
 {

@@ -6,7 +6,6 @@ using System.Xml.Serialization;
 
 using LANBEFEN.Application;
 using LANBEFEN.Persistence;
-using LANBEFEN.Persistence.SI;
 using LANBEFEN.Persistence.Search;
 using LANBEFEN.Timeseries.Auxiliary;
 using LANBEFEN.Timeseries.Utility;

@@ -1,6 +1,5 @@
 using System;
 using LANBEFEN.BaseClasses.DIClient;
-using LANBEFEN.BaseClasses.IO;
 
 #pragma warning disable 1591
 

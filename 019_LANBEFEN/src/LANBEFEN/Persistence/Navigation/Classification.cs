@@ -3,7 +3,6 @@ using System.Collections;
 using LANBEFEN.Timeseries;
 using System.Xml;
 using System.Xml.Serialization;
-using LANBEFEN.Timeseries.Navigation;
 
 namespace LANBEFEN.Persistence.Navigation
 {

@@ -19,7 +19,7 @@ namespace LANBEFEN.Persistence.Navigation
         public int order;
         public System.Collections.ArrayList preSelections;
         public int SearchLimit;
-        public LANBEFEN.Persistence.Navigation.DataGroupType Type = LANBEFEN.Persistence.Navigation.DataGroupType.Unspecified;
+        public LANBEFEN.Persistence.Navigation.Navigation.DataGroupType Type = LANBEFEN.Persistence.Navigation.Navigation.DataGroupType.Unspecified;
 
         protected void default_initialization()
         {
@@ -29,7 +29,7 @@ namespace LANBEFEN.Persistence.Navigation
             this.name = null;
             this.order = 0;
             this.classifications = new System.Collections.ArrayList();
-            this.Type = LANBEFEN.Persistence.Navigation.DataGroupType.Unspecified;
+            this.Type = LANBEFEN.Persistence.Navigation.Navigation.DataGroupType.Unspecified;
             this.KeyIndicator = false;
             this.preSelections = new System.Collections.ArrayList();
             this.SearchLimit = 0;

@@ -1,7 +1,6 @@
 using System;
 using System.Collections;
 using LANBEFEN.Application;
-using LANBEFEN.Timeseries.Commands;
 
 namespace LANBEFEN.Persistence.Navigation
 {

@@ -1,7 +1,7 @@
 using System;
 using System.Diagnostics;
 using System.Xml.Serialization;
-using LANBEFEN.Timeseries.Utility.Frequency;
+using FrequencyCode = LANBEFEN.Timeseries.Utility.Frequency.FrequencyCode;
 
 namespace LANBEFEN.Persistence.Navigation
 {

@@ -1,7 +1,6 @@
 using System;
 using System.Collections;
 using System.Xml.Serialization;
-using LANBEFEN.Persistence.TypeConversion;
 using LANBEFEN.Application;
 
 namespace LANBEFEN.Persistence.Navigation
@@ -295,15 +294,15 @@ namespace LANBEFEN.Persistence.Navigation
             if (Preselections == null) Preselections = new ArrayList();
             // Existing entries are replaced, not merged.
             Preselections.Clear();
-            foreach (Application.PreSelections pl in dgPreSelections)
+            foreach (PreSelections pl in dgPreSelections)
             {
                 // Converts persisted PreSelections into navigation Preselection objects, one per
                 // classification, each with its node ids and include-children flags.
-                Preselection p = new Preselection((Int64)pl.ClassificationID);
+                Preselection p = new Preselection(pl.ClassificationID);
                 if (pl.list != null)
                     foreach (PreSelection sp in pl.list)
                     {
-                        IdPreselection idp = new IdPreselection((ulong)sp.NodeID, sp.IncludeChildren);
+                        IdPreselection idp = new IdPreselection(sp.NodeID, sp.IncludeChildren);
                         p.IDList.Add(idp);
                     }
                 Preselections.Add(p);

@@ -1,7 +1,6 @@
 using System;
 using LANBEFEN.Timeseries;
 using System.Xml.Serialization;
-using LANBEFEN.Timeseries.Navigation;
 
 namespace LANBEFEN.Persistence.Navigation
 {

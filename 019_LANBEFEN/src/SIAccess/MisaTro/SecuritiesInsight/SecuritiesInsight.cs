@@ -1,0 +1,21 @@
+using System;
+
+namespace SIAccess.MisaTro.SecuritiesInsight
+{
+    // The securities-search types that the remote contract names. Their content is the server's;
+    // the client only needs them to exist for the contract and the XML type lists.
+
+    [Serializable]
+    public class Dictionaries { }
+
+    [Serializable]
+    public class SIFindCompaniesResult { }
+
+    [Serializable]
+    public class SISearchResult { }
+
+    [Serializable]
+    public class SISearchResult2 { }
+
+    public enum SearchedAttribute { }
+}
