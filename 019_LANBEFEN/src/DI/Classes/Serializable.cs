@@ -335,7 +335,11 @@ namespace DI.Classes
 		public static Stream decompressGZip(Stream stream)
 		{
 			Stream gzipStreamIn = new GZipInputStream(stream);
-			return gzipStreamIn;
+			// Copied out, since the inflating stream has no Length for the steps after it.
+			MemoryStream streamOutput = new MemoryStream();
+			gzipStreamIn.CopyTo(streamOutput);
+			streamOutput.Position = 0;
+			return streamOutput;
 		}
 
 		#endregion // compressors

@@ -10,6 +10,8 @@ namespace LANBEFEN.BaseClasses.DIClient
 		/// </summary>
 		Unspecified		=0,
 		Classification	=1,
+		// The name the browser's cache uses for a classification.
+		eClassificationObject = Classification,
 	}
 
 

@@ -71,7 +71,26 @@ namespace LANBEFEN.Persistence.Navigation
             SeriesType = 7,
             KeyIndicator = 8,
             Company = 9,
-            Product = 10
+            Product = 10,
+            // The names the browser side uses for the same classifications, and the two
+            // classifications (11, 12) that only it names. The lower-case set is the dictionary
+            // provider's: one name per classification that series attributes are decoded with.
+            SourceDatabank = Source,
+            Category = EconomicConcept,
+            GALTAVEXDefault = EconomicConcept,
+            NAICS = Industry,
+            Frequencies = Frequency,
+            CLASSIFICATIONS_FREQUENCY = Frequency,
+            Banks = Bank,
+            TimeseriesChangedByDate = 11,
+            Currency = 12,
+            location = Geography,
+            definition = Source,
+            defaultDimension = EconomicConcept,
+            industry = Industry,
+            date = Frequency,
+            category = Bank,
+            series = SeriesType
         };
 
         /// <summary>
