@@ -69,10 +69,11 @@ Public Class FrmJobProgress
         ProgressLabel.Text = msProgressString
         If mbDone Then
             Timer2.Enabled = False
-            ' A nonempty error message makes the result Abort; otherwise DialogResult is left
-            ' unchanged.
+            ' A nonempty error message makes the result Abort; otherwise OK.
             If mJob.GetErrorMsg.Length > 0 Then
                 Me.DialogResult = Windows.Forms.DialogResult.Abort
+            Else
+                Me.DialogResult = Windows.Forms.DialogResult.OK
             End If
             Me.Hide()
         End If

@@ -128,7 +128,7 @@ Public Class BlsServerDbMgr
     ''' </summary>
     Public Sub SetPreferences(prefs As String) Implements IDatabaseManager.SetPreferences
         Dim values = prefs.Split(";")
-        For Each val In values
+        For Each val As String In values
             val = Trim(val)
             Dim pos As Integer
             pos = InStr(val, ":")

@@ -74,6 +74,7 @@ Public Class DownloadData_Job
         ' zero observations with no message.
         Do
             errorMsg = ""
+            rc = 0
             RaiseUpdateProgress()
             RaiseChangeProgressText("Getting results starting at year " & msEndYear & "...")
             Dim uriString As String
@@ -82,10 +83,10 @@ Public Class DownloadData_Job
             uriString = downloadData.vURL & downloadData.lseriesList(0) & "/" & msEndYear
 
             Dim ok As Boolean
-            ok = DownloadCache.GetContent(uriString, s)
+            ok = clsDownloadCache.GetContent(uriString, s)
             If (ok) Then
                 If contentType IsNot Nothing Then
-                    contentType = DownloadCache.GetContentType(downloadData.vURL)
+                    contentType = clsDownloadCache.GetContentType(downloadData.vURL)
                 End If
                 rc = ParseResponse(s, downloadData.lseriesList, mColl, mJsonResponseList, errorMsg)
                 If rc = 0 Then
@@ -189,7 +190,7 @@ Public Class DownloadData_Job
                 ' Only blocks that returned observations with no message are cached before
                 ' stepping back.
                 If rc > 0 And errorMsg = "" Then
-                    Call DownloadCache.AddFile(uriString, s, contentType)
+                    Call clsDownloadCache.AddFile(uriString, s, contentType)
                     msEndYear = msEndYear - 20
                 End If
 
@@ -284,8 +285,6 @@ nextIter:
 
 setcontinuetrue:
         Dim series = ser("Results")("series")
-        ' One hashEntry is created per response and reused for every series in it, and
-        ' Hashtable.Add throws on a key already present.
         Dim hashEntry As New Hashtable
         If series IsNot Nothing Then
             If TypeOf series Is JArray Then
@@ -293,6 +292,7 @@ setcontinuetrue:
                 Dim totalValuesCount As Integer = series.Count()
 
                 For Each child In arrayMessage
+                    hashEntry = New Hashtable
                     Dim childObj As JObject = CType(child, JObject)
                     Dim jtoken2 As JObject = CType(childObj("catalog"), JObject)
                     If jtoken2 IsNot Nothing Then
@@ -342,10 +342,9 @@ setcontinuetrue:
                             hashEntry.Add("hasData", "True")
                         End If
 
-                        ' The first block seen for a series stores the new entry. Later blocks
-                        ' only replace "obs" with totalobs, which accumulates over every
-                        ' series and every block of this job. All other fields keep their
-                        ' first values.
+                        ' The first block seen for a series stores the new entry. Later (older)
+                        ' blocks move "start" back and replace "obs" with totalobs, which
+                        ' accumulates over every series and every block of this job.
                         Dim obj As Object = seriesInfoHT(seriesID)
                         If obj Is Nothing Then
                             seriesInfoHT.Add(seriesID, hashEntry)
@@ -353,6 +352,7 @@ setcontinuetrue:
                             Dim existingHashEntry As Hashtable = CType(seriesInfoHT(seriesID), Hashtable)
                             Dim hashstart As String = CType(hashEntry("start"), String)
                             If hashstart IsNot Nothing Then
+                                existingHashEntry("start") = hashstart
                                 existingHashEntry("obs") = totalobs
                                 seriesInfoHT(seriesID) = existingHashEntry
                             End If

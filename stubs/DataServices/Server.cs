@@ -61,7 +61,8 @@ namespace DataServices
 
     public static class Server
     {
-        public static string DataFolder = Path.Combine(Path.GetDirectoryName(typeof(Server).Assembly.Location), "data");
+        // CodeBase, not Location: a test runner may run a shadow copy that lacks the data folder.
+        public static string DataFolder = Path.Combine(Path.GetDirectoryName(new Uri(typeof(Server).Assembly.CodeBase).LocalPath), "data");
 
         static readonly List<ServiceHandler> Handlers = typeof(Server).Assembly.GetTypes()
             .Where(t => t.IsSubclassOf(typeof(ServiceHandler)) && !t.IsAbstract)
