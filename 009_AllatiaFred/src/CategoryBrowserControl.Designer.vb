@@ -136,7 +136,8 @@ Partial Class CategoryBrowserControl
         '
         'ImageList1
         '
-        Me.ImageList1.ImageStream = CType(resources.GetObject("ImageList1.ImageStream"), System.Windows.Forms.ImageListStreamer)
+        Me.ImageList1.Images.Add(New System.Drawing.Icon(GetType(CategoryBrowserControl).Assembly.GetManifestResourceStream("AllatiaFred.folder.ico")))
+        Me.ImageList1.Images.Add(New System.Drawing.Icon(GetType(CategoryBrowserControl).Assembly.GetManifestResourceStream("AllatiaFred.Series.ico")))
         Me.ImageList1.TransparentColor = System.Drawing.Color.Transparent
         Me.ImageList1.Images.SetKeyName(0, "folder.ico")
         Me.ImageList1.Images.SetKeyName(1, "Series.ico")

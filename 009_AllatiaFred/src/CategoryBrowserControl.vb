@@ -724,7 +724,7 @@ Partial Public Class CategoryBrowserControl
             Dim replacedInfo As ActiveTagInfo = activeTags(displacedTagPosition)
 
             replacedInfo.tagId = StrConv(tagId, vbLowerCase)
-            replacedInfo.disabledTagId = False
+            replacedInfo.disabledTagId = Nothing
 
         Else
 

@@ -529,7 +529,7 @@ Public Class FredParser_v2
         Dim i As Integer = 0
         For Each child As JToken In arr
           If i = updates.Count Then ReDim Preserve updates(i * 2 - 1)
-          updates(i) = child("")
+          updates(i) = child("date")
           i += 1
         Next
 

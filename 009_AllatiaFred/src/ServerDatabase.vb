@@ -559,7 +559,7 @@ Public Class ServerDatabase
             If searchCriteria IsNot Nothing Then
                 Dim status As HttpStatusCode
                 Dim childSeriesLink As String = serverLink + "/series/search?" & searchCriteria &
-                       "limit=" & effLimit & "&" & filterTagCriteria & SortOrderCriteria & SortOrderCriteria & paramblock
+                       "limit=" & effLimit & "&" & filterTagCriteria & SortOrderCriteria & paramblock
 
                 Dim content As Byte() = Nothing
                 If FetchUrl(childSeriesLink, content, status) Then
@@ -809,6 +809,9 @@ Public Class ServerDatabase
         ' retried.
         Dim retryCount As Integer = 0
         Dim success As Boolean = False
+        ' Callers put "https://" before the server; a server setting that holds its own scheme is
+        ' taken as it is.
+        If url.StartsWith("https://http://") OrElse url.StartsWith("https://https://") Then url = url.Substring(8)
         Do
             If retryCount > 0 Then Threading.Thread.Sleep(1000)
             Try
