@@ -128,7 +128,7 @@ Public Class CategoryBrowserControl
         MenuStrip1.Items(menuItems.Count - 1).ToolTipText = "Category Id: " & currentId
     End Sub
 
-    Public Function SendMessage(ByVal commandId As MessageId, Optional ByVal commandArgs As Object = Nothing) As Object Implements IDatabaseBrowser.SendMessage
+    Public Function SendMessage(ByVal commandId As MessageId, Optional ByVal commandArgs As Object = Nothing) As Object
         Dim result As Object = Nothing
         ' If no handler is attached, result stays Nothing.
         RaiseEvent BrowserEvent(commandId, commandArgs, result)

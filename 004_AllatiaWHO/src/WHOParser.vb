@@ -140,7 +140,7 @@ Public Class WHOParser
                             If child.Item("label").ToString.Equals("YEAR") Then
                                 Dim timeDimensions As JArray = child.Item("code")
                                 If timeDimensions.Type = JTokenType.Array Then
-                                    For Each year In timeDimensions
+                                    For Each year As JToken In timeDimensions
                                         Dim tempString As String = year.Item("label").ToString
                                         contentTemp.Add(tempString)
                                     Next
@@ -824,7 +824,7 @@ Public Class WHOParser
                 If categoryType.Equals("YEAR") Then
                     Dim years As JArray = item.Item("code")
                     If years.Type = JTokenType.Array Then
-                        For Each year In years
+                        For Each year As JToken In years
                             Dim yearString As String = year.Item("label").ToString
                             yearArray.Add(yearString)
                         Next
@@ -866,9 +866,9 @@ Public Class WHOParser
                         dimObject.dimensionValues = tempList
                         dimObject.dimensionIndex = indexIncrement
                         ' Insert shifts entries already at that position, so REGION values end
-                        ' up first and COUNTRY values second in every series name. The
-                        ' position must not exceed the current count of the list.
-                        terriotoriesDims.Insert(indexIncrement, tempList)
+                        ' up first and COUNTRY values second in every series name. A reply
+                        ' without REGION puts COUNTRY (or the next dimension) at the end.
+                        terriotoriesDims.Insert(Math.Min(indexIncrement, terriotoriesDims.Count), tempList)
                     End If
 
 
