@@ -3,6 +3,7 @@ using LANBEFEN.BaseClasses;
 using LANBEFEN.Persistence.Navigation;
 using LANBEFEN.BaseClasses.DIClient;
 using LANBEFEN.BaseClasses.Searching;
+using LANBEFEN.Persistence.Search;
 using LANBEFEN.Timeseries;
 using SIAccess.MisaTro.SecuritiesInsight;
 using System.Security.Cryptography;
