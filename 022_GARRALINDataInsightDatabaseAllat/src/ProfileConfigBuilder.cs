@@ -100,13 +100,13 @@ namespace GARRALIN.DataInsight.Database.Allatia.Configuration
         {
             return new List<TimeSeriesAttribute>
             {
-                TimeSeriesAttribute.AttributeNumber, 
-                TimeSeriesAttribute.Identifier,
-                TimeSeriesAttribute.DataType,
-                TimeSeriesAttribute.DataSource,
-                TimeSeriesAttribute.DataUnits,
-                TimeSeriesAttribute.ConversionDataSource, 
-                TimeSeriesAttribute.ConversionDataUnits,
+                TimeSeriesAttribute.ShortLabel, 
+                TimeSeriesAttribute.SeriesType,
+                TimeSeriesAttribute.Frequency,
+                TimeSeriesAttribute.Source,
+                TimeSeriesAttribute.Unit,
+                TimeSeriesAttribute.Conversion, 
+                TimeSeriesAttribute.Distribution,
             };
         }
 
