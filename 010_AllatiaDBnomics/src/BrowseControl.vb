@@ -77,7 +77,7 @@ Partial Public Class BrowseControl : Inherits System.Windows.Forms.UserControl :
         Me.Controls.Clear()
     End Sub
 
-    Public Function PrepareCurrentSelection(ByRef SelectedSeries As System.Collections.Hashtable) As Boolean Implements EViewsAllatia.IDatabaseBrowser.PrepareCurrentSelection
+    Public Function PrepareCurrentSelection(ByRef SelectedSeries As System.Collections.Hashtable) As Boolean
         ' A Nothing source passed to the constructor makes this throw.
         source.PrepareBrowserSelection(SelectedSeries)
         ' An empty or Nothing table reports that there is nothing to download.
@@ -107,7 +107,7 @@ Partial Public Class BrowseControl : Inherits System.Windows.Forms.UserControl :
 
         For Each c As Control In Me.Controls
 
-            If TypeOf (c) Is ucDBNomicsMain Or TypeOf (c) Is ucSearchDatasets Or TypeOf (c) Is ucSearchSeries Or TypeOf (c) Is ucSelectedSeries Then
+            If TypeOf (c) Is ucDBNomicsMain Or TypeOf (c) Is ucSearchDatasets Or TypeOf (c) Is ucSearchSeries Then
                 c.Size = Me.Size
             End If
         Next

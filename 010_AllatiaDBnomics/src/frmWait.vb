@@ -200,6 +200,8 @@ Public Class frmWait
 
 End Class
 
+#If False Then ' Built once, in 016 (CysaTix.DownloadInputData), which this part references.
 Public Class DownloadInputData
 	Public surl As String
 End Class
+#End If

@@ -586,7 +586,7 @@ Partial Class ucSearchSeries
         '
         'ImageList1
         '
-        Me.ImageList1.ImageStream = CType(resources.GetObject("ImageList1.ImageStream"), System.Windows.Forms.ImageListStreamer)
+        Me.ImageList1.Images.Add(New System.Drawing.Icon(GetType(ucSearchSeries).Assembly.GetManifestResourceStream("AllatiaDBnomics.Series.ico")))
         Me.ImageList1.TransparentColor = System.Drawing.Color.Transparent
         Me.ImageList1.Images.SetKeyName(0, "Series.ico")
         '
