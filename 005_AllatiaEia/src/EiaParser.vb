@@ -1067,15 +1067,13 @@ Public Class EiaParser
             Dim retrievedNum As Integer = Convert.ToInt32(retrieved.ToString())
             totalResults = retrievedNum
 
-            ' Both branches give the zero-based index of the last page. With 20 rows per page, 45
-            ' results make 3 pages and totalpages is 2, 40 results give 1, and zero results give
-            ' -1. A rowsperpage of 0 throws DivideByZeroException, which is caught below.
+            ' Both branches give the number of pages. With 20 rows per page, 45 results make 3
+            ' pages, 40 results 2, and zero results 0. A rowsperpage of 0 throws
+            ' DivideByZeroException, which is caught below.
             If retrievedNum Mod rowsperpage > 0 Then
                 totalpages = (retrievedNum \ rowsperpage) + 1
-                totalpages -= 1
             Else
                 totalpages = retrievedNum / rowsperpage
-                totalpages -= 1
             End If
 
             If series.Type = JTokenType.Array Then

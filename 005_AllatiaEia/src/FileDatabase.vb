@@ -116,7 +116,7 @@ Public Class FileDatabase
         Return New CategoryBrowserControl(Me, browserStartupCategory, False)
     End Function
 
-    Sub PrepareBrowserSelection(selectedIds() As String)
+    Sub PrepareBrowserSelection(selectedIds() As String) Implements CategoryBrowserControl.ICategorySource.PrepareBrowserSelection
         ' The browser selection is read back through the same SearchNext loop as an attribute
         ' search.
         searchEnumerator = parser.GetSelectedSeriesEnumerator(selectedIds)
@@ -179,7 +179,7 @@ Public Class FileDatabase
         ' no-op
     End Sub
 
-    Public Sub SearchBy(vSearchTerm As String, vKeywords As String, pageNumber As Integer, ByRef pageCount As Integer, ByRef seriesObjects As Hashtable, ByRef totalResults As Integer) Implements IDatabase.SearchBy
+    Public Sub SearchBy(vSearchTerm As String, vKeywords As String, pageNumber As Integer, ByRef pageCount As Integer, ByRef seriesObjects As Hashtable, ByRef totalResults As Integer) Implements CategoryBrowserControl.ICategorySource.SearchBy
     End Sub
 
     Function GetApiKeyFromSourceDb() As String Implements CategoryBrowserControl.ICategorySource.GetApiKeyFromSourceDb

@@ -3,7 +3,7 @@ Imports EViewsAllatia
 ''' <summary>
 ''' The ProgId is the name the host uses to create this manager through COM.
 ''' </summary>
-<Runtime.InteropServices.ProgId(myProgId)> <Runtime.InteropServices.ClassInterface(Runtime.InteropServices.ClassInterfaceType.None)> <Runtime.InteropServices.ComVisible(True)>
+<Runtime.InteropServices.ProgId(FileDatabaseManager.myProgId)> <Runtime.InteropServices.ClassInterface(Runtime.InteropServices.ClassInterfaceType.None)> <Runtime.InteropServices.ComVisible(True)>
 Public Class FileDatabaseManager
     Implements IDatabaseManager
 

@@ -22,6 +22,10 @@ Public Class ServerDatabase
     ''' </summary>
     Private parser As EiaParser
     Private serverUrl As String
+    ''' <summary>
+    ''' Put before serverUrl: empty when the server value already holds a scheme.
+    ''' </summary>
+    Private scheme As String = "https://"
 
     ''' <summary>
     ''' A value of -1 means no category was saved yet; GetCategoryInfo treats any negative id as a
@@ -42,6 +46,7 @@ Public Class ServerDatabase
     Public Sub New(ByRef mgr As ServerDatabaseManager, ByVal defaultDb As String, ByVal server As String, ByVal user As String, ByVal password As String)
         manager = mgr
         serverUrl = server
+        If server.Contains("://") Then scheme = ""
         tokenizer = New JsonReader()
         parser = New EiaParser(tokenizer)
     End Sub
@@ -64,7 +69,7 @@ Public Class ServerDatabase
     Public Sub ReadObject(ByVal objectId As String, ByVal destFreqInfo As String, ByRef attr As Object, ByRef vals As Object, ByRef ids As Object) Implements EViewsAllatia.IDatabase.ReadObject
         Dim apikey As String = manager.GetApiKey()
         ' The id is upper-cased before it is sent, so "abc.x" is requested as "ABC.X".
-        Dim url As String = "https://" + serverUrl _
+        Dim url As String = scheme + serverUrl _
             + "/series/?series_id=" + _
             StrConv(objectId, VbStrConv.Uppercase) _
             + "&api_key=" + apikey
@@ -93,7 +98,7 @@ Public Class ServerDatabase
         ' the series, but specifying a zero for num observations.
         ' We'll get back everything but observations.
 
-        Dim url As String = "https://" + serverUrl + "/series/?series_id=" + StrConv(objectId, VbStrConv.Uppercase) + "&api_key=" & manager.GetApiKey() & "&num=0"
+        Dim url As String = scheme + serverUrl + "/series/?series_id=" + StrConv(objectId, VbStrConv.Uppercase) + "&api_key=" & manager.GetApiKey() & "&num=0"
         Dim json() As Byte = Nothing
         If FetchUrl(url, json) = True Then
             tokenizer.AttachToData(json)
@@ -159,7 +164,7 @@ Public Class ServerDatabase
         Return New CategoryBrowserControl(Me, browserStartupCategory, True)
     End Function
 
-    Public Sub PrepareBrowserSelection(ByVal selectedIds() As String) Implements EViewsAllatia.IDatabase.PrepareBrowserSelection
+    Public Sub PrepareBrowserSelection(ByVal selectedIds() As String) Implements CategoryBrowserControl.ICategorySource.PrepareBrowserSelection
         ' SearchNext then returns only the series picked in the browser.
         searchEnumerator = parser.GetSelectedSeriesEnumerator(selectedIds)
     End Sub
@@ -211,9 +216,9 @@ Public Class ServerDatabase
         If parser.GetCategoryState(categoryId) <= 0 Then
             Dim url As String
             If categoryId >= 0 Then
-                url = "https://" + serverUrl + "/category/?category_id=" + CStr(categoryId) + "&api_key=" & manager.GetApiKey()
+                url = scheme + serverUrl + "/category/?category_id=" + CStr(categoryId) + "&api_key=" & manager.GetApiKey()
             Else
-                url = "https://" + serverUrl + "/category/?api_key=" & manager.GetApiKey() ' get root category
+                url = scheme + serverUrl + "/category/?api_key=" & manager.GetApiKey() ' get root category
             End If
 
             Dim json() As Byte = Nothing
@@ -245,7 +250,7 @@ Public Class ServerDatabase
 
     Public Sub DownloadCategoryContent(ByVal id As Integer) Implements CategoryBrowserControl.ICategorySource.DownloadCategoryContent
         ' open manifest file
-        Dim url As String = "https://" + serverUrl + "/bulk/manifest.txt"
+        Dim url As String = scheme + serverUrl + "/bulk/manifest.txt"
         Dim json() As Byte = Nothing
         Dim bulkFileUrl As String
         Dim bulkFileDateCreated As Date
@@ -324,10 +329,10 @@ Public Class ServerDatabase
         Return False
     End Function
 
-    Public Sub SearchBy(ByVal vSearchTerm As String, ByVal vKeywords As String, ByVal pageNumber As Integer, ByRef pageCount As Integer, ByRef seriesObjects As Hashtable, ByRef totalResults As Integer)
+    Public Sub SearchBy(ByVal vSearchTerm As String, ByVal vKeywords As String, ByVal pageNumber As Integer, ByRef pageCount As Integer, ByRef seriesObjects As Hashtable, ByRef totalResults As Integer) Implements CategoryBrowserControl.ICategorySource.SearchBy
         ' Page size sent to the server and passed to the parser for page counting.
         Dim rows = 16
-        Dim url As String = "https://" + serverUrl + "/search/?search_term=" + vSearchTerm + "&search_value=" + """" + vKeywords + """" + "&rows_per_page=" + CStr(rows) + "&page_num=" + CStr(pageNumber) + "&api_key=" & manager.GetApiKey()
+        Dim url As String = scheme + serverUrl + "/search/?search_term=" + vSearchTerm + "&search_value=" + """" + vKeywords + """" + "&rows_per_page=" + CStr(rows) + "&page_num=" + CStr(pageNumber) + "&api_key=" & manager.GetApiKey()
         Dim json() As Byte = Nothing
         If FetchUrl(url, json, True) = True Then
             ' If the fetch fails, seriesObjects, pageCount and totalResults are left as the caller
@@ -336,7 +341,7 @@ Public Class ServerDatabase
         End If
     End Sub
 
-    Public Function GetApiKeyFromSourceDb() As String
+    Public Function GetApiKeyFromSourceDb() As String Implements CategoryBrowserControl.ICategorySource.GetApiKeyFromSourceDb
         Return manager.GetApiKey()
     End Function
 End Class

@@ -362,7 +362,7 @@ Partial Class ucSearchResults
         '
         'ImageList1
         '
-        Me.ImageList1.ImageStream = CType(resources.GetObject("ImageList1.ImageStream"), System.Windows.Forms.ImageListStreamer)
+        Me.ImageList1.Images.AddRange(CategoryBrowserControl.ListIcons())
         Me.ImageList1.TransparentColor = System.Drawing.Color.Transparent
         Me.ImageList1.Images.SetKeyName(0, "folder.ico")
         Me.ImageList1.Images.SetKeyName(1, "Series.ico")

@@ -118,8 +118,9 @@ Public Class ucSearchResults
     End Sub
 
     Private Sub LoadResults()
-        ' An empty result returns early, so the list keeps the previous results.
-        If mSeriesHT.Count = 0 Then
+        ' An empty result (or none, from a source that cannot search) returns early, so the list
+        ' keeps the previous results.
+        If mSeriesHT Is Nothing OrElse mSeriesHT.Count = 0 Then
             Exit Sub
         End If
         SearchListView.Clear()
