@@ -350,6 +350,8 @@ Public Class WHOServerDb
                 ' Trims to the bytes actually read; zero bytes gives an empty array.
                 ReDim Preserve content(totalRead - 1)
             End If
+            ' Closing hands the connection back; the client keeps only two per server open.
+            receiveStream.Close()
         Catch ex As System.Net.WebException
             MsgBox(ex.Message)
             ' Jumps past Return True so that failure always clears content.

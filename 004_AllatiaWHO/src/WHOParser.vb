@@ -952,7 +952,8 @@ Public Class WHOParser
             values.AddRange(Lists)
             values.RemoveAt(0)
 
-            Return AppendCombinations(Combinations, values)
+            'A single list is already complete
+            Return If(values.Count > 0, AppendCombinations(Combinations, values), Combinations)
 
         Else
 
