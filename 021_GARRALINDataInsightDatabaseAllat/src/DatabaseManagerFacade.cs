@@ -147,7 +147,7 @@ namespace GARRALIN.DataInsight.Database.Allatia
                 if (splittedId.Length == 2)
                 {
                     string newName = splittedId[1];
-                    string newFrequency = _identityTranslator.EViewsFreqInfoToIgiVersion(destFreqInfo);
+                    string newFrequency = _identityTranslator.EViewsFreqInfoToSytanixVersion(destFreqInfo);
 
                     // For example, "GDP.Q" exported with quarterly frequency info becomes "GDP",
                     // while "GDP.M" stays as it is.

@@ -189,7 +189,7 @@ namespace GARRALIN.DataInsight.Database.Allatia
         /// <param name="ids">An output parameter with an array of the series revisions, old values (i.e. "20130102034153")</param>
         public void ReadObject(string objectId, string destFreqInfo, out object attr, out object vals, out object ids)
         {
-            var seriesId = _identityTranslator.ToIgi(objectId, destFreqInfo);
+            var seriesId = _identityTranslator.ToSytanix(objectId, destFreqInfo);
             // Must run before the read: a series found by a search supplies its series type when
             // the requested id left it blank.
             CheckAndMergeWithCache(objectId, seriesId);
@@ -209,7 +209,7 @@ namespace GARRALIN.DataInsight.Database.Allatia
         /// <param name="attr">An output parameter with an array of the series attributes</param>
         public void ReadObjectAttributes(string objectId, string destFreqInfo, out object attr)
         {
-            var seriesId = _identityTranslator.ToIgi(objectId, destFreqInfo);
+            var seriesId = _identityTranslator.ToSytanix(objectId, destFreqInfo);
             // Attributes of series picked in the browser are served from the cache without a
             // service call.
             var cachedSeries = GetSeriesFromCache(objectId);
@@ -237,11 +237,11 @@ namespace GARRALIN.DataInsight.Database.Allatia
             var idArray = (string[])objectIds;
             var freqArray = (string[])destFreqInfo;
 
-            var seriesArray = new IgiSeriesIdForRefresh[idArray.Length];
+            var seriesArray = new SytanixSeriesIdForRefresh[idArray.Length];
 
             for (var i = 0; i < idArray.Length; i++)
             {
-                var series = _identityTranslator.ToIgi(idArray[i], freqArray[i]);
+                var series = _identityTranslator.ToSytanix(idArray[i], freqArray[i]);
                 CheckAndMergeWithCache(idArray[i], series);
                 seriesArray[i] = series;
             }
@@ -358,11 +358,11 @@ namespace GARRALIN.DataInsight.Database.Allatia
                     {
                         switch (id)
                         {
-                            case MessageId.ExitMessage: return "Exit";
-                            case MessageId.AddMessage: return "Add";
-                            case MessageId.CopyMessage: return "Copy";
-                            case MessageId.DragMessage: return "Drag";
-                            case MessageId.ActivateMessage:
+                            case MessageId.Exit: return "Exit";
+                            case MessageId.AddSelected: return "Add";
+                            case MessageId.CopySelected: return "Copy";
+                            case MessageId.DragSelected: return "Drag";
+                            case MessageId.Activate:
                                 // Activation starts the companion browser if it is not already
                                 // running.
                                 _browserOpener.OpenExeIfNecessary(_credentials, false);
@@ -448,7 +448,7 @@ namespace GARRALIN.DataInsight.Database.Allatia
             return null;
         }
 
-        private EViewsTimeSeries CheckAndMergeWithCache(string objectId, IgiSeriesId seriesId)
+        private EViewsTimeSeries CheckAndMergeWithCache(string objectId, SytanixSeriesId seriesId)
         {
             var cachedSeries = GetSeriesFromCache(objectId);
             // Only a blank series type is filled from the cache; an explicit type given by the

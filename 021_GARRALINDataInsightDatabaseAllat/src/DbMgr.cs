@@ -9,7 +9,7 @@ namespace GARRALIN.DataInsight.Database.Allatia
     /// The class id is what the host uses to create this manager; changing it breaks registration.
     /// </summary>
     [ClassInterface(ClassInterfaceType.None), Guid("69C02E77-E387-45AE-B6C7-1184C8D5D967")]
-    [ComVisible(true)]
+    [ComVisible(true), ProgId(DbMgrProgId)]
     public class DbMgr : IDatabaseManager
     {
         private readonly IUnityContainer _container;

@@ -50,7 +50,7 @@ namespace GARRALIN.DataInsight.Database.Allatia
         }
 
         /// <summary>Gets the requested series from the server</summary>
-        /// <param name="seriesId">An object of <see cref="IgiSeriesIdForRefresh" /> type</param>
+        /// <param name="seriesId">An object of <see cref="SytanixSeriesIdForRefresh" /> type</param>
         /// <param name="startDate">Optional start date</param>
         /// <param name="endDate">Optional end date</param>
         /// <param name="attr">An output object with attributes</param>
@@ -58,7 +58,7 @@ namespace GARRALIN.DataInsight.Database.Allatia
         /// <param name="ids">An output object with revisions</param>
         /// <param name="readValues">An input parameter indicating if the values need to be read</param>
         /// <returns>True if no errors were thrown, else False</returns>
-        public bool GetOneSeries(IgiSeriesIdForRefresh seriesId, DateTime? startDate, DateTime? endDate, out object attr, out object vals, out object ids, bool readValues)
+        public bool GetOneSeries(SytanixSeriesIdForRefresh seriesId, DateTime? startDate, DateTime? endDate, out object attr, out object vals, out object ids, bool readValues)
         {
             // Outputs are cleared first so every early return leaves them null; ids is never
             // filled here.
@@ -66,7 +66,7 @@ namespace GARRALIN.DataInsight.Database.Allatia
             vals = null;
             ids = null;
 
-            IgiRefreshResult[] results;
+            SytanixRefreshResult[] results;
 
             try
             {
@@ -91,7 +91,7 @@ namespace GARRALIN.DataInsight.Database.Allatia
 
             var result = results[0];
 
-            if (result.Status == SeriesStatus.OK)
+            if (result.Status == SeriesStatus.Ok)
             {
                 attr = _attributeTranslator.ToEViews(result.Series, result.SyncTime, startDate, endDate);
 
@@ -142,7 +142,7 @@ namespace GARRALIN.DataInsight.Database.Allatia
         }
 
         /// <summary>Gets the requested series from the server. Flags like IsAvailable will be ignored.</summary>
-        /// <param name="seriesIds">An array of <see cref="IgiSeriesIdForRefresh" /> type</param>
+        /// <param name="seriesIds">An array of <see cref="SytanixSeriesIdForRefresh" /> type</param>
         /// <param name="startDate">Optional start date</param>
         /// <param name="endDate">Optional end date</param>
         /// <param name="attr">An output object with attributes</param>
@@ -150,14 +150,14 @@ namespace GARRALIN.DataInsight.Database.Allatia
         /// <param name="ids">An output object with revisions</param>
         /// <param name="readValues">An input parameter indicating if the values need to be read</param>
         /// <returns>True if no errors were thrown, else False</returns>
-        public bool GetManySeries(IgiSeriesIdForRefresh[] seriesIds, DateTime? startDate, DateTime? endDate, out object[] attr, out object[] vals, out object[] ids, bool readValues)
+        public bool GetManySeries(SytanixSeriesIdForRefresh[] seriesIds, DateTime? startDate, DateTime? endDate, out object[] attr, out object[] vals, out object[] ids, bool readValues)
         {
             // Batch refresh reports service failures silently.
             return GetManySeries(seriesIds, startDate, endDate, out attr, out vals, out ids, readValues, true);
         }
 
         /// <summary>Gets the requested series from the server</summary>
-        /// <param name="seriesIds">An array of <see cref="IgiSeriesIdForRefresh" /> type</param>
+        /// <param name="seriesIds">An array of <see cref="SytanixSeriesIdForRefresh" /> type</param>
         /// <param name="startDate">Optional start date</param>
         /// <param name="endDate">Optional end date</param>
         /// <param name="attr">An output object with attributes</param>
@@ -165,7 +165,7 @@ namespace GARRALIN.DataInsight.Database.Allatia
         /// <param name="ids">An output object with revisions</param>
         /// <param name="readValues">An input parameter indicating if the values need to be read</param>
         /// <returns>True if no errors were thrown, else False</returns>
-        public bool GetImportedSeries(IgiSeriesIdForRefresh[] seriesIds, DateTime? startDate, DateTime? endDate, out object[] attr, out object[] vals, out object[] ids, bool readValues)
+        public bool GetImportedSeries(SytanixSeriesIdForRefresh[] seriesIds, DateTime? startDate, DateTime? endDate, out object[] attr, out object[] vals, out object[] ids, bool readValues)
         {
             // Imports pass silently as false so service failures are shown to the user, unlike
             // refreshes.
@@ -176,13 +176,13 @@ namespace GARRALIN.DataInsight.Database.Allatia
         /// Output arrays are index-aligned with the results; a failed series leaves its slot in
         /// vals null and puts an ErrorWrapper in attr, so one bad series never aborts the batch.
         /// </summary>
-        protected bool GetManySeries(IgiSeriesIdForRefresh[] seriesIds, DateTime? startDate, DateTime? endDate, out object[] attr, out object[] vals, out object[] ids, bool readValues, bool silently)
+        protected bool GetManySeries(SytanixSeriesIdForRefresh[] seriesIds, DateTime? startDate, DateTime? endDate, out object[] attr, out object[] vals, out object[] ids, bool readValues, bool silently)
         {
             attr = null;
             vals = null;
             ids = null;
 
-            IgiRefreshResult[] results;
+            SytanixRefreshResult[] results;
 
             try
             {
@@ -210,7 +210,7 @@ namespace GARRALIN.DataInsight.Database.Allatia
             for (var i = 0; i < results.Length; i++)
             {
                 var result = results[i];
-                if (result.Status == SeriesStatus.OK)
+                if (result.Status == SeriesStatus.Ok)
                 {
                     attrTemp[i] = _attributeTranslator.ToEViews(result.Series, result.SyncTime, startDate, endDate);
 
@@ -255,9 +255,9 @@ namespace GARRALIN.DataInsight.Database.Allatia
 
         #region Private methods
 
-        private IgiRefreshResult[] GetSeriesFromService(IgiSeriesIdForRefresh[] seriesIds, DateTime? startDate, DateTime? endDate, bool readValues)
+        private SytanixRefreshResult[] GetSeriesFromService(SytanixSeriesIdForRefresh[] seriesIds, DateTime? startDate, DateTime? endDate, bool readValues)
         {
-            IgiRefreshResult[] results = null;
+            SytanixRefreshResult[] results = null;
 
             try
             {
