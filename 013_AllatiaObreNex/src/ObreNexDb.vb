@@ -141,9 +141,10 @@ Public Class ObreNexDb
     Public Function SearchNext(ByRef objectId As String, ByRef attr As Object) As Boolean Implements EViewsAllatia.IDatabase.SearchNext
         If searchEnumerator IsNot Nothing AndAlso searchEnumerator.MoveNext() Then
             objectId = searchEnumerator.Key
-            ' Each value must be a Hashtable. Keys that are missing give Nothing in attr rather
-            ' than an error.
-            Dim seriesInfo As Hashtable = searchEnumerator.Value
+            ' Each value must be a Hashtable. The screens key it by their column names
+            ' ("Description"), so names are matched without case. Keys that are missing give
+            ' Nothing in attr rather than an error.
+            Dim seriesInfo As New Hashtable(CType(searchEnumerator.Value, IDictionary), StringComparer.OrdinalIgnoreCase)
 
             ' VB array bounds are inclusive, so this gives 5 rows of name/value pairs.
             attr = New Object(4, 1) {}

@@ -6,7 +6,7 @@ Imports System.Net
 ''' </summary>
 ''' 
 
-<System.Runtime.InteropServices.ProgId(myProgId),
+<System.Runtime.InteropServices.ProgId(ObreNexDbMgr.myProgId),
     System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None),
     System.Runtime.InteropServices.ComVisible(True)>
 Public Class ObreNexDbMgr
@@ -26,7 +26,7 @@ Public Class ObreNexDbMgr
     ' Local manager class, provides login capabilities
     Private obreNexDatabase As ObreNexDb
 
-    Public Function HandleLoginErrorMessage(errmsg As String) As Object Implements EViewsAllatia.IDatabaseManager.HandleLoginErrorMessage
+    Public Function HandleLoginErrorMessage(errmsg As String) As Object
         Return False
     End Function
 

@@ -105,6 +105,7 @@ Public Class jsonResponseReader
 
     End Function
 
+#If False Then ' Left out of the build: nothing calls it and it needs a wait dialog that returns an ObreNexAPIError.
     ''' <summary>
     ''' Downloads through the modal frmWait dialog instead of directly. Cancel returns the text
     ''' "User cancelled" and No returns the dialog's error text, which is why callers compare the
@@ -159,6 +160,7 @@ Public Class jsonResponseReader
         Return rstr
     End Function
 
+#End If
     ''' <summary>
     ''' POSTs the user name and password from the prefs as a form body and returns the reply text.
     ''' Results are not cached and not read from the cache.
@@ -817,12 +819,10 @@ Public Class jsonResponseReader
             ' "ns__ent__a:1__b:2__price" this builds "a:1&b:2", which the ":" to "=" replace turns
             ' into the query text "a=1&b=2".
             For i As Integer = 2 To words.Count - 2
-                If vFirstKey Then
-                    vObreNexObjectId.seriesKey += words(i) & "&"
-                Else
-                    vObreNexObjectId.seriesKey += words(i)
-
+                If Not vFirstKey Then
+                    vObreNexObjectId.seriesKey += "&"
                 End If
+                vObreNexObjectId.seriesKey += words(i)
                 vFirstKey = False
             Next
 

@@ -526,6 +526,7 @@ Partial Class ucSelectTimeSeries
         ChartArea1.AxisY.MajorGrid.Enabled = False
         ChartArea1.AxisY.MajorTickMark.Enabled = False
         ChartArea1.Name = "ChartArea1"
+        Try ' Mono's chart is a stub that throws here; the preview then says so.
         Me.Chart1.ChartAreas.Add(ChartArea1)
         Me.Chart1.Dock = System.Windows.Forms.DockStyle.Fill
         Legend1.Name = "Legend1"
@@ -539,6 +540,8 @@ Partial Class ucSelectTimeSeries
         Series1.Legend = "Legend1"
         Series1.Name = "Series1"
         Me.Chart1.Series.Add(Series1)
+        Catch ex As NotImplementedException
+        End Try
         Me.Chart1.Size = New System.Drawing.Size(702, 115)
         Me.Chart1.TabIndex = 151
         Me.Chart1.Text = "Chart1"
@@ -546,7 +549,7 @@ Partial Class ucSelectTimeSeries
         '
         'ImageList1
         '
-        Me.ImageList1.ImageStream = CType(resources.GetObject("ImageList1.ImageStream"), System.Windows.Forms.ImageListStreamer)
+        Me.ImageList1.Images.AddRange(My.Resources.Resources.TypeIcons)
         Me.ImageList1.TransparentColor = System.Drawing.Color.Transparent
         Me.ImageList1.Images.SetKeyName(0, "Series.ico")
         Me.ImageList1.Images.SetKeyName(1, "alpha.ico")

@@ -735,6 +735,7 @@ Partial Public Class ucSelectTimeSeries
                     ' The axis gets five steps between the rounded bounds: (36 - 10) / 5 = 5.2,
                     ' stored in a Long as 5.
                     Dim iInterval As Long = (iMax - iMin) / 5
+                    Try
                     'Get the first chart area.
                     With Chart1.ChartAreas(0)
                         'Set Y axis minimum value
@@ -775,6 +776,11 @@ Partial Public Class ucSelectTimeSeries
                     ' first.
                     Chart1.Series(0).IsVisibleInLegend = False
                     Chart1.Invalidate()
+                    Catch ex As Exception ' Mono's chart is a stub without chart areas.
+                        Chart1.Visible = False
+                        RichTextBox1.Visible = True
+                        RichTextBox1.Text = "No preview available: " & ex.Message
+                    End Try
                 Else
                     Chart1.Visible = False
                     RichTextBox1.Visible = True

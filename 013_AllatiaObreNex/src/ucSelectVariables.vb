@@ -451,6 +451,7 @@ Public Class ucSelectVariables
                     ' When the spread is under 2.5, interv rounds to 0. For example, maxx 3 and
                     ' minn 2 give 1 / 5 = 0.2, which becomes 0.
                     Dim interv As Long = (maxx - minn) / 5
+                    Try
                     Dim series4 As DataVisualization.Charting.Series
                     With Me.Chart1.ChartAreas(0)
                         .AxisY.Minimum = minn
@@ -482,6 +483,11 @@ Public Class ucSelectVariables
                     ' Series was cleared above, so Series(0) is series4.
                     Chart1.Series(0).IsVisibleInLegend = False
                     Chart1.Invalidate()
+                    Catch ex As Exception ' Mono's chart is a stub without chart areas.
+                        Chart1.Visible = False
+                        RichTextBox1.Visible = True
+                        RichTextBox1.Text = "No preview available: " & ex.Message
+                    End Try
                 Else
                     Chart1.Visible = False
                     RichTextBox1.Visible = True

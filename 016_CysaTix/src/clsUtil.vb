@@ -122,4 +122,38 @@ Public Module clsUtil
         Return s & "s"
     End Function
 
+    ''' <summary>
+    ''' Date from a value that has passed IsDate. Text such as "2020-01-31" is read with the
+    ''' invariant culture, so the result does not depend on the machine's culture.
+    ''' </summary>
+    Public Function myCDate(ByVal vObj As Object) As Date
+        Dim d As Date
+        If TypeOf vObj Is String AndAlso Date.TryParse(vObj, System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, d) Then
+            Return d
+        End If
+        Return CDate(vObj)
+    End Function
+
+    ''' <summary>
+    ''' Wraps a long description at spaces into lines of at most 80 characters for a tooltip.
+    ''' Nothing gives "".
+    ''' </summary>
+    Public Function SplitToolTip(ByVal vsText As String) As String
+        Const MaxLineLength As Integer = 80
+        Dim sb As New System.Text.StringBuilder
+        Dim lineLength As Integer = 0
+        For Each word As String In myCStr(vsText).Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+            If lineLength > 0 AndAlso lineLength + 1 + word.Length > MaxLineLength Then
+                sb.Append(vbNewLine)
+                lineLength = 0
+            ElseIf lineLength > 0 Then
+                sb.Append(" ")
+                lineLength += 1
+            End If
+            sb.Append(word)
+            lineLength += word.Length
+        Next
+        Return sb.ToString()
+    End Function
+
 End Module
