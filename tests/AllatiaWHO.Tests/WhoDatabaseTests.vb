@@ -1,0 +1,163 @@
+Imports System.Globalization
+Imports System.Reflection
+Imports System.Threading
+
+''' <summary>
+''' Drives the WHO extension as the host does (manager, OpenDb, then read or the browser control on a
+''' form, answering its messages) against the data-services stand-in.
+''' </summary>
+Public Class WhoDatabaseTests
+    Private Shared ReadOnly Server As String = DataServices.Server.Start() & "who"
+
+    Private db As IDatabase
+    Private browser As CategoryBrowserControl
+    Private ReadOnly messages As New List(Of MessageId)
+    Private ReadOnly selected As New Dictionary(Of String, Object)
+
+    Public Sub New()
+        Thread.CurrentThread.CurrentCulture = CultureInfo.InvariantCulture
+        Dim mgr As New ServerDatabaseManager()
+        mgr.GetAttributes("EViews13 2024-01-15")
+        db = mgr.OpenDb("WHO", OpenCreateMode.OC_OPEN, ReadWriteMode.ReadOnly, Server, "", "")
+    End Sub
+
+    Private Shared Function Attribute(attr As Object, name As String) As Object
+        For r = 0 To UBound(attr, 1)
+            If attr(r, 0) = name Then Return attr(r, 1)
+        Next
+        Return Nothing
+    End Function
+
+    Private Function Read(id As String, ByRef attr As Object) As Dictionary(Of String, Double)
+        Dim vals As Object = Nothing, ids As Object = Nothing
+        db.ReadObject(id, "", attr, vals, ids)
+        Dim series As New Dictionary(Of String, Double)
+        For i = 0 To UBound(ids)
+            series.Add(ids(i), vals(i))
+        Next
+        Return series
+    End Function
+
+    ''' <summary>Shows the database's browser on a form, the host answering its messages.</summary>
+    Private Function ShowBrowser() As Form
+        browser = DirectCast(db.SearchByBrowser(Nothing, ""), CategoryBrowserControl)
+        AddHandler browser.BrowserEvent, Sub(id As MessageId, args As Object, ByRef result As Object)
+                                             messages.Add(id)
+                                             If id = MessageId.PreviewSelected Or id = MessageId.CopySelected Then
+                                                 Dim name As String = Nothing, attr As Object = Nothing
+                                                 While db.SearchNext(name, attr)
+                                                     selected.Add(name, attr)
+                                                 End While
+                                             End If
+                                         End Sub
+        Dim form As New Form With {.Width = 900, .Height = 650}
+        browser.Dock = DockStyle.Fill
+        form.Controls.Add(browser)
+        form.Show()
+        Application.DoEvents()
+        Return form
+    End Function
+
+    Private Function VisibleList() As ListView
+        Return browser.Controls.Find("ChildListView", True).Concat(browser.Controls.Find("SearchListView", True)) _
+            .OfType(Of ListView).First(Function(l) l.Visible)
+    End Function
+
+    Private Function Rows() As String()
+        Return VisibleList().Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToArray
+    End Function
+
+    ''' <summary>Selects the rows whose text starts with one of the given texts, as a user's click does.</summary>
+    Private Function SelectRows(ParamArray texts As String()) As ListView
+        Dim list = VisibleList()
+        list.SelectedItems.Clear()
+        For Each item As ListViewItem In list.Items
+            item.Selected = texts.Any(Function(t) item.Text.StartsWith(t))
+        Next
+        Assert.NotEqual(0, list.SelectedItems.Count)
+        Return list
+    End Function
+
+    Private Sub ClickRow(text As String)
+        Dim list = SelectRows(text)
+        GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(list, {EventArgs.Empty})
+        Application.DoEvents()
+    End Sub
+
+    Private Sub Menu(name As String)
+        VisibleList().ContextMenuStrip.Items(name).PerformClick()
+        Application.DoEvents()
+    End Sub
+
+    <Fact>
+    Public Sub ReadGivesYearlyValuesWithGapsAsNaNAndTheDimensionAttributes()
+        Dim attr As Object = Nothing
+        Dim series = Read("LIFE_EXPECT__REGION:AFR__SEX:FMLE", attr)
+        Assert.Equal({"2015", "2016", "2017", "2018", "2019"}, series.Keys.ToArray)
+        Assert.Equal(64.2, series("2016"))
+        Assert.True(Double.IsNaN(series("2017")))
+        Assert.Equal("Years", Attribute(attr, "UNIT"))
+        Assert.Equal("2015", Attribute(attr, "start"))
+        Assert.Equal("2019", Attribute(attr, "end"))
+        Assert.Equal("A", Attribute(attr, "freq"))
+
+        ' A year the service lists without a number is NaN too.
+        series = Read("TB_INCID__COUNTRY:KEN", attr)
+        Assert.True(Double.IsNaN(series("2016")))
+        Assert.Equal(319.0, series("2017"))
+        Assert.Equal("Lower middle income", Attribute(attr, "WORLD_BANK_INCOME_GROUP"))
+    End Sub
+
+    <Fact>
+    Public Sub BrowsingDownToSeriesHandsTheSelectionToTheHostAndTheBreadcrumbClimbsBack()
+        Using form = ShowBrowser()
+            Assert.Equal({"Search By", "Indicators"}, Rows())
+            ClickRow("Indicators")
+            ClickRow("Adult mortality")
+            Assert.Equal({"..", "By country (COUNTRY)", "By region (REGION)", "By sex (SEX)"}, Rows())
+            ClickRow("By country")
+            ClickRow("Germany")
+            Assert.Equal({"..", "ADULT_MORT___REGION:EUR__COUNTRY:DEU__SEX:FMLE", "ADULT_MORT___REGION:EUR__COUNTRY:DEU__SEX:MLE"}, Rows())
+
+            SelectRows("ADULT_MORT")
+            Menu("OpenToolStripMenuItem")
+            Assert.Equal(MessageId.PreviewSelected, messages.Last)
+            Assert.Equal({"ADULT_MORT__REGION:EUR__COUNTRY:DEU__SEX:FMLE", "ADULT_MORT__REGION:EUR__COUNTRY:DEU__SEX:MLE"}, selected.Keys.OrderBy(Function(k) k).ToArray)
+            Dim attr = selected("ADULT_MORT__REGION:EUR__COUNTRY:DEU__SEX:MLE")
+            Assert.Equal("2016", Attribute(attr, "start"))
+            Assert.Equal("2018", Attribute(attr, "end"))
+
+            Dim crumbs = DirectCast(browser.Controls.Find("MenuStrip1", True)(0), MenuStrip)
+            GetType(ToolStrip).GetMethod("OnItemClicked", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(crumbs, {New ToolStripItemClickedEventArgs(crumbs.Items(1))})
+            Application.DoEvents()
+            Assert.Contains("Tuberculosis incidence (per 100 000 population) (TB_INCID)", Rows())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub KeywordSearchFindsIndicatorsAndLeadsToTheirSeries()
+        Using form = ShowBrowser()
+            ClickRow("Search By")
+            Dim box = browser.Controls.Find("searchTB", True)(0)
+            Dim search = DirectCast(browser.Controls.Find("SearchBtn", True)(0), Button)
+            box.Text = "mortality"
+            search.PerformClick()
+            Assert.Equal({"Adult mortality rate (per 1000 population) (ADULT_MORT)"}, Rows())
+            ClickRow("Adult mortality")
+
+            ' A new search replaces the last one's entries, though they share ids.
+            box.Text = "TUBERCULOSIS"
+            search.PerformClick()
+            Assert.Equal({"Tuberculosis incidence (per 100 000 population) (TB_INCID)"}, Rows())
+            ClickRow("Tuberculosis")
+            Assert.Equal({"..", "By country (COUNTRY)"}, Rows())
+            ClickRow("By country")
+            ClickRow("Norway")
+            SelectRows("TB_INCID")
+            Menu("CopyToolStripMenuItem")
+            Assert.Equal(MessageId.CopySelected, messages.Last)
+            Assert.Equal({"TB_INCID__COUNTRY:NOR"}, selected.Keys.ToArray)
+            Assert.Equal("2014", Attribute(selected("TB_INCID__COUNTRY:NOR"), "start"))
+        End Using
+    End Sub
+End Class
