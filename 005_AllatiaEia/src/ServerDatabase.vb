@@ -281,6 +281,8 @@ Public Class ServerDatabase
             ServicePointManager.SecurityProtocol = ServicePointManager.SecurityProtocol Or SecurityProtocolType.Tls11 Or SecurityProtocolType.Tls12
             ' prepare request
             Dim request As HttpWebRequest = CType(WebRequest.Create(url), HttpWebRequest)
+            ' The response is closed on every way out, which frees its connection for the next request.
+            Using response As WebResponse = request.GetResponse()
             ' get response
             Dim stream As Stream = request.GetResponse().GetResponseStream()
             Dim headers = request.GetResponse().Headers
@@ -322,6 +324,7 @@ Public Class ServerDatabase
                 ReDim Preserve content(p - 1)
                 Return True
             End If
+            End Using
         Catch ex As WebException
             MsgBox(ex.Message)
         End Try
