@@ -83,4 +83,18 @@ Public Class DD_DataGridView
 
     End Sub
 
+    ''' <summary>
+    ''' Mono's grid makes no column for a Byte() field when it binds, where .NET makes an image
+    ''' column, so the type icon column is added here at its place in the table.
+    ''' </summary>
+    Protected Overrides Sub OnDataSourceChanged(ByVal e As EventArgs)
+        MyBase.OnDataSourceChanged(e)
+        Dim view As DataView = TryCast(DataSource, DataView)
+        If view Is Nothing Then Return
+        For Each col As DataColumn In view.Table.Columns
+            If col.DataType Is GetType(Byte()) AndAlso Columns(col.ColumnName) Is Nothing Then
+                Columns.Insert(col.Ordinal, New DataGridViewImageColumn With {.Name = col.ColumnName, .DataPropertyName = col.ColumnName})
+            End If
+        Next
+    End Sub
 End Class

@@ -82,7 +82,7 @@ Partial Class ucSelectTimeSeries
         Me.SearchPanel.SuspendLayout()
         Me.TableLayoutPanel6.SuspendLayout()
         Me.Panel3.SuspendLayout()
-        CType(Me.Chart1, System.ComponentModel.ISupportInitialize).BeginInit()
+        Try : CType(Me.Chart1, System.ComponentModel.ISupportInitialize).BeginInit() : Catch ex As NotImplementedException : End Try
         Me.SuspendLayout()
         '
         'StatusStrip1
@@ -510,6 +510,7 @@ Partial Class ucSelectTimeSeries
         '
         'Chart1
         '
+        Try ' Mono's chart is a stub that throws here; the preview then says so.
         ChartArea1.AxisX.IsLabelAutoFit = False
         ChartArea1.AxisX.LabelStyle.Font = New System.Drawing.Font("Microsoft Sans Serif", 7.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         ChartArea1.AxisX.LineColor = System.Drawing.Color.LightGray
@@ -526,7 +527,6 @@ Partial Class ucSelectTimeSeries
         ChartArea1.AxisY.MajorGrid.Enabled = False
         ChartArea1.AxisY.MajorTickMark.Enabled = False
         ChartArea1.Name = "ChartArea1"
-        Try ' Mono's chart is a stub that throws here; the preview then says so.
         Me.Chart1.ChartAreas.Add(ChartArea1)
         Me.Chart1.Dock = System.Windows.Forms.DockStyle.Fill
         Legend1.Name = "Legend1"
@@ -540,7 +540,7 @@ Partial Class ucSelectTimeSeries
         Series1.Legend = "Legend1"
         Series1.Name = "Series1"
         Me.Chart1.Series.Add(Series1)
-        Catch ex As NotImplementedException
+        Catch ex As Exception
         End Try
         Me.Chart1.Size = New System.Drawing.Size(702, 115)
         Me.Chart1.TabIndex = 151
@@ -586,7 +586,7 @@ Partial Class ucSelectTimeSeries
         Me.SearchPanel.PerformLayout()
         Me.TableLayoutPanel6.ResumeLayout(False)
         Me.Panel3.ResumeLayout(False)
-        CType(Me.Chart1, System.ComponentModel.ISupportInitialize).EndInit()
+        Try : CType(Me.Chart1, System.ComponentModel.ISupportInitialize).EndInit() : Catch ex As NotImplementedException : End Try
         Me.ResumeLayout(False)
         Me.PerformLayout()
 

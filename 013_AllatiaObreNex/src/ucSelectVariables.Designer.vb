@@ -76,7 +76,7 @@ Partial Class ucSelectVariables
         Me.SearchPanel.SuspendLayout()
         Me.TableLayoutPanel6.SuspendLayout()
         Me.Panel3.SuspendLayout()
-        CType(Me.Chart1, System.ComponentModel.ISupportInitialize).BeginInit()
+        Try : CType(Me.Chart1, System.ComponentModel.ISupportInitialize).BeginInit() : Catch ex As NotImplementedException : End Try
         Me.TableLayoutPanel4.SuspendLayout()
         CType(Me.PictureBox1, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.TableLayoutPanel1.SuspendLayout()
@@ -362,6 +362,7 @@ Partial Class ucSelectVariables
         '
         'Chart1
         '
+        Try ' Mono's chart is a stub that throws here; the preview then says so.
         ChartArea1.AxisX.IsLabelAutoFit = False
         ChartArea1.AxisX.LabelStyle.Font = New System.Drawing.Font("Microsoft Sans Serif", 7.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         ChartArea1.AxisX.LineColor = System.Drawing.Color.LightGray
@@ -376,7 +377,6 @@ Partial Class ucSelectVariables
         ChartArea1.AxisY.MajorGrid.Enabled = False
         ChartArea1.AxisY.MajorTickMark.Enabled = False
         ChartArea1.Name = "ChartArea1"
-        Try ' Mono's chart is a stub that throws here; the preview then says so.
         Me.Chart1.ChartAreas.Add(ChartArea1)
         Me.Chart1.Dock = System.Windows.Forms.DockStyle.Fill
         Legend1.Name = "Legend1"
@@ -390,7 +390,7 @@ Partial Class ucSelectVariables
         Series1.Legend = "Legend1"
         Series1.Name = "Series1"
         Me.Chart1.Series.Add(Series1)
-        Catch ex As NotImplementedException
+        Catch ex As Exception
         End Try
         Me.Chart1.Size = New System.Drawing.Size(693, 115)
         Me.Chart1.TabIndex = 151
@@ -526,7 +526,7 @@ Partial Class ucSelectVariables
         Me.SearchPanel.PerformLayout()
         Me.TableLayoutPanel6.ResumeLayout(False)
         Me.Panel3.ResumeLayout(False)
-        CType(Me.Chart1, System.ComponentModel.ISupportInitialize).EndInit()
+        Try : CType(Me.Chart1, System.ComponentModel.ISupportInitialize).EndInit() : Catch ex As NotImplementedException : End Try
         Me.TableLayoutPanel4.ResumeLayout(False)
         Me.TableLayoutPanel4.PerformLayout()
         CType(Me.PictureBox1, System.ComponentModel.ISupportInitialize).EndInit()
