@@ -92,13 +92,13 @@ Public Class BrowseControl
         Next
     End Sub
 
-    Public Function PrepareCurrentSelection(ByRef SelectedSeries As Hashtable) As Boolean Implements EViewsAllatia.IDatabaseBrowser.PrepareCurrentSelection
+    Public Function PrepareCurrentSelection(ByRef SelectedSeries As Hashtable) As Boolean
         source.PrepareBrowserSelection(SelectedSeries)
         ' Returns False when the source leaves the table null or empty.
         Return SelectedSeries IsNot Nothing AndAlso SelectedSeries.Count > 0
     End Function
 
-    Public Function SendMessage(commandId As MessageId, Optional commandArgs As Object = Nothing) As Object Implements EViewsAllatia.IDatabaseBrowser.SendMessage
+    Public Function SendMessage(commandId As MessageId, Optional commandArgs As Object = Nothing) As Object
         Dim returnValue As Object = Nothing
         ' Handlers set the result through the ByRef argument; with no handler, Nothing is
         ' returned.

@@ -809,6 +809,9 @@ Public Class jsonResponseReader
 
         End Try
 
+        ' Without observations the caller's error check reports the service's message.
+        If ids Is Nothing Then Return True
+
         ' The order check works for either sort order of the reply. Here start and end are filled
         ' only when the indicator record lacks them, the opposite of the forecast path.
         Dim firstDate As Date = ids(0)
@@ -877,6 +880,8 @@ Public Class jsonResponseReader
         Dim singleInd As String = GetMarketsSymbolMeta(words(0), rErrorMessage)
 
         attributes = ParseMarketsAttributes(singleInd, words(1))
+        ' The id carries the frequency as the service spells it ("Daily"); the tests below are upper-case.
+        words(1) = words(1).ToUpperInvariant()
 
         If words(1).Equals("DAILY") Then
             jsonObs = GetMarketsData(words(0), rErrorMessage)
@@ -973,6 +978,7 @@ Public Class jsonResponseReader
         Dim jsonObs As String = ""
 
         ReadMarketSeriesAttributes(id, attr, rErrorMessage)
+        words(1) = words(1).ToUpperInvariant()
 
         If words(1).Equals("DAILY") Then
             jsonObs = GetMarketsData(words(0), rErrorMessage)
@@ -1108,13 +1114,15 @@ Public Class jsonResponseReader
         ' The registration key goes to the dialog, not into the URL, so it is not part of the
         ' cache key.
         Dim frmDownloading As frmWait = New frmWait(vDisplayMessage, vURL, registrationKey)
+        ' The service takes the stored "client KEY" text as its Authorization header.
+        frmDownloading.KeyHeader = "Authorization"
         Dim rlt As DialogResult = DialogResult.OK
         If Not rfrmParent Is Nothing Then
             frmDownloading.StartPosition = FormStartPosition.CenterParent
             rlt = frmDownloading.ShowDialog(rfrmParent)
         Else
             frmDownloading.StartPosition = FormStartPosition.CenterParent
-            frmDownloading.ShowDialog()
+            rlt = frmDownloading.ShowDialog()
         End If
 
         Dim err As String = frmDownloading.GetErrorMsg()

@@ -18,7 +18,7 @@ Public Class ucTradingEconomics
 
         mfrmParent = frmParent
         mPrefs = rPrefs
-        jsonParser = mPrefs.parser()
+        jsonParser = mPrefs.parser
     End Sub
 
     Public Function FindControlRecursive(container As Windows.Forms.Control, name As String) As Windows.Forms.Control

@@ -25,6 +25,11 @@ Public Class frmWait
 
     Private mObj As New Object
     Private downloadData As New DownloadInputData
+    ''' <summary>
+    ''' The request header that carries the registration key; a service that takes its key under
+    ''' another header name sets it before the dialog is shown.
+    ''' </summary>
+    Public KeyHeader As String = "token"
     Public Sub New(ByVal vsMsg As String, ByVal vsURL As String, ByVal registrationKey As String)
         ' This call is required by the Windows Form Designer.  
         InitializeComponent()
@@ -100,7 +105,7 @@ Public Class frmWait
 
                 request.ContentType = "application/x-www-form-urlencoded"
                 request.Method = "GET"
-                request.Headers("token") = In1.vRegKey
+                request.Headers(KeyHeader) = In1.vRegKey
 
                 ' Error statuses throw WebException here and are reported from the catch below.
                 response = request.GetResponse()
