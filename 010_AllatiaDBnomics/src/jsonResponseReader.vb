@@ -910,6 +910,8 @@ Public Class jsonResponseReader
             ' Success means at least one attribute was collected, not that the observations were
             ' read.
             If attributesInfo IsNot Nothing And attributesInfo.Count > 0 Then
+                ' The series name that ParseObjectId fetched is the series' description.
+                If dbnomicsSeries.seriesName.Length > 0 Then attributesInfo("description") = dbnomicsSeries.seriesName
                 ConvertHT_2_ObjectArray(attr, attributesInfo)
                 Return True
 
@@ -917,6 +919,7 @@ Public Class jsonResponseReader
                 Return False
             End If
         Else
+            rErrorMessage = errorMessage
             Return False
         End If
 

@@ -78,7 +78,10 @@ Partial Class ucSearchSeries
         Me.TableLayoutPanel6.SuspendLayout()
         Me.TableLayoutPanel7.SuspendLayout()
         Me.Panel3.SuspendLayout()
-        CType(Me.Chart1, System.ComponentModel.ISupportInitialize).BeginInit()
+        Try ' Mono's chart is a stub that throws here; the preview then says so.
+            CType(Me.Chart1, System.ComponentModel.ISupportInitialize).BeginInit()
+        Catch ex As NotImplementedException
+        End Try
         Me.TableLayoutPanel3.SuspendLayout()
         Me.TableLayoutPanel8.SuspendLayout()
         CType(Me.SplitContainer1, System.ComponentModel.ISupportInitialize).BeginInit()
@@ -416,6 +419,7 @@ Partial Class ucSearchSeries
         '
         'Chart1
         '
+        Try ' Mono's chart is a stub that throws here (no axes, no areas); the preview then says so.
         ChartArea3.AxisX.IsLabelAutoFit = False
         ChartArea3.AxisX.LabelStyle.Font = New System.Drawing.Font("Microsoft Sans Serif", 7.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         ChartArea3.AxisX.LineColor = System.Drawing.Color.LightGray
@@ -445,6 +449,8 @@ Partial Class ucSearchSeries
         Series3.Legend = "Legend1"
         Series3.Name = "Series1"
         Me.Chart1.Series.Add(Series3)
+        Catch ex As Exception
+        End Try
         Me.Chart1.Size = New System.Drawing.Size(532, 128)
         Me.Chart1.TabIndex = 138
         Me.Chart1.Text = "Chart1"
@@ -614,7 +620,10 @@ Partial Class ucSearchSeries
         Me.TableLayoutPanel7.ResumeLayout(False)
         Me.TableLayoutPanel7.PerformLayout()
         Me.Panel3.ResumeLayout(False)
-        CType(Me.Chart1, System.ComponentModel.ISupportInitialize).EndInit()
+        Try ' Mono's chart is a stub that throws here; the preview then says so.
+            CType(Me.Chart1, System.ComponentModel.ISupportInitialize).EndInit()
+        Catch ex As NotImplementedException
+        End Try
         Me.TableLayoutPanel3.ResumeLayout(False)
         Me.TableLayoutPanel3.PerformLayout()
         Me.TableLayoutPanel8.ResumeLayout(False)

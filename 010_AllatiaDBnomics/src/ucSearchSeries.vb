@@ -156,6 +156,12 @@ Public Class ucSearchSeries
             End If
 
             SeriesGridView.DataSource = mdv
+            ' Mono generates no column for a Byte() field, so there the icon column is added here.
+            If Not SeriesGridView.Columns.Contains("SeriesIco") Then
+                SeriesGridView.Columns.Insert(0, New DataGridViewImageColumn With {.Name = "SeriesIco", .DataPropertyName = "SeriesIco"})
+                ' Mono also draws no text in a cell with vertical padding.
+                SeriesGridView.RowsDefaultCellStyle.Padding = Padding.Empty
+            End If
             SeriesGridView.Columns(0).Width = 30
             SeriesGridView.Columns(0).HeaderText = "  "
             SeriesGridView.Columns(1).HeaderText = "Series Code  "
@@ -253,7 +259,12 @@ Public Class ucSearchSeries
     End Sub
     Private Sub Dimensions_Click(dimLabel As String, dimValues As String())
         ' when selecting all the dimension values
-        mDimDictionary(dimLabel) = dimValues
+        ' A dimension with no value checked filters nothing, so it is left out of the filter.
+        If dimValues.Length > 0 Then
+            mDimDictionary(dimLabel) = dimValues
+        Else
+            mDimDictionary.Remove(dimLabel)
+        End If
         Timer1.Enabled = True
     End Sub
 
@@ -582,6 +593,7 @@ Public Class ucSearchSeries
                 ' Values from 2.4 to 13.6 give 2 to 14 with an interval of CLng(12 / 5) = 2.
                 Dim range As Long = CLng(CLng(x - n) / 5)
 
+                Try
                 With Chart1.ChartAreas(0)
                     .AxisY.Minimum = CDbl(n)
                     .AxisY.Maximum = CDbl(x)
@@ -604,6 +616,11 @@ Public Class ucSearchSeries
                 ' Series 0 is the one just added, since the collection was cleared above.
                 Chart1.Series(0).IsVisibleInLegend = False
                 Chart1.Invalidate()
+                Catch ex As Exception ' Mono's chart is a stub without chart areas.
+                    Chart1.Visible = False
+                    RichTextBox1.Visible = True
+                    RichTextBox1.Text = "No preview available: " & ex.Message
+                End Try
             End If
         End If
 
