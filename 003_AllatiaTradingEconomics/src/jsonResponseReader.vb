@@ -796,7 +796,7 @@ Public Class jsonResponseReader
                     ' value is passed on as its raw token.
                     If IsNumeric(emp.Item("Value")) Then
                         vals(kount) = CType(emp.GetValue("Value"), Double)
-                    ElseIf (emp.Item("Value").Equals("NA")) Then
+                    ElseIf (CStr(emp.Item("Value")).Equals("NA")) Then
                         vals(kount) = CType(Double.NaN, Double)
                     Else
                         vals(kount) = emp.Item("Value")
@@ -935,6 +935,9 @@ Public Class jsonResponseReader
 
         End Try
 
+        ' Without observations there are no dates to order; the caller reports the service's message.
+        If Not TypeOf displayData Is Array Then Return False
+
         Dim firstDate As Date = displayData(0)
         Dim lastDate As Date = displayData(displayData.length - 1)
 
@@ -968,7 +971,8 @@ Public Class jsonResponseReader
     End Function
     ''' <summary>
     ''' Fills attr through ReadMarketSeriesAttributes. That call downloads the same series URL
-    ''' first, so the second download below is served from the cache. The result is always True.
+    ''' first, so the second download below is served from the cache. The result is False only when
+    ''' the series has no observations.
     ''' </summary>
     Public Function ParseMarketsObservationsResponse(ByVal id As String, ByRef attr As Object, ByRef vals As Object, ByRef ids As Object, ByRef rErrorMessage As String) As Boolean
 
@@ -977,7 +981,7 @@ Public Class jsonResponseReader
 
         Dim jsonObs As String = ""
 
-        ReadMarketSeriesAttributes(id, attr, rErrorMessage)
+        If Not ReadMarketSeriesAttributes(id, attr, rErrorMessage) Then Return False
         words(1) = words(1).ToUpperInvariant()
 
         If words(1).Equals("DAILY") Then
@@ -1019,7 +1023,7 @@ Public Class jsonResponseReader
                     ' Observations use the Close price. "NA" becomes NaN, as for indicators.
                     If IsNumeric(emp.Item("Close")) Then
                         vals(i) = CType(emp.Item("Close"), Double)
-                    ElseIf (emp.Item("Close").Equals("NA")) Then
+                    ElseIf (CStr(emp.Item("Close")).Equals("NA")) Then
                         vals(i) = CType(Double.NaN, Double)
                     Else
                         vals(i) = emp.Item("Close")
