@@ -1,0 +1,125 @@
+Imports System.Globalization
+Imports System.Threading
+
+''' <summary>
+''' Drives the ObreNex extension as the host does (manager, OpenDb = sign-in, ReadObject, the browser
+''' control on a form answering its messages) against the data-services stand-in.
+''' </summary>
+Public Class ObreNexDatabaseTests
+    Private Shared ReadOnly Server As String = DataServices.Server.Start() & "obrenex"
+    Private Const User As String = "analyst"
+    Private Const Password As String = "caldera-2024"
+
+    Public Sub New()
+        Thread.CurrentThread.CurrentCulture = CultureInfo.InvariantCulture
+    End Sub
+
+    Private Shared Function Open(pwd As String) As IDatabase
+        Dim mgr As IDatabaseManager = New ObreNexDbMgr()
+        mgr.GetAttributes("EViews13 2024-01-15")
+        Return mgr.OpenDb("ObreNex", OpenCreateMode.OC_OPEN, ReadWriteMode.ReadOnly, Server, User, pwd)
+    End Function
+
+    Private Shared Function Attribute(attr As Object, name As String) As Object
+        For r = 0 To UBound(attr, 1)
+            If attr(r, 0) = name Then Return attr(r, 1)
+        Next
+        Return Nothing
+    End Function
+
+    Private Shared Function Read(db As IDatabase, id As String, ByRef attr As Object) As Dictionary(Of String, Double)
+        Dim vals As Object = Nothing, ids As Object = Nothing
+        db.ReadObject(id, "", attr, vals, ids)
+        Dim series As New Dictionary(Of String, Double)
+        For i = 0 To UBound(ids)
+            series.Add(ids(i), vals(i))
+        Next
+        Return series
+    End Function
+
+    <Fact>
+    Public Sub SignInIsRefusedWithAWrongPasswordAndAcceptedWithTheRightOne()
+        Dim refused = Assert.Throws(Of COMException)(Function() Open("wrong"))
+        Assert.Equal("Invalid user name or password.", refused.Message)
+        Assert.NotNull(Open(Password))
+    End Sub
+
+    <Fact>
+    Public Sub ReadGivesTheDatesValuesAndAttributesOfASeries()
+        Dim attr As Object = Nothing
+        Dim series = Read(Open(Password), "markets__Price__isin:XS0000000011__close", attr)
+        Assert.Equal({"2024-01-02", "2024-01-03", "2024-01-04", "2024-01-05"}, series.Keys)
+        Assert.Equal({99.12, 99.4, 99.05, 99.61}, series.Values)
+        Assert.Equal("Closing price in percent of par", Attribute(attr, "description"))
+        Assert.Equal("2024-01-02", Attribute(attr, "start"))
+        Assert.Equal("2024-01-05", Attribute(attr, "end"))
+    End Sub
+
+    <Fact>
+    Public Sub ReadFiltersOnEachOfThreeSeriesKeys()
+        Dim attr As Object = Nothing
+        Dim series = Read(Open(Password), "risk__Exposure__portfolioid:P1__batch:LDNCLOSE__desk:Rates__delta", attr)
+        Assert.Equal({12.2, 12.9}, series.Values)
+    End Sub
+
+    <Fact>
+    Public Sub ReadOfATenorPicksTheVariableOfThatTenor()
+        Dim attr As Object = Nothing
+        Dim series = Read(Open(Password), "markets__Yield__isin:XS0000000011__curve.5Y.rate", attr)
+        Assert.Equal({2.75, 2.71, 2.69}, series.Values)
+        Assert.Equal("5Y", Attribute(attr, "tenor"))
+    End Sub
+
+    <Fact>
+    Public Sub AnExpiredKeyIsRenewedAndTheReadSucceeds()
+        Dim first = Open(Password)
+        Open(Password) ' the second sign-in retires the first database's key
+        Dim attr As Object = Nothing
+        Assert.Equal(4, Read(first, "markets__Price__isin:XS0000000011__volume", attr).Count)
+    End Sub
+
+    Private Shared Function Find(Of T As Control)(parent As Control, name As String) As T
+        Return parent.Controls.Find(name, True).OfType(Of T).First(Function(c) c.Visible)
+    End Function
+
+    <Fact>
+    Public Sub TimeSeriesScreenHandsTheSelectionWithItsAttributesToTheHost()
+        Dim db = Open(Password)
+        Dim browser = DirectCast(db.SearchByBrowser(Nothing, ""), BrowseControl)
+        Dim selected As New Dictionary(Of String, Object)
+        AddHandler browser.BrowserEvent, Sub(id As MessageId, args As Object, ByRef result As Object)
+                                             If id = MessageId.CopySelected Then
+                                                 Dim name As String = Nothing, attr As Object = Nothing
+                                                 While db.SearchNext(name, attr)
+                                                     selected.Add(name, attr)
+                                                 End While
+                                             End If
+                                         End Sub
+        Using form As New Form With {.Width = 960, .Height = 800}
+            browser.Dock = DockStyle.Fill
+            form.Controls.Add(browser)
+            form.Show()
+            Dim namespaces As DataGridView = Nothing
+            For i = 1 To 100
+                Application.DoEvents()
+                namespaces = browser.Controls.Find("datasetsGridView", True).OfType(Of DataGridView).FirstOrDefault()
+                If namespaces IsNot Nothing AndAlso namespaces.Rows.Count > 0 Then Exit For
+                Thread.Sleep(50)
+            Next
+            namespaces.CurrentCell = namespaces.Rows.Cast(Of DataGridViewRow).First(Function(r) r.Cells(0).Value = "markets").Cells(0)
+            Find(Of Button)(browser, "btnNext").PerformClick()
+
+            Dim screen = browser.Controls.OfType(Of ucSelectTimeSeries).Single()
+            Find(Of TextBox)(screen, "TextBox1").Text = "XS0000000011"
+            Find(Of Button)(screen, "submitBtn").PerformClick()
+            Dim variables = Find(Of DataGridView)(screen, "VariablesDataGridView")
+            Assert.Equal({"close", "currency", "volume"}, variables.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("Name").Value)))
+            variables.ClearSelection()
+            variables.Rows.Cast(Of DataGridViewRow).First(Function(r) r.Cells("Name").Value = "close").Selected = True
+            variables.ContextMenuStrip.Items("CopyStripMenuItem").PerformClick()
+        End Using
+
+        Dim attributes = selected("markets__Price__isin=XS0000000011__close")
+        Assert.Equal("Closing price in percent of par", Attribute(attributes, "description"))
+    End Sub
+End Class
