@@ -11,7 +11,7 @@ Public Class ListSelectionDialog
     Public selectedItems As String() = Nothing
 
     Friend WithEvents ItemList As ListBox
-    Friend WithEvents OkButton As New Button With {.DialogResult = DialogResult.OK, .Anchor = AnchorStyles.Bottom Or AnchorStyles.Right}
+    Friend WithEvents OkButton As New Button With {.DialogResult = DialogResult.OK, .Anchor = AnchorStyles.Bottom Or AnchorStyles.Left}
     Friend WithEvents CancelButton1 As New Button With {.Text = "Cancel", .DialogResult = DialogResult.Cancel, .Anchor = AnchorStyles.Bottom Or AnchorStyles.Right}
 
     Private isChecklist As Boolean

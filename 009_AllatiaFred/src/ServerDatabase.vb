@@ -877,7 +877,9 @@ Public Class ServerDatabase
                         ReDim Preserve content(pos - 1)
                     End If
                     ' Content is filled for error statuses too, but the result is False, which
-                    ' callers take as the cue to parse an error reply.
+                    ' callers take as the cue to parse an error reply. Closing hands the
+                    ' connection back, so later requests do not wait for one.
+                    resp.Close()
                     Return status < 400
                 Else
                     'don't know what we got back, but it's not the json content that

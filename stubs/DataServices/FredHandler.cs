@@ -96,7 +96,8 @@ namespace DataServices
                     }
                 case "category/related":
                     {
-                        var related = (Category(data, req.Int("category_id", 0))["related"] ?? new JArray()).Values<int>().ToList();
+                        var id = req.Int("category_id", 0);
+                        var related = id == 0 ? new List<int>() : (Category(data, id)["related"] ?? new JArray()).Values<int>().ToList();
                         return Categories(data["categories"].Where(c => related.Contains((int)c["id"])));
                     }
                 case "category/series":
