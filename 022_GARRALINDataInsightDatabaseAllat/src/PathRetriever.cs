@@ -21,9 +21,10 @@ namespace GARRALIN.DataInsight.Database.Allatia.Configuration
         //assembly path
         public static string GetAsmDir()
         {
-            // CodeBase is a URI, so the directory is turned back into a local file path.
-            Uri uri = new Uri(Path.GetDirectoryName(Assembly.GetExecutingAssembly().CodeBase));
-            return uri.LocalPath;
+            // CodeBase is a URI, so it is turned back into a local file path before its directory
+            // is taken.
+            Uri uri = new Uri(Assembly.GetExecutingAssembly().CodeBase);
+            return Path.GetDirectoryName(uri.LocalPath);
         }
 
         public static string GetLibDir()

@@ -145,9 +145,10 @@ Module Program
         db.ReadObject(id, "", attr, vals, dates)
         Console.WriteLine("series: {0}", id)
         PrintAttributes(attr)
-        If vals Is Nothing OrElse dates Is Nothing Then Return
-        For k = 0 To Math.Min(UBound(vals), UBound(dates))
-            Console.WriteLine("  {0}  {1}", dates(k), vals(k))
+        If vals Is Nothing Then Return
+        ' Without dates the values run one a period from the start attribute: their index is printed.
+        For k = 0 To If(dates Is Nothing, UBound(vals), Math.Min(UBound(vals), UBound(dates)))
+            Console.WriteLine("  {0}  {1}", If(dates Is Nothing, k, dates(k)), vals(k))
         Next
     End Sub
 

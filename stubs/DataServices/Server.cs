@@ -2,7 +2,7 @@
 // not any service's code: ONE small HttpListener program on 127.0.0.1 that serves each service
 // under its own path prefix (/bea/, /bls/, ...). Each ServiceHandler subclass (one file a
 // service) computes its answers from the request and its small data files under data/<service>/.
-// Start by hand: mono DataServices.exe <port>
+// Start by hand: mono DataServices.exe <port> (add <cert.cer> <key.pvk> to serve https)
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -71,14 +71,36 @@ namespace DataServices
         /// <summary>Starts serving on 127.0.0.1:port (a free one when port is 0) and returns the base address.</summary>
         public static string Start(int port = 0)
         {
-            if (port == 0)
-            {
-                var probe = new TcpListener(IPAddress.Loopback, 0);
-                probe.Start();
-                port = ((IPEndPoint)probe.LocalEndpoint).Port;
-                probe.Stop();
-            }
-            var address = "http://127.0.0.1:" + port + "/";
+            return Start(port, "http");
+        }
+
+        /// <summary>
+        /// Like Start, over https. Mono's HttpListener takes a port's certificate and key from
+        /// &lt;ApplicationData&gt;/.mono/httplistener/&lt;port&gt;.cer and .pvk: the given files are copied there.
+        /// </summary>
+        public static string StartHttps(string certificateFile, string keyFile, int port = 0)
+        {
+            port = port == 0 ? FreePort() : port;
+            var folder = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), ".mono", "httplistener");
+            Directory.CreateDirectory(folder);
+            File.Copy(certificateFile, Path.Combine(folder, port + ".cer"), true);
+            File.Copy(keyFile, Path.Combine(folder, port + ".pvk"), true);
+            return Start(port, "https");
+        }
+
+        static int FreePort()
+        {
+            var probe = new TcpListener(IPAddress.Loopback, 0);
+            probe.Start();
+            var port = ((IPEndPoint)probe.LocalEndpoint).Port;
+            probe.Stop();
+            return port;
+        }
+
+        static string Start(int port, string scheme)
+        {
+            port = port == 0 ? FreePort() : port;
+            var address = scheme + "://127.0.0.1:" + port + "/";
             var listener = new HttpListener();
             listener.Prefixes.Add(address);
             listener.Start();
@@ -124,12 +146,12 @@ namespace DataServices
 
         public static int Main(string[] args)
         {
-            if (args.Length != 1)
+            if (args.Length != 1 && args.Length != 3)
             {
-                Console.WriteLine("usage: DataServices <port>");
+                Console.WriteLine("usage: DataServices <port> [<https certificate .cer> <its key .pvk>]");
                 return 2;
             }
-            Console.WriteLine("listening on " + Start(int.Parse(args[0])));
+            Console.WriteLine("listening on " + (args.Length == 3 ? StartHttps(args[1], args[2], int.Parse(args[0])) : Start(int.Parse(args[0]))));
             Thread.Sleep(Timeout.Infinite);
             return 0;
         }

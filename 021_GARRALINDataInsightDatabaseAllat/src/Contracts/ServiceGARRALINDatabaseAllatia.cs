@@ -41,8 +41,11 @@ namespace GARRALIN.DataInsight.Database.Allatia.Contracts
                 ITimeSeriesCollection tscol = GetTimeSeriesInformation(series);
 
                 // The database is called on the dispatcher thread; Invoke blocks until
-                // SeriesLoaded returns.
-                result.Exception = _dispatcher.Invoke(new SeriesLoadedDelegate(_database.SeriesLoaded), new object[] { tscol }) as Exception;
+                // SeriesLoaded returns. On that thread itself the call is made directly, as Invoke
+                // would (Mono's Dispatcher.Invoke is not implemented).
+                result.Exception = _dispatcher.CheckAccess()
+                    ? _database.SeriesLoaded(tscol)
+                    : _dispatcher.Invoke(new SeriesLoadedDelegate(_database.SeriesLoaded), new object[] { tscol }) as Exception;
             }
             catch (Exception ex)
             {
@@ -59,7 +62,10 @@ namespace GARRALIN.DataInsight.Database.Allatia.Contracts
         {
             try
             {
-                _dispatcher.Invoke(new ShowDatabaseDelegate(_database.Show));
+                if (_dispatcher.CheckAccess())
+                    _database.Show();
+                else
+                    _dispatcher.Invoke(new ShowDatabaseDelegate(_database.Show));
             }
             catch (Exception)
             {
