@@ -1,6 +1,9 @@
 using System;
+using System.Collections;
 using System.Diagnostics;
 using System.IO;
+using System.Linq;
+using System.Reflection;
 using GARRALIN.DataInsight.Database.Allatia.Configuration;
 using Xunit;
 
@@ -15,6 +18,8 @@ namespace GARRALIN.DataInsight.Database.Allatia.Tests
     /// </summary>
     internal static class MagellanStandIn
     {
+        public const string Subject = "CN=127.0.0.1, O=Magellan API stand-in";
+
         public static readonly string Address = Start();
 
         private static string Start()
@@ -24,12 +29,27 @@ namespace GARRALIN.DataInsight.Database.Allatia.Tests
             var cer = Path.Combine(folder, "magellan.cer");
             var pvk = Path.Combine(folder, "magellan.pvk");
             if (!File.Exists(cer) || !File.Exists(pvk))
-                Run("makecert", string.Format("-r -n CN=127.0.0.1 -sv \"{0}\" \"{1}\"", pvk, cer));
-            var pem = Path.Combine(folder, "magellan.pem");
-            File.WriteAllText(pem, "-----BEGIN CERTIFICATE-----\n" + Convert.ToBase64String(File.ReadAllBytes(cer), Base64FormattingOptions.InsertLineBreaks)
-                + "\n-----END CERTIFICATE-----\n");
-            Run("cert-sync", string.Format("--user \"{0}\"", pem));
+                Run("makecert", string.Format("-r -n \"" + Subject + "\" -sv \"{0}\" \"{1}\"", pvk, cer));
+            Trust(cer);
             return DataServices.Server.StartHttps(cer, pvk) + "magellan-api/";
+        }
+
+        /// <summary>
+        /// Adds the certificate to the current user's trusted roots in Mono's store (through
+        /// Mono.Security), in place of one made by an earlier run.
+        /// </summary>
+        private static void Trust(string cer)
+        {
+            var security = Assembly.Load("Mono.Security, Version=4.0.0.0, Culture=neutral, PublicKeyToken=0738eb9f132ed756");
+            var certificateType = security.GetType("Mono.Security.X509.X509Certificate");
+            var certificate = Activator.CreateInstance(certificateType, File.ReadAllBytes(cer));
+            var stores = security.GetType("Mono.Security.X509.X509StoreManager").GetProperty("NewCurrentUser").GetValue(null);
+            var trusted = stores.GetType().GetProperty("TrustedRoot").GetValue(stores);
+            var subject = certificateType.GetProperty("SubjectName");
+            foreach (var earlier in ((IEnumerable)trusted.GetType().GetProperty("Certificates").GetValue(trusted)).Cast<object>().ToList())
+                if (Equals(subject.GetValue(earlier), subject.GetValue(certificate)))
+                    trusted.GetType().GetMethod("Remove", new[] { certificateType }).Invoke(trusted, new[] { earlier });
+            trusted.GetType().GetMethod("Import", new[] { certificateType }).Invoke(trusted, new[] { certificate });
         }
 
         private static void Run(string program, string arguments)
