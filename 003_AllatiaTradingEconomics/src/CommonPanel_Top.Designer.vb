@@ -54,7 +54,7 @@ Partial Class CommonPanel_Top
         Me.TopPanel.Dock = System.Windows.Forms.DockStyle.Top
         Me.TopPanel.Location = New System.Drawing.Point(0, 0)
         Me.TopPanel.Name = "TopPanel"
-        Me.TopPanel.Size = New System.Drawing.Size(880, 44)
+        Me.TopPanel.Size = New System.Drawing.Size(880, 46)
         Me.TopPanel.TabIndex = 0
         '
         'SelectionPickCB
@@ -114,9 +114,9 @@ Partial Class CommonPanel_Top
         '
         'SearchBtn
         '
-        Me.SearchBtn.Location = New System.Drawing.Point(616, 6)
+        Me.SearchBtn.Location = New System.Drawing.Point(616, 4)
         Me.SearchBtn.Name = "SearchBtn"
-        Me.SearchBtn.Size = New System.Drawing.Size(80, 30)
+        Me.SearchBtn.Size = New System.Drawing.Size(80, 36)
         Me.SearchBtn.TabIndex = 6
         Me.SearchBtn.Text = "Search"
         Me.SearchBtn.UseVisualStyleBackColor = True

@@ -97,6 +97,7 @@ Public Class CommonPanel_Top
         Next
         table.DefaultView.Sort = "Symbol"
         DD_DataGridView1.DataSource = table
+        DD_DataGridView1.AutoResizeColumns()
         RaiseEvent UpdateStatusBarEvent("Total found: " & table.Rows.Count)
     End Sub
 
