@@ -90,6 +90,24 @@ Public Class EiaDatabaseTests
     End Sub
 
     <Fact>
+    Public Sub ThePreferencesDialogsKeyOpensTheServerDatabase()
+        Dim mgr As IDatabaseManager = New ServerDatabaseManager()
+        mgr.GetAttributes(Client)
+        Dim prefs As String = Nothing, ok = False
+        WithModal(Sub() ok = mgr.ConfigurePreferences("", "", "", prefs),
+                  Sub(dialog)
+                      dialog.Controls.Find("ApiKeyTextBox", False).OfType(Of TextBox).Single().Text = "eia-test-key "
+                      dialog.Controls.OfType(Of Button).Single(Function(b) b.Text = "OK").PerformClick()
+                  End Sub)
+        Assert.True(ok)
+        Assert.Equal("ApiKey:eia-test-key", prefs)
+        mgr.SetPreferences(prefs)
+        db = mgr.OpenDb("EIA", OpenCreateMode.OC_OPEN, ReadWriteMode.ReadOnly, Server, "", "")
+        Dim attr As Object = Nothing
+        Assert.Equal("2017 9352", Read("PET.MCRFPUS2.A", attr).Last())
+    End Sub
+
+    <Fact>
     Public Sub ServerReadGivesAttributesAndObservationsAndRefusesUnknownIds()
         db = OpenServer()
         Dim attr As Object = Nothing
