@@ -123,7 +123,10 @@ Module Program
             Case MessageId.DragSelected, MessageId.DragSelectedAsLink
                 result = Nothing
             Case MessageId.Exit
-                If hostWindow IsNot Nothing Then hostWindow.Close()
+                ' Closing destroys the browser's handle, which sends Exit again: close only once.
+                Dim window = hostWindow
+                hostWindow = Nothing
+                If window IsNot Nothing Then window.Close()
         End Select
     End Sub
 
