@@ -7,10 +7,11 @@ namespace GARRALIN.DataInsight.Database.Allatia.Contracts
     {
         GaltavexMnemonic,
         BelrobexMnemonic,
-        GALTAVEX,
-        BELROBEX,
-        Auto,
-        Mnemonic,
-        Frequency
+        // Other names the callers use for the same two preferences.
+        GALTAVEX = GaltavexMnemonic,
+        BELROBEX = BelrobexMnemonic,
+        Auto = GaltavexMnemonic,
+        Mnemonic = GaltavexMnemonic,
+        Frequency = GaltavexMnemonic
     }
 }

@@ -11,6 +11,11 @@ namespace Models.Classification
         Industry = 4,
         Frequency = 5,
         Bank = 6,
-        SeriesType = 7
+        SeriesType = 7,
+        // Other names the callers use, with the server's classification ids.
+        Category = Concept,
+        SourceDatabank = Source,
+        MagellanChangesByDate = 11,
+        SeriesCurrency = 12
     }
 }
