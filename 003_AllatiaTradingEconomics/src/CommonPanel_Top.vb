@@ -1,5 +1,3 @@
-Imports EViewsAllatia
-
 ''' <summary>
 ''' The search panel on each tab of ucTradingEconomics; its Name is its tab's name. On "Indicators"
 ''' it searches indicators by text, lists them by country or by indicator category; on a market tab

@@ -1,7 +1,3 @@
-Imports System.Globalization
-Imports System.Runtime.InteropServices
-Imports System.Threading
-
 ''' <summary>
 ''' Drives the TradingEconomics extension as the host does (manager, preferences, OpenDb, then read
 ''' or the browse control on a form, answering its messages) against the data-services stand-in.
