@@ -1,6 +1,5 @@
 using System;
 using System.Diagnostics.Contracts;
-using LANBEFEN.Application.UserProfile;
 using LANBEFEN.BaseClasses.Searching;
 using LANBEFEN.Persistence.Navigation;
 using Magellan.Proxy;

@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.Collections;
 using System.Linq;
 using Browser.Infrastructure;
-using LANBEFEN.Application.UserProfile;
+using static LANBEFEN.Application.UserProfile;
 using LANBEFEN.BaseClasses;
 using LANBEFEN.BaseClasses.Searching;
 using LANBEFEN.Persistence.Search;

@@ -36,7 +36,7 @@ namespace Magellan.Client
         public static Attachment CreateAttachment(StoredCall storedCall, RSAParameters publicKey, SessionKeyClass sessionKey)
         {   Trace trace = new Trace(true);
             RSACryptoServiceProvider rsa = null;
-            if (storedCall.EncryptionType == EnumEncryptionType.RSA)
+            if (storedCall.EncryptionType == EnumEncryptionType.PublicKey)
             {   rsa = new RSACryptoServiceProvider();
                 rsa.ImportParameters(publicKey);
             }

@@ -32,7 +32,7 @@ namespace Magellan.Client
             else SerializationType = new SerializationAttribute().SerializationType;
 
             if (WorkspaceClient.DisableCompression)
-                CompressionType = EnumCompressionType.NONE;
+                CompressionType = EnumCompressionType.None;
 
             if (mi.GetCustomAttributes(typeof(CompressionAttribute), false).Length == 1)
             {   var compressionAttribute = mi.GetCustomAttributes(typeof(CompressionAttribute), false)[0] as CompressionAttribute;

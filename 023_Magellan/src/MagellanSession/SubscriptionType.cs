@@ -7,6 +7,8 @@ namespace Magellan.MagellanSession
     {
         Both,
         Galtavex,
-        Belrobex
+        Belrobex,
+        // No subscription restricts the choice, as with both.
+        NotDefined = Both
     }
 }

@@ -4,7 +4,6 @@ using DI.Classes;
 using LANBEFEN.BaseClasses;
 using LANBEFEN.BaseClasses.Searching;
 using GARRALIN.DataInsight.Database.Allatia.Configuration;
-using GARRALIN.DataInsight.Database.Allatia.Configuration.EnvironmentConfigTypes;
 using LANBEFEN.Application;
 using LANBEFEN.BaseClasses.DIClient;
 using LANBEFEN.Persistence.Search;
@@ -43,7 +42,7 @@ namespace Magellan.Proxy
                 ClientVersion = 401012
             };
 
-            var proxyConfig = new ProxyConfig
+            var proxyConfig = new Magellan.Client.ProxyConfig
             {
                 ProxyUseProxy = config.CommonConfig.UseProxy,
                 ProxyDetectProxy = config.CommonConfig.DetectProxySettings,
@@ -90,7 +89,7 @@ namespace Magellan.Proxy
             return _proxy.GetClassificationsInfo(navigation);
         }
 
-        public Dictionaries GetDictionaries()
+        public LANBEFEN.Application.Dictionaries GetDictionaries()
         {
             return _proxy.GetDictionaries();
         }

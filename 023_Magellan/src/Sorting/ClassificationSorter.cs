@@ -38,6 +38,11 @@ namespace Magellan.Sorting
             }
         }
 
+        static void SortNode(ClassificationNode node)
+        {
+            SortNode(node, new ByCategoryOrderCategoryThenAlpabetically());
+        }
+
         /// <summary>
         /// Recurses into every child before sorting the current level, so the whole subtree ends up
         /// ordered.

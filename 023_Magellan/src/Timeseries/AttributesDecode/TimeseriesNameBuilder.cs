@@ -10,7 +10,6 @@ using Models;
 
 using Magellan.Dictionaries;
 using GARRALIN.DataInsight.Database.Allatia.Contracts;
-using LANBEFEN.Application.UserProfile;
 using Models.Profile;
 using log4net;
 using Magellan.MagellanSession;
