@@ -165,7 +165,7 @@ namespace Microsoft.Office.Interop.Excel
     {
         readonly Worksheet sheet;
         Range destination;
-        internal QueryTable(Worksheet sheet, Range destination) { this.sheet = sheet; this.destination = destination; }
+        internal QueryTable(Worksheet sheet, Range destination) { this.sheet = sheet; this.destination = ResultRange = destination; }
         public string Connection { get; set; }
         public string CommandText { get; set; }
         public XlCmdType CommandType { get; set; }

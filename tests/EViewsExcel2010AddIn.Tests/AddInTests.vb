@@ -163,6 +163,25 @@ Public Class AddInTests
     End Sub
 
     <Fact>
+    Public Sub AFetchTheProviderFailsIsReportedAndFillsNothing()
+        Dim reported As Boolean = False
+        User.WhenShown("Open EViews Workfile", Sub(f) User.PickFile(f, workfile))
+        User.WhenShown("Get EViews Data", Sub(f)
+                                              User.SelectRow(f, "gdp")
+                                              File.Delete(workfile)
+                                              User.WhenShown("Error", Sub(box)
+                                                                          reported = True
+                                                                          User.Click(box, "Abort")
+                                                                      End Sub)
+                                              User.Click(f, "Fetch")
+                                              User.Click(f, "Close")
+                                          End Sub)
+        Program.Ribbon.btnGetData.PerformClick()
+        Assert.True(reported)
+        Assert.Null(Cell("A1"))
+    End Sub
+
+    <Fact>
     Public Sub CancellingTheFilePickerInsertsNothing()
         User.WhenShown("Open EViews Workfile", Sub(f) User.Click(f, "Cancel"))
         Program.Ribbon.btnGetData.PerformClick()
