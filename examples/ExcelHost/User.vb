@@ -14,7 +14,13 @@ Public Module User
                                If f Is Nothing Then Return
                                t.Stop()
                                pending.Remove(t)
-                               act(f)
+                               Try
+                                   act(f)
+                               Catch ex As Exception
+                                   ' A step that does not fit the window closes it rather than leaving it waiting.
+                                   Console.WriteLine("(" & f.Text & ": " & ex.Message & ")")
+                                   f.Close()
+                               End Try
                            End Sub
         pending.Add(t)
         t.Start()
