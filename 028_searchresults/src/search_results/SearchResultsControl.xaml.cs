@@ -274,7 +274,7 @@ namespace search_results
             // callers treat that as "no column".
             switch (attribute)
             {
-                case TimeSeriesAttribute.SeriesName:
+                case TimeSeriesAttribute.Name:
                     result = SeriesNameColumn;
                     break;
                 case TimeSeriesAttribute.Banks:
@@ -292,13 +292,13 @@ namespace search_results
                 case TimeSeriesAttribute.Frequency:
                     result = FrequencyColumn;
                     break;
-                case TimeSeriesAttribute.Geolocation:
+                case TimeSeriesAttribute.GeoLocation:
                     result = GeoLocationColumn;
                     break;
                 case TimeSeriesAttribute.Industry:
                     result = IndustryColumn;
                     break;
-                case TimeSeriesAttribute.LastUpdated:
+                case TimeSeriesAttribute.LastUpdate:
                     result = LastUpdateColumn;
                     break;
                 case TimeSeriesAttribute.RealNominal:
@@ -341,7 +341,7 @@ namespace search_results
             Int32 indexOfColumn = ResultsGrid.Columns.IndexOf(SeriesNameColumn);
             if (indexOfColumn >= 0)
             {
-                orderByIndex.Add(indexOfColumn, TimeSeriesAttribute.SeriesName);
+                orderByIndex.Add(indexOfColumn, TimeSeriesAttribute.Name);
             }
             indexOfColumn = ResultsGrid.Columns.IndexOf(BanksColumn);
             if (indexOfColumn >= 0)
@@ -371,7 +371,7 @@ namespace search_results
             indexOfColumn = ResultsGrid.Columns.IndexOf(GeoLocationColumn);
             if (indexOfColumn >= 0)
             {
-                orderByIndex.Add(indexOfColumn, TimeSeriesAttribute.Geolocation);
+                orderByIndex.Add(indexOfColumn, TimeSeriesAttribute.GeoLocation);
             }
             indexOfColumn = ResultsGrid.Columns.IndexOf(IndustryColumn);
             if (indexOfColumn >= 0)
@@ -381,7 +381,7 @@ namespace search_results
             indexOfColumn = ResultsGrid.Columns.IndexOf(LastUpdateColumn);
             if (indexOfColumn >= 0)
             {
-                orderByIndex.Add(indexOfColumn, TimeSeriesAttribute.LastUpdated);
+                orderByIndex.Add(indexOfColumn, TimeSeriesAttribute.LastUpdate);
             }
             indexOfColumn = ResultsGrid.Columns.IndexOf(RealNominalColumn);
             if (indexOfColumn >= 0)

@@ -15,7 +15,6 @@ using Microsoft.Practices.Prism.Regions;
 using Microsoft.Practices.Unity;
 using Models;
 using Models.Profile;
-using Models.Searching;
 using Models.ResultsColumns;
 using Models.Timeseries;
 using log4net;
@@ -23,7 +22,7 @@ using Browser.Infrastructure;
 
 namespace search_results.ViewModels
 {
-    public class ResultsViewModel : ViewModelBase, IResultsViewModel
+    public class ResultsViewModel : ViewModelBase, IResultsViewModel, IHelpIdProvider
     {
         private ObservableCollection<ITimeseriesModel> _backupSeries;
         private IResultsModel _results;
@@ -102,7 +101,7 @@ namespace search_results.ViewModels
             var vc = _configProvider.ProfileConfig.VisibleColumns;
             var nullList = vc == null;
             _columns.SeriesTypeCol = nullList || vc.Contains(TimeSeriesAttribute.SeriesType);
-            _columns.BankNamesCol = nullList || vc.Contains(TimeSeriesAttribute.BankName);
+            _columns.BankNamesCol = nullList || vc.Contains(TimeSeriesAttribute.Banks);
             _columns.ConceptCol = nullList || vc.Contains(TimeSeriesAttribute.Concept);
             _columns.ConversionCol = nullList || vc.Contains(TimeSeriesAttribute.Conversion);
             _columns.DistributionCol = nullList || vc.Contains(TimeSeriesAttribute.Distribution);
@@ -366,7 +365,7 @@ namespace search_results.ViewModels
             if (vc == null) { return; }
             vc.Clear();
             if (_columns.SeriesTypeCol) { vc.Add(TimeSeriesAttribute.SeriesType);}
-            if (_columns.BankNamesCol) { vc.Add(TimeSeriesAttribute.BankName);}
+            if (_columns.BankNamesCol) { vc.Add(TimeSeriesAttribute.Banks);}
             if (_columns.ConceptCol) { vc.Add(TimeSeriesAttribute.Concept);}
             if (_columns.ConversionCol) { vc.Add(TimeSeriesAttribute.Conversion);}
             if (_columns.DistributionCol) { vc.Add(TimeSeriesAttribute.Distribution);}
