@@ -16,6 +16,9 @@ namespace Models.Classification
         Category = Concept,
         SourceDatabank = Source,
         MagellanChangesByDate = 11,
-        SeriesCurrency = 12
+        SeriesCurrency = 12,
+        // Names the search screen's filter events may carry; no classification tree of their own.
+        Sort = 13,
+        SeriesGenre = 14
     }
 }
