@@ -17,7 +17,7 @@ namespace keyword_search_new
             // The cast throws if the binding supplies anything other than an EDescendantsChecked
             // value.
             if ((ClassificationItemModel.EDescendantsChecked) value !=
-                ClassificationItemModel.EDescendantsChecked.Uncheked)
+                ClassificationItemModel.EDescendantsChecked.None)
                 return new SolidColorBrush(Colors.Black);
             else
                 return new SolidColorBrush(Color.FromArgb(255, 48, 126, 233));
