@@ -50,8 +50,9 @@ namespace Magellan.Client
             {   var call = new StoredCall(m);
                 var result = InternalInternalInvoke(call);
 
+                // Thrown, not returned, so that Invoke sees an expired session and logs in again.
                 if (result is ExceptionInfo)
-                    return new ReturnMessage(new ApplicationException(((ExceptionInfo)result).Message), mcm);
+                    throw new ApplicationException(((ExceptionInfo)result).Message);
 #pragma warning disable 618
                 return new ReturnMessage(result, null, 0, null, mcm);
 #pragma warning restore 618

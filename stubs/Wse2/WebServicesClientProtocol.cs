@@ -118,7 +118,7 @@ namespace Microsoft.Web.Services2
                 for (var i = 1; i < received.Count; i++)
                     context.Attachments.Add(received[i]);
                 _protocol.ResponseSoapContext = context;
-                return new SoapWebResponse(received[0]);
+                return new SoapWebResponse(received[0], response.Headers);
             }
         }
     }
@@ -127,10 +127,17 @@ namespace Microsoft.Web.Services2
     internal class SoapWebResponse : WebResponse
     {
         private readonly Attachment _envelope;
+        private readonly WebHeaderCollection _headers;
 
-        public SoapWebResponse(Attachment envelope)
+        public SoapWebResponse(Attachment envelope, WebHeaderCollection headers)
         {
             _envelope = envelope;
+            _headers = headers;
+        }
+
+        public override WebHeaderCollection Headers
+        {
+            get { return _headers; }
         }
 
         public override string ContentType
