@@ -56,7 +56,7 @@ namespace Browser
 			{
 				if (process.Id != current.Id)
 				{
-					if (IsProcessRunFromExe(current.MainModule.FileName))
+					if (IsProcessRunFromExe(process.MainModule.FileName))
 						return process;
 				}
 			}
