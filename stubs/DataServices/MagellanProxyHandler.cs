@@ -209,7 +209,7 @@ namespace DataServices
             {
                 var list = new ClassificationList();
                 foreach (var n in c["nodes"])
-                    list.addItem(new ClassificationListItem { ID = (string)n["id"], Name = (string)n["name"], DS2KCode = (string)n["code"] });
+                    list.addItem(new ClassificationListItem { ID = (string)n["id"], Name = (string)n["name"], DS2KCode = (string)n["code"] ?? (string)n["id"] });
                 built = list;
             }
             else
@@ -226,7 +226,7 @@ namespace DataServices
 
         static ClassificationNode BuildNode(JToken n)
         {
-            var node = new CategoryNode { ID = (string)n["id"], Name = (string)n["name"], DS2KCode = (string)n["code"], Order = (int?)n["order"] ?? -1 };
+            var node = new CategoryNode { ID = (string)n["id"], Name = (string)n["name"], DS2KCode = (string)n["code"] ?? (string)n["id"], Order = (int?)n["order"] ?? -1 };
             if (n["children"] != null)
                 foreach (var child in n["children"]) node.addChild(BuildNode(child));
             return node;
