@@ -19,7 +19,8 @@ Public Class frmMain
         Controls.Add(New uoPickDataset(Me, mManager.mPrefs))
     End Sub
 
-    Private Sub frmMain_HandleDestroyed(sender As Object, e As EventArgs) Handles Me.HandleDestroyed
+    ' A modal window is only hidden when it closes, so FormClosed ends the shown state too.
+    Private Sub frmMain_HandleDestroyed(sender As Object, e As EventArgs) Handles Me.HandleDestroyed, Me.FormClosed
         sbDisplayed = False
     End Sub
 
