@@ -270,7 +270,7 @@ namespace DataServices
         }
 
         /// <summary>Series filed under a selected node (or under a node below one) of every classification selected.</summary>
-        IEnumerable<JToken> Select(IEnumerable<ClassificationSelection> selections, ulong except = 0)
+        IEnumerable<JToken> Matching(IEnumerable<ClassificationSelection> selections, ulong except = 0)
         {
             var series = Data["series"].AsEnumerable();
             foreach (var selection in selections.Where(s => s.values.Count > 0))
@@ -294,7 +294,7 @@ namespace DataServices
 
         string[] VisibleNodes(Navigation navigation, ulong target)
         {
-            return WithParents(Select(Selections(navigation), target).SelectMany(s => Nodes(s, target)), target).Distinct().ToArray();
+            return WithParents(Matching(Selections(navigation), target).SelectMany(s => Nodes(s, target)), target).Distinct().ToArray();
         }
 
         /// <summary>Every word of the keyword in a label or a mnemonic, without regard to case.</summary>
@@ -307,7 +307,7 @@ namespace DataServices
 
         SearchResult Search(Search search)
         {
-            var found = Select(search.query.selections.Cast<ClassificationSelection>()).Where(s => Matches(s, search.metadata.keywords)).ToList();
+            var found = Matching(search.query.selections.Cast<ClassificationSelection>()).Where(s => Matches(s, search.metadata.keywords)).ToList();
             if (search.metadata.counts) return new SearchResult { count = found.Count };
             var max = (int)Data["maxSeries"];
             var index = new SearchIndex { count = found.Count, incomplete = found.Count > max };

@@ -41,7 +41,9 @@ namespace Magellan.Tests
         [Fact]
         public void AnExpiredSessionLogsInAgain()
         {
-            // A session the server keeps for one idle second.
+            // A session the server keeps for one idle second (which is the client's time limit
+            // during that login too, so a first login makes the stand-in ready beforehand).
+            Browser.Container("ben", "south3").Resolve<IMagellanProxy>();
             WorkspaceClient.Timeout = 1;
             var proxy = Browser.Container("ben", "south3").Resolve<IMagellanProxy>();
             WorkspaceClient.ClientProxy.Timeout = 120000;
