@@ -129,6 +129,20 @@ namespace Magellan.Tests
         }
 
         [Fact]
+        public void AHostThatIsNotThereIsReportedOtherFailuresAreNot()
+        {
+            var container = Browser.Container();
+            var problems = new List<string>();
+            container.Resolve<IEventAggregator>().GetEvent<EViewsConnectionProblemMessageEvent>().Subscribe(problems.Add);
+            var resolver = container.Resolve<IAllatiaInteractionCallServiceResolver>();
+
+            resolver.OnAbort(new System.ServiceModel.EndpointNotFoundException());
+            Assert.Throws<InvalidOperationException>(() => resolver.OnAbort(new InvalidOperationException()));
+
+            Assert.StartsWith("Could not connect to Contoso Economics Database in EViews.", problems.Single());
+        }
+
+        [Fact]
         public void MnemonicPreferenceIsReadAndSetThroughTheHost()
         {
             var host = new Host();
