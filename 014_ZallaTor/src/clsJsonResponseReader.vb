@@ -1195,7 +1195,7 @@ Public Class clsJsonResponseReader
         End If
 
         'instantiation of a Regex object
-        Dim dstRegex As New Regex("\.[a-zA-Z]*-[a-zA-Z]*-[a-zA-Z]*|\.[a-zA-Z]*\.|[a-zA-Z_]*\.")
+        Dim dstRegex As New Regex("\.[a-zA-Z]*-[a-zA-Z]*-[a-zA-Z]*|\.[a-zA-Z][a-zA-Z0-9]*\.|[a-zA-Z_]*\.")
 
         'match the string to 
         Dim vmatch As Match = dstRegex.Match(vObjectId)

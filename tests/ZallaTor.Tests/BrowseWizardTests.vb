@@ -53,6 +53,8 @@ Public Class BrowseWizardTests
                     datasets.SelectedIndex = datasets.FindStringExact("Daily Summaries - GHCND")
                 ElseIf CStr(categories.SelectedItem) <> "State" Then
                     categories.SelectedIndex = categories.FindStringExact("State")
+                ElseIf Not Find(Of RadioButton)(page, "SelectLocCategoryRB").Checked Then
+                    Find(Of RadioButton)(page, "SelectLocCategoryRB").PerformClick()
                 Else
                     steps.Add("dataset")
                     Click(Find(Of Button)(page, "NextBtn"))
@@ -117,9 +119,9 @@ Public Class BrowseWizardTests
             ids.Add(id)
         End While
         ids.Sort()
-        Assert.Equal({"dataset", "locations:New York", "datatypes:3", "stations:3", "dates"}, steps)
-        Assert.Equal(3, ids.Count)
-        Assert.Contains("GHCND:USW00094728.SNOW.GHCND.FIPS:36.20200131", ids)
+        Assert.Equal({"dataset", "locations:New York", "datatypes:4", "stations:4", "dates"}, steps)
+        Assert.Equal(4, ids.Count)
+        Assert.Contains("GHCND:USW00094728.WT01.GHCND.FIPS:36.20200131", ids)
         Dim vals As Object = Nothing, dates As Object = Nothing
         db.ReadObject(ids(0), "", attr, vals, dates)
         Assert.NotEmpty(vals)

@@ -74,6 +74,14 @@ Public Class NoaaDatabaseTests
     End Sub
 
     <Fact>
+    Public Sub DataTypeIdsWithDigitsAreRead()
+        Dim attr As Object = Nothing
+        OpenDb("ApiKey:k").ReadObjectAttributes("GHCND:USW00094728.WT01.GHCND.20191201", "", attr)
+        Assert.Equal("WT01", Attribute(attr, "datatype"))
+        Assert.Equal("2019-12-02T00:00:00", Attribute(attr, "start"))
+    End Sub
+
+    <Fact>
     Public Sub WildcardSearchListsTheLocationsMatchingStations()
         Dim db = OpenDb("ApiKey:k")
         db.SearchByAttributes("ghcnd:*.PRCP.GHCND.FIPS:36.20200101", "")
