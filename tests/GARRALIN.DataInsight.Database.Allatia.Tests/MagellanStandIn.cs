@@ -24,10 +24,11 @@ namespace GARRALIN.DataInsight.Database.Allatia.Tests
 
         private static string Start()
         {
-            var folder = Path.Combine(Path.GetTempPath(), "magellan-api-cert");
+            // Where the README's start steps make it too, beside the per-port copies that Mono's HttpListener reads.
+            var folder = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), ".mono", "httplistener");
             Directory.CreateDirectory(folder);
-            var cer = Path.Combine(folder, "magellan.cer");
-            var pvk = Path.Combine(folder, "magellan.pvk");
+            var cer = Path.Combine(folder, "magellan-api.cer");
+            var pvk = Path.Combine(folder, "magellan-api.pvk");
             if (!File.Exists(cer) || !File.Exists(pvk))
                 Run("makecert", string.Format("-r -n \"" + Subject + "\" -sv \"{0}\" \"{1}\"", pvk, cer));
             Trust(cer);
