@@ -85,6 +85,7 @@ namespace GARRALIN.DataInsight.Database.Allatia.Tests
             Assert.Equal(120, provider.CommonConfig.Timeout);
             Assert.Contains(issues.Issues, i => i.Message.StartsWith("Problem occurred while reading common configuration"));
             Assert.Contains("<timeout>120</timeout>", File.ReadAllText(PathRetriever.GetCommonConfigFilePath()));
+            MagellanStandIn.WriteConfig();
         }
 
         [Fact]

@@ -7,7 +7,7 @@ using System.Reflection;
 using GARRALIN.DataInsight.Database.Allatia.Configuration;
 using Xunit;
 
-// The tests share the configuration files of the user's application-data folder.
+// The tests share this assembly's application-data folder (see IsolatedApplicationData).
 [assembly: CollectionBehavior(DisableTestParallelization = true)]
 
 namespace GARRALIN.DataInsight.Database.Allatia.Tests
