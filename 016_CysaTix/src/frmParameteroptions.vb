@@ -283,6 +283,7 @@ Public Class frmParameteroptions
         mbSkipCheckChange = True
         Dim sVarName = mParam.parameterName
         If FindTextBox.Text.Length = 0 Or FindTextBox.Text.Equals("") Then
+            ParameterOptionsCLB.Items.Clear()
             FillOptions()
             SelectionsLabel.Visible = True
         End If

@@ -165,6 +165,7 @@ Public Class BeaDatabaseTests
         Dim db = OpenDb(Key)
         Dim stage = 0
         Dim filtered = -1, tables = -1
+        Dim afterFilters As New List(Of String)
         WithDialogs(Sub() db.SearchByBrowser(Nothing, ""),
             Sub()
                 Select Case stage
@@ -197,7 +198,18 @@ Public Class BeaDatabaseTests
                         If opt Is Nothing OrElse Not Find(Of Label)(opt, "SelectionsLabel").Text.Contains("selected") Then Return
                         Dim list = Find(Of CheckedListBox)(opt, "ParameterOptionsCLB")
                         Dim wanted = If(stage = 2, "Table 1.1.1", "Quarterly")
-                        If stage = 2 Then tables = list.Items.Count
+                        If stage = 2 Then
+                            tables = list.Items.Count
+                            ' Find one table, then clear the find box and filter again: each table once, checks kept.
+                            Dim checkedBefore = String.Join("|", list.CheckedItems.Cast(Of Object)())
+                            For Each findText In {"1.1.1", ""}
+                                Find(Of TextBox)(opt, "FindTextBox").Text = findText
+                                Find(Of Button)(opt, "btnFilter").PerformClick()
+                                afterFilters.Add(String.Join("|", list.Items.Cast(Of Object)()))
+                            Next
+                            afterFilters.Add(Find(Of Label)(opt, "SelectionsLabel").Text)
+                            afterFilters.Add(CStr(checkedBefore = String.Join("|", list.CheckedItems.Cast(Of Object)())))
+                        End If
                         For i = 0 To list.Items.Count - 1
                             If list.Items(i).ToString().StartsWith(wanted) Then list.SetItemChecked(i, True)
                         Next
@@ -208,6 +220,11 @@ Public Class BeaDatabaseTests
 
         Assert.Equal(1, filtered)
         Assert.Equal(2, tables)
+        Assert.Equal(4, afterFilters.Count)
+        Assert.DoesNotContain("|", afterFilters(0))
+        Assert.Equal(2, afterFilters(1).Split("|"c).Length)
+        Assert.EndsWith("/2 selected.", afterFilters(2))
+        Assert.Equal("True", afterFilters(3))
         Assert.Equal("NIPA", Microsoft.Win32.Registry.GetValue("HKEY_CURRENT_USER\Software\CysaTix", "LastDatasetID", ""))
 
         Dim found As New Dictionary(Of String, Object)
