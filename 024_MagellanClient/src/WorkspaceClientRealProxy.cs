@@ -50,9 +50,8 @@ namespace Magellan.Client
             {   var call = new StoredCall(m);
                 var result = InternalInternalInvoke(call);
 
-                // Thrown, not returned, so that Invoke sees an expired session and logs in again.
                 if (result is ExceptionInfo)
-                    throw new ApplicationException(((ExceptionInfo)result).Message);
+                    return new ReturnMessage(new ApplicationException(((ExceptionInfo)result).Message), mcm);
 #pragma warning disable 618
                 return new ReturnMessage(result, null, 0, null, mcm);
 #pragma warning restore 618

@@ -4,7 +4,8 @@
 // the session key after it), framed with the envelope as the web services stand-in (stubs/Wse2)
 // frames them. Answers are computed from data/magellan-proxy/magellan-proxy.json: users,
 // classification trees, attribute dictionaries and ~20 series. A session is kept per cookie and
-// expires after the idle time the login asked for ("Session has expired.").
+// expires after the idle time the login asked for: a call on an unknown or expired session is
+// answered with a SOAP fault "Session has expired.", other errors with an ExceptionInfo result.
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -35,6 +36,7 @@ namespace DataServices
     {
         const string Ns = "http://galtavex-belrobex.com/";
         const string SessionCookie = "magellan-session";
+        const string SoapNs = "http://schemas.xmlsoap.org/soap/envelope/";
 
         class Session
         {
@@ -61,6 +63,12 @@ namespace DataServices
             lock (Sessions)
                 if (cookie != null) Sessions.TryGetValue(cookie.Value, out session);
 
+            if (method != "GetPublicKey" && method != "Login2" && Expired(session, cookie))
+            {
+                Fault(context, "Session has expired.");
+                return;
+            }
+
             object result;
             byte[] file = null;
             try
@@ -69,11 +77,7 @@ namespace DataServices
                 var args = call.ac.Arguments ?? new object[0];
                 if (method == "GetPublicKey") result = Rsa.ExportParameters(false);
                 else if (method == "Login2") result = Login((LoginParameters)args[0], context);
-                else
-                {
-                    CheckSession(session, cookie);
-                    result = Answer(method, args, session, out file);
-                }
+                else result = Answer(method, args, session, out file);
             }
             catch (ApplicationException ex)
             {
@@ -103,18 +107,34 @@ namespace DataServices
             return serializable.ToStream(null, session == null ? null : session.Key, new Trace(false));
         }
 
-        static void CheckSession(Session session, Cookie cookie)
+        /// <summary>True for an unknown session or one idle past its time (which ends it); else marks it used.</summary>
+        static bool Expired(Session session, Cookie cookie)
         {
-            if (session == null) throw new ApplicationException("Session has expired.");
+            if (session == null) return true;
             lock (Sessions)
             {
                 if (DateTime.UtcNow - session.LastUsed > session.Idle)
                 {
                     Sessions.Remove(cookie.Value);
-                    throw new ApplicationException("Session has expired.");
+                    return true;
                 }
                 session.LastUsed = DateTime.UtcNow;
+                return false;
             }
+        }
+
+        /// <summary>A SOAP 1.1 fault, as a SOAP server answers a call that fails: HTTP 500, the envelope alone.</summary>
+        static void Fault(HttpListenerContext context, string message)
+        {
+            var envelope = new XDocument(new XElement(XName.Get("Envelope", SoapNs), new XAttribute(XNamespace.Xmlns + "soap", SoapNs),
+                new XElement(XName.Get("Body", SoapNs), new XElement(XName.Get("Fault", SoapNs),
+                    new XElement("faultcode", "soap:Server"), new XElement("faultstring", message), new XElement("detail")))));
+            var body = new MemoryStream();
+            Frames.Write(body, new[] { new Attachment("text/xml; charset=utf-8", new MemoryStream(Encoding.UTF8.GetBytes(envelope.ToString()))) });
+            context.Response.StatusCode = 500;
+            context.Response.ContentType = SoapWebRequest.FramedContentType;
+            context.Response.ContentLength64 = body.Length;
+            body.WriteTo(context.Response.OutputStream);
         }
 
         User Login(LoginParameters login, HttpListenerContext context)

@@ -110,7 +110,19 @@ namespace Microsoft.Web.Services2
             using (var stream = Request.GetRequestStream())
                 body.WriteTo(stream);
 
-            using (var response = Request.GetResponse())
+            WebResponse answer;
+            try
+            {
+                answer = Request.GetResponse();
+            }
+            catch (WebException exception)
+            {
+                // A SOAP fault comes with HTTP 500: its envelope is read like any other.
+                if (exception.Response == null) throw;
+                answer = exception.Response;
+            }
+
+            using (var response = answer)
             using (var stream = response.GetResponseStream())
             {
                 var received = Frames.Read(stream);
