@@ -74,10 +74,10 @@ namespace GARRALIN.DataInsight.Database.Allatia.Tests
             Close(db);
 
             Assert.Equal(16, ((object[,])attr).GetLength(0));
-            Assert.Equal("M", Attribute(attr, "Frequency"));
-            Assert.Equal(new DateTime(2023, 3, 1), Attribute(attr, "StartDate"));
-            Assert.Equal("average", Attribute(attr, "Conversion"));
-            Assert.Equal("const_a", Attribute(attr, "Distribution"));
+            Assert.Equal("M", Attribute(attr, "Freq"));
+            Assert.Equal(new DateTime(2023, 3, 1), Attribute(attr, "Start"));
+            Assert.Equal("average", Attribute(attr, "Convert_HiLo"));
+            Assert.Equal("const_a", Attribute(attr, "Convert_LoHi"));
             Assert.Equal("Unemployment rate", Attribute(attr, "ShortLabel"));
             Assert.Equal("USECON", Attribute(attr, "Banks"));
             Assert.Equal("UR.M.HIST#20240202083000", Attribute(attr, "GARRALIN_SPECIFIC"));
@@ -177,8 +177,8 @@ namespace GARRALIN.DataInsight.Database.Allatia.Tests
             Assert.Null(result.Exception);
             Assert.Equal("Activate,AddSelected", string.Join(",", messages));
             Assert.Equal("USECON\\GDP.Q", Attribute(selected[0], "Name"));
-            Assert.Equal("Q(JAN)", Attribute(selected[0], "Frequency"));
-            Assert.Equal("linear", Attribute(selected[0], "Distribution"));
+            Assert.Equal("Q(JAN)", Attribute(selected[0], "Freq"));
+            Assert.Equal("linear", Attribute(selected[0], "Convert_LoHi"));
             Assert.Equal("USECON", Attribute(selected[0], "Banks"));
             // The series type of the selection picks the bank's forecast, not its history.
             Assert.Equal(new[] { 28269.2, 28652.3, 29014.0, 29380.5 }, read[0]);

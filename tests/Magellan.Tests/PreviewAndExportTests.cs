@@ -117,7 +117,7 @@ namespace Magellan.Tests
             Assert.Equal("QUAR", gdp.FrequencyCode);
             Assert.Equal(new[] { "USECON" }, gdp.SeriesBanks);
             Assert.Equal(new[] { "Federal Statistical Office" }, gdp.Sources);
-            Assert.Equal(new DateTime(2021, 1, 1), gdp.Attributes["StartDate"]);
+            Assert.Equal(new DateTime(2021, 1, 1), gdp.Attributes["Start"]);
             Assert.Equal("series", gdp.Attributes["PkType"]);
             Assert.Equal("US dollars", gdp.Attributes["Units"]);
             Assert.Equal("GDPF.F", host.Loaded[1].EViewsId);

@@ -141,10 +141,10 @@ namespace GARRALIN.DataInsight.Database.Allatia.Contracts
                 EViewsTimeSeriesDTO ets = ts[i];
                 // A blank frequency code is skipped so that no null frequency attribute is added.
                 if (ets.FrequencyCode.IsNotBlank())
-                    SetAttributeIfNecessary((Dictionary<string, object>)ets.Attributes, EViewsTimeSeriesAttribute.Frequency.ToString(), FrequencyTranslator.ToEViews(ets.FrequencyCode));
+                    SetAttributeIfNecessary((Dictionary<string, object>)ets.Attributes, EViewsTimeSeriesAttribute.Freq.ToString(), FrequencyTranslator.ToEViews(ets.FrequencyCode));
                 // Conversion and distribution are always set, with "default" for an unknown id.
-                SetAttributeIfNecessary((Dictionary<string, object>)ets.Attributes, EViewsTimeSeriesAttribute.Conversion.ToString(), ConversionTranslator.ToEViewsHiLo(ets.ConversionId));
-                SetAttributeIfNecessary((Dictionary<string, object>)ets.Attributes, EViewsTimeSeriesAttribute.Distribution.ToString(), DistributionTranslator.ToEViewsLoHi(ets.DistributionId));
+                SetAttributeIfNecessary((Dictionary<string, object>)ets.Attributes, EViewsTimeSeriesAttribute.Convert_HiLo.ToString(), ConversionTranslator.ToEViewsHiLo(ets.ConversionId));
+                SetAttributeIfNecessary((Dictionary<string, object>)ets.Attributes, EViewsTimeSeriesAttribute.Convert_LoHi.ToString(), DistributionTranslator.ToEViewsLoHi(ets.DistributionId));
                 if (ets.Sources != null)
                 {
                     // Lists are stored as a single string joined by "; ", for example {"A","B"}

@@ -25,15 +25,15 @@ namespace GARRALIN.DataInsight.Database.Allatia.Translators
 
             int r = 0;
 
-            result[r, 0] = EViewsTimeSeriesAttribute.LastUpdate.ToString();
+            result[r, 0] = EViewsTimeSeriesAttribute.Last_Update.ToString();
             result[r, 1] = attrs.LastUpdate;
             r++;
 
-            result[r, 0] = EViewsTimeSeriesAttribute.Frequency.ToString();
+            result[r, 0] = EViewsTimeSeriesAttribute.Freq.ToString();
             result[r, 1] = FrequencyTranslator.ToEViews(attrs.Frequency);
             r++;
 
-            result[r, 0] = EViewsTimeSeriesAttribute.StartDate.ToString();
+            result[r, 0] = EViewsTimeSeriesAttribute.Start.ToString();
             // A start or end date passed in overrides the date held in the series header.
             if (!startDate.HasValue)
             {
@@ -45,7 +45,7 @@ namespace GARRALIN.DataInsight.Database.Allatia.Translators
             }
             r++;
 
-            result[r, 0] = EViewsTimeSeriesAttribute.EndDate.ToString();
+            result[r, 0] = EViewsTimeSeriesAttribute.End.ToString();
             if (!endDate.HasValue)
             {
                 result[r, 1] = attrs.EndDate;
@@ -56,11 +56,11 @@ namespace GARRALIN.DataInsight.Database.Allatia.Translators
             }
             r++;
 
-            result[r, 0] = EViewsTimeSeriesAttribute.Conversion.ToString();
+            result[r, 0] = EViewsTimeSeriesAttribute.Convert_HiLo.ToString();
             result[r, 1] = ConversionTranslator.ToEViewsHiLo(attrs.Conversion);
             r++;
 
-            result[r, 0] = EViewsTimeSeriesAttribute.Distribution.ToString();
+            result[r, 0] = EViewsTimeSeriesAttribute.Convert_LoHi.ToString();
             result[r, 1] = DistributionTranslator.ToEViewsLoHi(attrs.Distribution);
             r++;
 
@@ -80,7 +80,7 @@ namespace GARRALIN.DataInsight.Database.Allatia.Translators
 
             if (attrs.Unit.IsNotBlank())
             {
-                result[r, 0] = EViewsTimeSeriesAttribute.Unit.ToString();
+                result[r, 0] = EViewsTimeSeriesAttribute.Units.ToString();
                 result[r, 1] = attrs.Unit;
                 r++;
             }

@@ -46,17 +46,17 @@ namespace Magellan.EViews
             // carries no such attribute.
             if (model.StartDate != null)
             {
-                timeSeriesDTO.Attributes.Add(EViewsTimeSeriesAttribute.StartDate.ToString(), model.StartDate.Value);
+                timeSeriesDTO.Attributes.Add(EViewsTimeSeriesAttribute.Start.ToString(), model.StartDate.Value);
             }
 
             if (model.EndDate != null)
             {
-                timeSeriesDTO.Attributes.Add(EViewsTimeSeriesAttribute.EndDate.ToString(), model.EndDate.Value);
+                timeSeriesDTO.Attributes.Add(EViewsTimeSeriesAttribute.End.ToString(), model.EndDate.Value);
             }
 
             if (model.LastUpdate != null)
             {
-                timeSeriesDTO.Attributes.Add(EViewsTimeSeriesAttribute.LastUpdate.ToString(), model.LastUpdate.Value);
+                timeSeriesDTO.Attributes.Add(EViewsTimeSeriesAttribute.Last_Update.ToString(), model.LastUpdate.Value);
             }
 
             timeSeriesDTO.ConversionId = model.ConversionId;
