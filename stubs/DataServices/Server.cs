@@ -2,13 +2,15 @@
 // not any service's code: ONE small HttpListener program on 127.0.0.1 that serves each service
 // under its own path prefix (/bea/, /bls/, ...). Each ServiceHandler subclass (one file a
 // service) computes its answers from the request and its small data files under data/<service>/.
-// Start by hand: mono DataServices.exe <port> (add <cert.cer> <key.pvk> to serve https)
+// Start by hand: mono DataServices.exe <port> (add https to serve https with the certificate in data/https)
 using System;
+using System.Collections;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Net;
 using System.Net.Sockets;
+using System.Reflection;
 using System.Text;
 using System.Threading;
 
@@ -75,17 +77,41 @@ namespace DataServices
         }
 
         /// <summary>
-        /// Like Start, over https. Mono's HttpListener takes a port's certificate and key from
-        /// &lt;ApplicationData&gt;/.mono/httplistener/&lt;port&gt;.cer and .pvk: the given files are copied there.
+        /// Like Start, over https with the certificate and key kept beside it (data/https, CN=127.0.0.1),
+        /// which it first adds to the current user's trusted roots in Mono's store. The pair was made
+        /// once with makecert and kept: now and then makecert makes a key with a part that starts with a
+        /// zero byte, and Mono's TLS server refuses such a key at every handshake. Mono's HttpListener
+        /// takes a port's certificate and key from &lt;ApplicationData&gt;/.mono/httplistener/&lt;port&gt;.cer
+        /// and .pvk: the pair is copied there.
         /// </summary>
-        public static string StartHttps(string certificateFile, string keyFile, int port = 0)
+        public static string StartHttps(int port = 0)
         {
             port = port == 0 ? FreePort() : port;
+            var certificate = Path.Combine(DataFolder, "https", "127.0.0.1.cer");
+            Trust(certificate);
             var folder = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), ".mono", "httplistener");
             Directory.CreateDirectory(folder);
-            File.Copy(certificateFile, Path.Combine(folder, port + ".cer"), true);
-            File.Copy(keyFile, Path.Combine(folder, port + ".pvk"), true);
+            File.Copy(certificate, Path.Combine(folder, port + ".cer"), true);
+            File.Copy(Path.ChangeExtension(certificate, ".pvk"), Path.Combine(folder, port + ".pvk"), true);
             return Start(port, "https");
+        }
+
+        /// <summary>
+        /// Adds the certificate to the current user's trusted roots in Mono's store (through
+        /// Mono.Security), in place of one with its subject from an earlier run.
+        /// </summary>
+        static void Trust(string cer)
+        {
+            var security = Assembly.Load("Mono.Security, Version=4.0.0.0, Culture=neutral, PublicKeyToken=0738eb9f132ed756");
+            var certificateType = security.GetType("Mono.Security.X509.X509Certificate");
+            var certificate = Activator.CreateInstance(certificateType, File.ReadAllBytes(cer));
+            var stores = security.GetType("Mono.Security.X509.X509StoreManager").GetProperty("NewCurrentUser").GetValue(null);
+            var trusted = stores.GetType().GetProperty("TrustedRoot").GetValue(stores);
+            var subject = certificateType.GetProperty("SubjectName");
+            foreach (var earlier in ((IEnumerable)trusted.GetType().GetProperty("Certificates").GetValue(trusted)).Cast<object>().ToList())
+                if (Equals(subject.GetValue(earlier), subject.GetValue(certificate)))
+                    trusted.GetType().GetMethod("Remove", new[] { certificateType }).Invoke(trusted, new[] { earlier });
+            trusted.GetType().GetMethod("Import", new[] { certificateType }).Invoke(trusted, new[] { certificate });
         }
 
         static int FreePort()
@@ -146,12 +172,12 @@ namespace DataServices
 
         public static int Main(string[] args)
         {
-            if (args.Length != 1 && args.Length != 3)
+            if (args.Length != 1 && (args.Length != 2 || args[1] != "https"))
             {
-                Console.WriteLine("usage: DataServices <port> [<https certificate .cer> <its key .pvk>]");
+                Console.WriteLine("usage: DataServices <port> [https]");
                 return 2;
             }
-            Console.WriteLine("listening on " + (args.Length == 3 ? StartHttps(args[1], args[2], int.Parse(args[0])) : Start(int.Parse(args[0]))));
+            Console.WriteLine("listening on " + (args.Length == 2 ? StartHttps(int.Parse(args[0])) : Start(int.Parse(args[0]))));
             Thread.Sleep(Timeout.Infinite);
             return 0;
         }

@@ -1,10 +1,7 @@
 using System;
-using System.Collections;
 using System.Collections.Generic;
 using System.Diagnostics;
 using System.IO;
-using System.Linq;
-using System.Reflection;
 using Browser.Infrastructure;
 using GARRALIN.DataInsight.Database.Allatia.Configuration;
 using GARRALIN.DataInsight.Database.Allatia.Contracts;
@@ -29,9 +26,7 @@ namespace Magellan.Tests
     /// </summary>
     internal static class Browser
     {
-        public const string Subject = "CN=127.0.0.1, O=Magellan proxy stand-in";
-
-        public static readonly string Address = Start();
+        public static readonly string Address = DataServices.Server.StartHttps() + "magellan-proxy/";
 
         /// <summary>The command line the extension starts the browser with.</summary>
         private class CommandLine : ICommandLineRetriever
@@ -84,37 +79,6 @@ namespace Magellan.Tests
             // The extension's end of the pipe, which the host process holds.
             if (host != null) container.RegisterInstance(host);
             return container;
-        }
-
-        private static string Start()
-        {
-            var folder = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), ".mono", "httplistener");
-            Directory.CreateDirectory(folder);
-            var cer = Path.Combine(folder, "magellan-proxy.cer");
-            var pvk = Path.Combine(folder, "magellan-proxy.pvk");
-            if (!File.Exists(cer) || !File.Exists(pvk))
-                using (var process = Process.Start(new ProcessStartInfo("makecert", string.Format("-r -n \"" + Subject + "\" -sv \"{0}\" \"{1}\"", pvk, cer)) { UseShellExecute = false, RedirectStandardOutput = true }))
-                {
-                    process.StandardOutput.ReadToEnd();
-                    process.WaitForExit();
-                }
-            Trust(cer);
-            return DataServices.Server.StartHttps(cer, pvk) + "magellan-proxy/";
-        }
-
-        /// <summary>Adds the certificate to the current user's trusted roots in Mono's store, in place of one of an earlier run.</summary>
-        private static void Trust(string cer)
-        {
-            var security = Assembly.Load("Mono.Security, Version=4.0.0.0, Culture=neutral, PublicKeyToken=0738eb9f132ed756");
-            var certificateType = security.GetType("Mono.Security.X509.X509Certificate");
-            var certificate = Activator.CreateInstance(certificateType, File.ReadAllBytes(cer));
-            var stores = security.GetType("Mono.Security.X509.X509StoreManager").GetProperty("NewCurrentUser").GetValue(null);
-            var trusted = stores.GetType().GetProperty("TrustedRoot").GetValue(stores);
-            var subject = certificateType.GetProperty("SubjectName");
-            foreach (var earlier in ((IEnumerable)trusted.GetType().GetProperty("Certificates").GetValue(trusted)).Cast<object>().ToList())
-                if (Equals(subject.GetValue(earlier), subject.GetValue(certificate)))
-                    trusted.GetType().GetMethod("Remove", new[] { certificateType }).Invoke(trusted, new[] { earlier });
-            trusted.GetType().GetMethod("Import", new[] { certificateType }).Invoke(trusted, new[] { certificate });
         }
 
         /// <summary>The common file and the default environment's file, pointing the browser at the stand-in.</summary>
