@@ -180,6 +180,28 @@ Public Class FileDatabase
     End Sub
 
     Public Sub SearchBy(vSearchTerm As String, vKeywords As String, pageNumber As Integer, ByRef pageCount As Integer, ByRef seriesObjects As Hashtable, ByRef totalResults As Integer) Implements CategoryBrowserControl.ICategorySource.SearchBy
+        ' Matches the cached series as the server's search does, ignoring case: "series_id" by the
+        ' start of the id, or the whole id where the text holds *; "name" by every word of the text
+        ' in the description. Pages (zero-based) follow the file's order, 16 rows as on the server.
+        Dim rows = 16
+        Dim value = vKeywords.Trim()
+        Dim words = value.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+        Dim pattern = "^" & Text.RegularExpressions.Regex.Escape(value).Replace("\*", ".*") & If(value.Contains("*"), "$", "")
+        Dim found As New SortedList ' file position -> cache entry (id, EiaSeriesInfo)
+        Dim i As IDictionaryEnumerator = parser.GetCachedSeriesEnumerator()
+        While i.MoveNext()
+            Dim siInfo As EiaSeriesInfo = i.Value
+            If (vSearchTerm = "series_id" AndAlso Text.RegularExpressions.Regex.IsMatch(i.Key, pattern, Text.RegularExpressions.RegexOptions.IgnoreCase)) OrElse
+               (vSearchTerm = "name" AndAlso words.Length > 0 AndAlso words.All(Function(w) InStr(siInfo.description, w, CompareMethod.Text) > 0)) Then
+                found.Add(siInfo.location, i.Entry)
+            End If
+        End While
+        totalResults = found.Count
+        pageCount = (found.Count + rows - 1) \ rows
+        seriesObjects = New Hashtable
+        For Each de As DictionaryEntry In found.Values.Cast(Of DictionaryEntry).Skip(pageNumber * rows).Take(rows)
+            seriesObjects.Add(de.Key, CType(de.Value, EiaSeriesInfo).description)
+        Next
     End Sub
 
     Function GetApiKeyFromSourceDb() As String Implements CategoryBrowserControl.ICategorySource.GetApiKeyFromSourceDb

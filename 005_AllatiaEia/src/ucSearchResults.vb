@@ -75,6 +75,7 @@ Public Class ucSearchResults
 
         mSearchTerm = searchBy
         vsearchText = searchTB.Text
+        mPageNumber = 1
 
         ' This will do the search
         Timer2.Enabled = True
@@ -118,9 +119,9 @@ Public Class ucSearchResults
     End Sub
 
     Private Sub LoadResults()
-        ' An empty result (or none, from a source that cannot search) returns early, so the list
-        ' keeps the previous results.
-        If mSeriesHT Is Nothing OrElse mSeriesHT.Count = 0 Then
+        ' No result yet (a first search whose fetch failed) returns early; an empty one clears the
+        ' list.
+        If mSeriesHT Is Nothing Then
             Exit Sub
         End If
         SearchListView.Clear()

@@ -256,14 +256,37 @@ Public Class EiaDatabaseTests
                 ClickRows("ChildListView", "Retail sales of electricity")
                 ClickRows("ChildListView", "Retail sales by state")
                 Assert.Equal(19, Rows().Length)
-                ' searching is for the server; here the search view just stays empty
+                ' the search view searches the file's series as the server searches its own
                 ClickRows("ChildListView", "..")
                 ClickRows("ChildListView", "..")
                 ClickRows("ChildListView", "Search By")
-                Find(Of TextBox)("searchTB").Text = "ohio"
+                Dim results = Find(Of ListView)("SearchListView")
+                Dim ids = Function() results.Items.Cast(Of ListViewItem).Select(Function(r) r.SubItems(1).Text).ToArray()
+                Find(Of TextBox)("searchTB").Text = "sales RETAIL"
                 Find(Of Button)("SearchBtn").PerformClick()
-                Until(Function() Find(Of Label)("PageCountLB").Text.StartsWith("Total pages"))
-                Assert.Equal(0, Find(Of ListView)("SearchListView").Items.Count)
+                Until(Function() results.Items.Count = 16)
+                Assert.Equal("Total pages: 2", Find(Of Label)("PageCountLB").Text)
+                Find(Of Button)("NextPage").PerformClick()
+                Until(Function() results.Items.Count = 3)
+                Assert.Equal({"ELEC.SALES.TX-ALL.A", "ELEC.SALES.VA-ALL.A", "ELEC.SALES.WA-ALL.A"}, ids())
+                ClickRows("SearchListView", "Retail sales")
+                results.ContextMenuStrip.Items("CopyToolStripMenuItem").PerformClick()
+                Assert.Equal(ids(), selected.OrderBy(Function(id) id).ToArray())
+                Assert.All(selected, Sub(id) Assert.NotEmpty(Read(id, attr)))
+                ' a new search starts on its first page; one that finds nothing empties the list
+                Find(Of ComboBox)("searchByCB").SelectedItem = "Series ID"
+                Find(Of TextBox)("searchTB").Text = "elec.gen"
+                Find(Of Button)("SearchBtn").PerformClick()
+                Until(Function() results.Items.Count = 3 AndAlso ids()(0).StartsWith("ELEC.GEN"))
+                Find(Of TextBox)("searchTB").Text = "ELEC.*-99.M"
+                Find(Of Button)("SearchBtn").PerformClick()
+                Until(Function() results.Items.Count = 1)
+                Assert.Equal({"ELEC.GEN.ALL-US-99.M"}, ids())
+                Find(Of ComboBox)("searchByCB").SelectedItem = "Keyword(s)"
+                Find(Of TextBox)("searchTB").Text = "sales texas coal"
+                Find(Of Button)("SearchBtn").PerformClick()
+                Until(Function() results.Items.Count = 0)
+                Assert.Equal("Total pages: 0", Find(Of Label)("PageCountLB").Text)
             End Using
             db.Close()
         Finally
