@@ -211,13 +211,17 @@ namespace Microsoft.Office.Interop.Excel
         int made;
         internal ListObjects(Worksheet sheet) { this.sheet = sheet; }
 
-        /// <summary>Only external (query) sources; the table's query and its workbook connection are made here.</summary>
+        /// <summary>Only external (query) sources; the table's query and its workbook connection are made here.
+        /// The new table starts at the destination's first cell; a cell inside another table is refused, as Excel does.</summary>
         public ListObject AddEx(XlListObjectSourceType SourceType = XlListObjectSourceType.xlSrcRange, object Source = null, object Destination = null)
         {
             if (SourceType != XlListObjectSourceType.xlSrcExternal) throw new NotSupportedException("Only external sources are supported here.");
             var dest = (Range)Destination;
+            var at = dest.Worksheet.Range(dest.Address().Split(':')[0]);
+            if (list.Select(o => o.QueryTable.ResultRange).Any(r => r.Row <= at.Row && at.Row <= r.LastRow && r.Column <= at.Column && at.Column <= r.LastColumn))
+                throw new System.Runtime.InteropServices.COMException("A table cannot be placed over another table; pick a cell outside the existing tables.", unchecked((int)0x800A03EC));
             var lo = new ListObject(sheet) { DisplayName = "Table_" + ++made };
-            lo.QueryTable = new QueryTable(sheet, dest.Worksheet.Range(dest.Address().Split(':')[0])) { Connection = (string)Source, ListObject = lo };
+            lo.QueryTable = new QueryTable(sheet, at) { Connection = (string)Source, ListObject = lo };
             list.Add(lo);
             sheet.Parent.Connections.list.Add(new WorkbookConnection(sheet.Parent, lo.QueryTable));
             return lo;

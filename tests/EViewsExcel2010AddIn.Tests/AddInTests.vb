@@ -150,6 +150,36 @@ Public Class AddInTests
     End Sub
 
     <Fact>
+    Public Sub AddingATableOverAnotherIsRefusedAndKeepsTheFirst()
+        GetData("gdp")
+        Dim refused As Boolean = False
+        Dim listed As String()
+        User.WhenShown("Manage EViews Connections",
+            Sub(f)
+                Dim grid = User.Find(Of DataGridView)(f)
+                grid.CurrentCell = grid.Rows(0).Cells(0)
+                User.WhenShown("Open EViews Workfile", Sub(o) User.PickFile(o, workfile))
+                User.WhenShown("Get EViews Data", Sub(g)
+                                                      User.SelectRow(g, "cpi")
+                                                      User.WhenShown("Error", Sub(box)
+                                                                                  refused = True
+                                                                                  User.Click(box, "OK")
+                                                                              End Sub)
+                                                      User.Click(g, "Fetch")
+                                                      User.Click(g, "Close")
+                                                  End Sub)
+                User.Click(f, "Add...")
+                listed = GridText(f)
+                User.Click(f, "Close")
+            End Sub)
+        Program.Ribbon.btnManage.PerformClick()
+
+        Assert.True(refused)
+        Assert.Equal({"|Sheet1!$A$1:$B$7|" & workfile}, listed)
+        Assert.Equal({"gdp", "5254.4"}, {Cell("B1"), Cell("B2")})
+    End Sub
+
+    <Fact>
     Public Sub RefreshAllRereadsTheChangedWorkfileOnTheActiveSheetOnly()
         GetData("gdp")
         CType(xl.ActiveWorkbook.Sheets("Sheet2"), Excel.Worksheet).Activate()
