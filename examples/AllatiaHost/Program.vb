@@ -10,12 +10,14 @@ Imports EViewsAllatia
 ''' </summary>
 Module Program
     Private Const Usage As String =
-        "usage: AllatiaHost <ProgId> [--server S] [--prefs P] [--user U] [--password W] [--client C] [--db ID] <command>" & vbLf &
-        "commands: attributes | prefs | read <id>... | search <pattern> | browse"
+        "usage: AllatiaHost <ProgId> [--server S] [--prefs P] [--user U] [--password W] [--client C] [--db ID] [--freq F] <command>" & vbLf &
+        "commands: attributes | prefs | read <id>... | attrs <id>... | readmany <id>... | propose <id>... | list [<name>...] |" & vbLf &
+        "          search <pattern> | browse"
 
     Private opts As New Dictionary(Of String, String)
     Private db As IDatabase
     Private hostWindow As Form
+    Private Const SelectionFormat As String = "EViewsAllatiaBrowserSelection"
 
     <STAThread()>
     Function Main(args() As String) As Integer
@@ -70,6 +72,12 @@ Module Program
                 Console.WriteLine("ConfigurePreferences: {0}", ok)
                 Console.WriteLine("prefs: {0}", prefs)
                 Return 0
+            Case "propose"
+                For Each id In rest
+                    Dim name = id
+                    Console.WriteLine("ProposeName: {0} {1} -> {2}", mgr.ProposeName(name, DbFormat.EViewsWorkfile, Opt("freq")), id, name)
+                Next
+                Return 0
         End Select
 
         db = mgr.OpenDb(Opt("db"), OpenCreateMode.OC_OPEN, ReadWriteMode.ReadOnly, Opt("server"), Opt("user"), Opt("password"))
@@ -78,6 +86,23 @@ Module Program
                 For Each id In rest
                     ReadAndPrint(id)
                 Next
+            Case "attrs"
+                For Each id In rest
+                    Dim attr As Object = Nothing
+                    db.ReadObjectAttributes(id, Opt("freq"), attr)
+                    Console.WriteLine("attributes: {0}", id)
+                    PrintAttributes(attr)
+                Next
+            Case "readmany"
+                Dim attrs As Object = Nothing, vals As Object = Nothing, dates As Object = Nothing
+                db.ReadObjects(rest.ToArray(), rest.Select(Function(id) Opt("freq")).ToArray(), attrs, vals, dates)
+                For k = 0 To rest.Count - 1
+                    PrintSeries(rest(k), attrs(k), vals(k), If(dates Is Nothing, Nothing, dates(k)))
+                Next
+            Case "list"
+                Dim names = String.Join(",", rest), scanForCustom = True
+                db.ListObjectAttributes(names, ",", scanForCustom)
+                Console.WriteLine("attribute names: {0} (scanForCustom {1})", names, scanForCustom)
             Case "search"
                 db.SearchByAttributes(If(rest.Count > 0, rest(0), "*"), "description,freq,start,end")
                 WalkSelection(False)
@@ -110,8 +135,19 @@ Module Program
             c.Dock = DockStyle.Fill
             hostWindow.Controls.Add(c)
         Else
-            AddHandler hostWindow.Activated, Sub() Console.WriteLine("Activate -> {0}", DirectCast(browser, IDatabaseBrowser).EViewsEvent(MessageId.Activate, Nothing))
+            AddHandler hostWindow.Shown, Sub() Console.WriteLine("Activate -> {0}", DirectCast(browser, IDatabaseBrowser).EViewsEvent(MessageId.Activate, Nothing))
         End If
+        ' The workfile: a drop of the browser's selection walks it and reads each series, as Copy does.
+        Dim workfile As New Form With {.Text = "Workfile", .Width = 300, .Height = 200, .AllowDrop = True, .StartPosition = FormStartPosition.Manual}
+        AddHandler workfile.DragEnter, Sub(s, e) e.Effect = If(e.Data.GetDataPresent(SelectionFormat), DragDropEffects.Copy, DragDropEffects.None)
+        AddHandler workfile.DragDrop, Sub(s, e)
+                                          Console.WriteLine("drop: {0}", CType(BitConverter.ToInt32(CType(e.Data.GetData(SelectionFormat), MemoryStream).ToArray(), 0), MessageId))
+                                          WalkSelection(True)
+                                      End Sub
+        AddHandler hostWindow.Shown, Sub()
+                                         workfile.Location = New Drawing.Point(hostWindow.Right, hostWindow.Top)
+                                         workfile.Show(hostWindow)
+                                     End Sub
         Application.Run(hostWindow)
     End Sub
 
@@ -121,7 +157,8 @@ Module Program
             Case MessageId.CopySelected, MessageId.AddSelected, MessageId.PreviewSelected, MessageId.ExportToWorkfile
                 WalkSelection(True)
             Case MessageId.DragSelected, MessageId.DragSelectedAsLink
-                result = Nothing
+                ' The bytes the browser offers as its drag data; the drop on the workfile reads them back.
+                result = BitConverter.GetBytes(CInt(id))
             Case MessageId.Exit
                 ' Closing destroys the browser's handle, which sends Exit again: close only once.
                 Dim window = hostWindow
@@ -145,7 +182,11 @@ Module Program
 
     Private Sub ReadAndPrint(id As String)
         Dim attr As Object = Nothing, vals As Object = Nothing, dates As Object = Nothing
-        db.ReadObject(id, "", attr, vals, dates)
+        db.ReadObject(id, Opt("freq"), attr, vals, dates)
+        PrintSeries(id, attr, vals, dates)
+    End Sub
+
+    Private Sub PrintSeries(id As String, attr As Object, vals As Object, dates As Object)
         Console.WriteLine("series: {0}", id)
         PrintAttributes(attr)
         If vals Is Nothing Then Return
