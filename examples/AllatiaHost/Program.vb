@@ -94,11 +94,21 @@ Module Program
                     PrintAttributes(attr)
                 Next
             Case "readmany"
-                Dim attrs As Object = Nothing, vals As Object = Nothing, dates As Object = Nothing
-                db.ReadObjects(rest.ToArray(), rest.Select(Function(id) Opt("freq")).ToArray(), attrs, vals, dates)
-                For k = 0 To rest.Count - 1
-                    PrintSeries(rest(k), attrs(k), vals(k), If(dates Is Nothing, Nothing, dates(k)))
-                Next
+                ' Only a manager whose attributes give a readblocksize takes a batch; the host reads the others one at a time.
+                If Not Text.RegularExpressions.Regex.IsMatch(CStr(attributes), "readblocksize\s*=") Then
+                    rest.ForEach(AddressOf ReadAndPrint)
+                Else
+                    Dim attrs As Object = Nothing, vals As Object = Nothing, dates As Object = Nothing
+                    db.ReadObjects(rest.ToArray(), rest.Select(Function(id) Opt("freq")).ToArray(), attrs, vals, dates)
+                    For k = 0 To rest.Count - 1
+                        Dim failed = TryCast(attrs(k), ErrorWrapper)
+                        If failed IsNot Nothing Then
+                            Console.WriteLine("series: {0}{1}  error (HRESULT 0x{2:X8})", rest(k), vbLf, failed.ErrorCode)
+                        Else
+                            PrintSeries(rest(k), attrs(k), vals(k), If(dates Is Nothing, Nothing, dates(k)))
+                        End If
+                    Next
+                End If
             Case "list"
                 Dim names = String.Join(",", rest), scanForCustom = True
                 db.ListObjectAttributes(names, ",", scanForCustom)
