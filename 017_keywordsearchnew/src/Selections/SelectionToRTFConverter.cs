@@ -117,11 +117,11 @@ namespace keyword_search_new.Selections
             if (nextLevel != null)
             {
                 
-                // Siblings at the next level share this copy, so the leaf branch above adds to the
-                // shared list rather than to a list of its own.
+                // Each sibling at the next level gets its own copy, so the leaf branch above adds
+                // to a list of its own.
                 var copy = DuplicateOf(path);
                 copy.Add(node);
-                nextLevel.ForEach(x => ToText(x, copy));
+                nextLevel.ForEach(x => ToText(x, DuplicateOf(copy)));
             }
         }
 
