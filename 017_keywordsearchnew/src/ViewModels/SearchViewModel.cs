@@ -474,7 +474,7 @@ namespace keyword_search_new.ViewModels
                     UpdateVisibilityBlocking(request.Classification);
                     e.Result = request;
                     // _backgroundRequest is read here without the lock, so a request written at
-                    // the same moment can be missed by this check.
+                    // the same moment can be missed by this check; WorkCompleted then starts it.
                     if ((_backgroundRequest != null) && (_backgroundRequest != request))
                         request = _backgroundRequest;
                     else
@@ -508,6 +508,12 @@ namespace keyword_search_new.ViewModels
                 lock (_backgroundWork)
                 {
                     var request = e.Result as UpdateClassificationVisibilityRequest;
+                    if ((request != null) && (_backgroundRequest != request))
+                    {
+                        _worker.RunWorkerAsync(_backgroundRequest);
+                        _eventAggregator.GetEvent<BusyIndicatorEvent>().Publish(GetClassificationVisibilityRequestArgs(true));
+                        return;
+                    }
                     if ((request == null) || (_backgroundRequest != request) || (request.Callback == null))
                         return;
 
