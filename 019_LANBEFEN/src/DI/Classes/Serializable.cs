@@ -217,6 +217,15 @@ namespace DI.Classes
 			}
 		}
 
+		// only primitive arrays (the encrypted chunks) may be read from the stream
+		private sealed class NoTypesBinder : System.Runtime.Serialization.SerializationBinder
+		{
+			public override Type BindToType(string assemblyName, string typeName)
+			{
+				throw new System.Runtime.Serialization.SerializationException("Unexpected type in stream: " + typeName);
+			}
+		}
+
 		#region serializers
 
 		public Stream ToXmlStream()
@@ -307,7 +316,10 @@ namespace DI.Classes
 			Int32 read = 0;
 			while (read < buffer.Length)
 			{
-				read += stream1.Read(buffer, read, buffer.Length - read);
+				Int32 count = stream1.Read(buffer, read, buffer.Length - read);
+				if (count <= 0)
+					throw new EndOfStreamException("Zip entry is shorter than its declared size");
+				read += count;
 			}
 
 			streamInput = new MemoryStream();
@@ -446,6 +458,10 @@ namespace DI.Classes
 					formatter.Serialize(instreamTmp, chunks.ToArray(typeof(byte[])));
 					instreamTmp.Position = 0;
 				}
+				else
+				{
+					throw new ApplicationException("PublicKey encryption requested while RSA provider is null");
+				}
 			}
 			else if (EncryptionType == EnumEncryptionType.None)
 			{
@@ -507,6 +523,7 @@ namespace DI.Classes
 
 					start = DateTime.Now;
 					BinaryFormatter formatter = new BinaryFormatter();
+					formatter.Binder = new NoTypesBinder();
 					byte[][] chunks = (byte[][])formatter.Deserialize(inputStream);
 					inputStream = new MemoryStream();
 					foreach (byte[] chunk in chunks)
