@@ -120,6 +120,8 @@ public class FrequencyConverter
 			distribute();
 			return;
 		}
+		this.targetValues = new double[targetInterval.size()];
+		align();
 	}
 
 	/// <summary>
