@@ -117,8 +117,10 @@ namespace LANBEFEN.Application
 		/// </summary>
 		/// <param name="trace"></param>
 		public void append(Trace trace) {
-			// Nothing is appended until this trace has an entry of its own. If the other trace is
-			// null this throws, and if it is empty it adds nothing.
+			// An empty inactive trace takes nothing, as add would not. If the other trace is null
+			// this throws, and if it is empty it adds nothing.
+			if ( m_trace == null && active)
+				m_trace = new ArrayList();
 			if ( m_trace != null) {
 				IEnumerator ie = trace.GetEnumerator();
 				if ( ie != null ) {
@@ -216,9 +218,9 @@ namespace LANBEFEN.Application
 
 							LastTimeStamp = I.timestamp;
 
-							CurrentTimeStamp = CurrentTimeStamp + " " + I.message;
-							// Messages are not escaped, so a message containing < or & makes the
-							// XML invalid.
+							CurrentTimeStamp = CurrentTimeStamp + " " + System.Security.SecurityElement.Escape(I.message);
+							// Messages are escaped so that characters such as < or & keep the
+							// XML valid.
 							response += "<t>" + CurrentTimeStamp + "</t>";
 
 							beforeFirst = false;
