@@ -761,8 +761,9 @@ namespace LANBEFEN.Application
 		{
 			switch ( val )
 			{
-				case "Date":
 				case "DATEFORMAT_D1":
+					return DownloadDateFormat.DATEFORMAT_D1;
+				case "Date":
 				case "DATEFORMAT_D2":
 					return DownloadDateFormat.DATEFORMAT_D2;
 				case "DATEFORMAT_D3":
