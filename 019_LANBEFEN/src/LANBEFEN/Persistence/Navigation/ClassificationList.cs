@@ -29,7 +29,7 @@ namespace LANBEFEN.Persistence.Navigation
 		public ArrayList list
 		{
 			get { return m_list; }
-			set { m_list = value; }
+			set { m_list = value; m_hdictionary = m_hdictionaryByName = m_hdictionaryByMemDbId = m_hdictionaryByDS2KCode = null; }
 		}
 
 		public String type
@@ -44,6 +44,7 @@ namespace LANBEFEN.Persistence.Navigation
 		{
 			if( this.list != null )
 				this.list.Add(newItem);
+			m_hdictionary = m_hdictionaryByName = m_hdictionaryByMemDbId = m_hdictionaryByDS2KCode = null;
 		}
 		/// <summary>
 		/// Returns the size of the classification list
@@ -61,6 +62,7 @@ namespace LANBEFEN.Persistence.Navigation
 		{
 			if( this.list != null )
 				this.list.Clear();
+			m_hdictionary = m_hdictionaryByName = m_hdictionaryByMemDbId = m_hdictionaryByDS2KCode = null;
 		}
 
 		/// <summary>
@@ -315,8 +317,8 @@ namespace LANBEFEN.Persistence.Navigation
 		}
 
 		/// <summary>
-		/// Built lazily from m_list on first read and never rebuilt, so items added, cleared or
-		/// replaced through list, addItem or clear afterwards are missing from it. Duplicate IDs
+		/// Built lazily from m_list on first read and rebuilt after list, addItem or clear change
+		/// it; items added straight to the returned list are missing from it. Duplicate IDs
 		/// keep the last item; a null ID makes Hashtable throw.
 		/// </summary>
 		[ XmlIgnore() ]
@@ -336,7 +338,7 @@ namespace LANBEFEN.Persistence.Navigation
 		}
 
 		/// <summary>
-		/// Built once, like HDictionary. Items sharing a Name keep the last one; a null Name, as
+		/// Built like HDictionary. Items sharing a Name keep the last one; a null Name, as
 		/// left by Strip, makes Hashtable throw.
 		/// </summary>
 		[ XmlIgnore() ]
@@ -375,7 +377,7 @@ namespace LANBEFEN.Persistence.Navigation
 		}
 
 		/// <summary>
-		/// Built once, like HDictionary. A null DS2KCode makes Hashtable throw; a duplicate code
+		/// Built like HDictionary. Items with a null DS2KCode are left out; a duplicate code
 		/// keeps the last item.
 		/// </summary>
 		[ XmlIgnore() ]
@@ -388,7 +390,8 @@ namespace LANBEFEN.Persistence.Navigation
 					// initialize hashtable - by DS2KCode
 					m_hdictionaryByDS2KCode = new Hashtable();
 					foreach( ClassificationListItem m_item in this.m_list)
-						m_hdictionaryByDS2KCode[m_item.DS2KCode] = m_item;
+						if( m_item.DS2KCode != null)
+							m_hdictionaryByDS2KCode[m_item.DS2KCode] = m_item;
 				}
 				return m_hdictionaryByDS2KCode;
 			}
