@@ -332,13 +332,15 @@ namespace LANBEFEN.Persistence.Navigation
 
         #region ICloneable Members
         /// <summary>
-        /// description, order and ShowKeyIndicatorFlag are not copied; the copy gets their default
-        /// values.
+        /// description, order and ShowKeyIndicatorFlag are copied along with the other fields.
         /// </summary>
         public object Clone()
         {
             Navigation navigation = new Navigation();
             navigation.name = this.name;
+            navigation.description = this.description;
+            navigation.order = this.order;
+            navigation.ShowKeyIndicatorFlag = this.ShowKeyIndicatorFlag;
             navigation.id = this.id;
             navigation.dataGroup = this.dataGroup;
             navigation.InitialDrawer = this.InitialDrawer;
