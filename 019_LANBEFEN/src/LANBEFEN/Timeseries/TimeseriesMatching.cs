@@ -89,7 +89,7 @@ namespace LANBEFEN.Timeseries
         /// </summary>
         public void Remove(Timeseries series)
         {
-            if (m_dictionary != null)
+            if (m_dictionary != null && IsValid(series.metadata.identifier))
             {
                 m_dictionary.Remove(Key(series.metadata.identifier));
             }
@@ -374,12 +374,18 @@ namespace LANBEFEN.Timeseries
         }
 
         /// <summary>
-        /// Replaces the collection the constructor chain created, but the six key maps were built
-        /// over that first collection; on first lookup they fill from it, not from tsCollection.
+        /// Replaces the collection the constructor chain created, and rebinds the six key maps to
+        /// tsCollection so that on first lookup they fill from it.
         /// </summary>
         public TimeseriesMatcher(TimeseriesCollection tsCollection) : this()
         {
             m_tsCollection = tsCollection;
+            m_ByZALVINOR               = new DictionaryByZALVINOR(m_tsCollection);
+            m_ByZALVINORMnemonic       = new DictionaryByZALVINORMnemonic(m_tsCollection);
+            m_ByGALTAVEX               = new DictionaryByGALTAVEX(m_tsCollection);
+            m_ByGALTAVEXMinusFreq      = new DictionaryByGALTAVEXMinusFreq(m_tsCollection);
+            m_ByBELROBEX              = new DictionaryByBELROBEX(m_tsCollection);
+            m_ByLocal             = new DictionaryByLocal(m_tsCollection);
         }
 
         public Timeseries getMatchingSeries(TimeseriesIdentifier identifier)
@@ -388,6 +394,8 @@ namespace LANBEFEN.Timeseries
 
             GALTAVEXIdentifier savedGALTAVEX          = null;
             BELROBEXIdentifier savedBELROBEX        = null;
+            bool galtavexReplaced = false;
+            bool belrobexReplaced = false;
 
             // The identifier passed in is changed temporarily and put back before returning, so
             // callers see it unchanged afterwards.
@@ -411,19 +419,21 @@ namespace LANBEFEN.Timeseries
             if (matchingSeries == null)
             {
                 // When ZALVINOR lookups fail, the ZALVINOR mnemonic and frequency stand in for empty GALTAVEX and
-                // BELROBEX mnemonics so those maps get a chance to match. identifier.galtavex and
-                // identifier.belrobex must not be null here, as they are dereferenced without a check.
+                // BELROBEX mnemonics so those maps get a chance to match. A null identifier.galtavex or
+                // identifier.belrobex is treated as empty.
                 if (identifier != null && identifier.zalvinor != null && identifier.zalvinor.Mnemonic != null && identifier.zalvinor.Mnemonic.Length > 0)
                 {
-                    if (identifier.galtavex.mnemonic == null || identifier.galtavex.mnemonic.Length == 0)
+                    if (identifier.galtavex == null || identifier.galtavex.mnemonic == null || identifier.galtavex.mnemonic.Length == 0)
                     {
+                        galtavexReplaced = true;
                         savedGALTAVEX = identifier.galtavex;
                         identifier.galtavex = new GALTAVEXIdentifier();
                         identifier.galtavex.mnemonic = identifier.zalvinor.Mnemonic;
                         identifier.galtavex.frequency = identifier.zalvinor.Frequency;
                     }
-                    if (identifier.belrobex.mnemonic == null || identifier.belrobex.mnemonic.Length == 0)
+                    if (identifier.belrobex == null || identifier.belrobex.mnemonic == null || identifier.belrobex.mnemonic.Length == 0)
                     {
+                        belrobexReplaced = true;
                         savedBELROBEX = identifier.belrobex;
                         identifier.belrobex = new BELROBEXIdentifier();
                         identifier.belrobex.mnemonic = identifier.zalvinor.Mnemonic;
@@ -442,9 +452,9 @@ namespace LANBEFEN.Timeseries
 
             // Restores only what was replaced; GALTAVEX and BELROBEX fields that were already set were
             // never touched.
-            if (savedGALTAVEX != null)
+            if (galtavexReplaced)
                 identifier.galtavex = savedGALTAVEX;
-            if (savedBELROBEX != null)
+            if (belrobexReplaced)
                 identifier.belrobex = savedBELROBEX;
             identifier.typeId = origTypeId;
 
