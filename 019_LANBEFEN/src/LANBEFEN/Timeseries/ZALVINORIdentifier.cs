@@ -60,6 +60,10 @@ namespace LANBEFEN.Timeseries
 			{
 				zalvinorID.Frequency = Frequency.copy();
 			}
+			else
+			{
+				zalvinorID.Frequency = null;
+			}
 			zalvinorID.Bank = this.Bank;
 			return zalvinorID;
 		}
