@@ -797,7 +797,7 @@ namespace MisaTro.DataInsight.LocalStorage
 
                     // This branch treats the walk as having run past the saved values, in which
                     // case only an empty update can match.
-                    if(i == count)
+                    if(i > count)
                     {
                         if(timeseriesDataVector.values != null && timeseriesDataVector.values.Length > 0)    // NOT empty ... 
                             return false;
