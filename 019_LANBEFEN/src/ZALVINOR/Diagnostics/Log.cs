@@ -112,8 +112,8 @@ namespace ZALVINOR.Diagnostics
             catch (Exception err)
             {
                 // A failure to write the event log falls back to the file log, and a failure there
-                // is ignored. WriteLine can call back here, but only with the Debug category, so
-                // the calls do not loop through Performance filtering.
+                // is ignored. WriteLine reports its own failures straight to the event log, so
+                // the calls do not loop back here.
                 try
                 {
                     string log = "EventLog Exception:" + err.Message + System.Environment.NewLine +
@@ -141,7 +141,7 @@ namespace ZALVINOR.Diagnostics
                 // The daily file name includes a date suffix, so this moves the file at the bare
                 // sLogFile path, if one exists. Two calls within the same second produce the same
                 // target name, and File.Move then throws.
-                if (fi.Exists) File.Move(fi.FullName, fi.DirectoryName + " \\" + _getTimeStamp() + "." + fi.Name);
+                if (fi.Exists) File.Move(fi.FullName, fi.DirectoryName + "\\" + _getTimeStamp() + "." + fi.Name);
             }
         }
         /// <summary>
@@ -194,7 +194,7 @@ namespace ZALVINOR.Diagnostics
                         sw.WriteLine("Exception occured:");
                         sw.WriteLine(_generateXmlException(ex));
                         sw.Close();
-                        WriteEntry(sw.ToString(), EventLogEntryType.Warning, EventLogMessages.Error, EventLogCategories.Debug);
+                        eventLog1.WriteEntry(sw.ToString(), EventLogEntryType.Warning, (int)EventLogMessages.Error, (Int16)EventLogCategories.Debug);
                     }
                     catch {}
                 }
