@@ -38,7 +38,7 @@ namespace Magellan.Graph
 
         /// <summary>
         /// Set to false by SetEndDate when the requested end date lies outside the absolute range;
-        /// TrySetObservations resets it to true.
+        /// TrySetObservations resets it to true unless the end date is still out of range.
         /// </summary>
         public bool AreDatesValid;
 
@@ -171,6 +171,7 @@ namespace Magellan.Graph
                 if (adjStartdate < absoluteStartDate)
                 {
                     adjStartdate = oldStartDate;
+                    observationsToPrint--;
                     break;
                 }
                 if (adjStartdate == absoluteStartDate || observationsToPrint == observations)
@@ -225,6 +226,10 @@ namespace Magellan.Graph
 
         public bool TrySetObservations(int observationsToSet)
         {
+            if (endDate > absoluteEndDate || endDate < absoluteStartDate)
+            {
+                return false;
+            }
             AreDatesValid = true;
 
             // Rejected values return false and leave the state untouched.
