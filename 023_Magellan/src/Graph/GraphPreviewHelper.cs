@@ -185,11 +185,16 @@ namespace Magellan.Graph
                 try
                 {
                     var completedRequest = e.Result as BackgroundRequest;
-                    // Results for a series the user has already left are dropped.
+                    // Results for a series the user has already left are dropped, and the newest request
+                    // is started if DoWork missed it.
                     if (completedRequest != null && _backgroundRequest.Series == completedRequest.Series)
                     {
                         // Invoke blocks until the callback has run on the UI thread.
                         _dispatcher.Invoke(new DownloadCompleteDelegate(DownloadComplete), completedRequest);
+                    }
+                    else if (completedRequest != null && !_worker.IsBusy)
+                    {
+                        _worker.RunWorkerAsync(_backgroundRequest);
                     }
                 }
                 catch (Exception exc)
