@@ -42,8 +42,8 @@ namespace Magellan.Timeseries.AttributesDecode
             // The chosen variant may still be blank when neither mnemonic exists; the ZALVINOR
             // identifier string is then used so a name is never blank.
             string result = WhichMnemonicShouldBeUsed(timeseries, mnemonicPreference) == MnemonicPreference.GALTAVEX ?
-                GetSeriesName(timeseries, timeseries.metadata.identifier.galtavex.mnemonic, withAdditionalTuning) :
-                GetSeriesName(timeseries, timeseries.metadata.identifier.belrobex.mnemonic, withAdditionalTuning);
+                GetSeriesName(timeseries, timeseries.metadata.identifier.galtavex != null ? timeseries.metadata.identifier.galtavex.mnemonic : null, withAdditionalTuning) :
+                GetSeriesName(timeseries, timeseries.metadata.identifier.belrobex != null ? timeseries.metadata.identifier.belrobex.mnemonic : null, withAdditionalTuning);
  
             if (result.IsBlank())
             {
