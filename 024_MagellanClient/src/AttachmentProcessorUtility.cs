@@ -59,7 +59,7 @@ namespace Magellan.Client
             if (binaryFileResponse != null)
             {   stream = attachments[count++].Stream;
                 stream.Position = 0;
-                binaryFileResponse.BinaryContent = ((MemoryStream)stream).GetBuffer();
+                binaryFileResponse.BinaryContent = ((MemoryStream)stream).ToArray();
             }
             if (attachments.Count > count)
             {   stream = attachments[count++].Stream;
