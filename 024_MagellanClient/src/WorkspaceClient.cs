@@ -28,9 +28,7 @@ namespace Magellan.Client
         }
 
         public static WorkspaceClient ConnectWithProxy(ConnectionConfig cc, out User outUser, ProxyConfig pc)
-        {   var connector = Connect(cc, out outUser);
-            SetupHTTPProxy(pc);
-            return connector;
+        {   return Connect(cc, out outUser, pc);
         }
 
         public static WorkspaceClient ConnectLocal(ConnectionConfig cc, out User outUser)
@@ -39,10 +37,12 @@ namespace Magellan.Client
             return connector;
         }
 
-        private static WorkspaceClient Connect(ConnectionConfig cc, out User outUser)
+        private static WorkspaceClient Connect(ConnectionConfig cc, out User outUser, ProxyConfig pc = null)
         {   ClientProxy = new CustomizedService { Url = CreateUrlFromHostConfigurationEntry(cc.Host).AbsoluteUri, CookieContainer = new CookieContainer() };
             // wsdl url add の後だと新しい URL に上書きされてしまうので再度設定する必要がある
             ClientProxy.Destination = new EndpointReference(new Uri(ClientProxy.Url.Replace("https:", "http:")), new Uri(ClientProxy.Url));
+            if (pc != null)
+                SetupHTTPProxy(pc);
 
             var connector = (WorkspaceClient)new WorkspaceClientRealProxy().GetTransparentProxy();
 
