@@ -29,8 +29,10 @@ namespace Magellan.Client
 
                 Log.Warn("Session expired - automatic relogin.");
 
-                WorkspaceClient.PublicKey = (System.Security.Cryptography.RSAParameters)InternalInternalInvoke(_callGetPublicKey);
-                InternalInternalInvoke(_callLogin);
+                lock (this)
+                {   WorkspaceClient.PublicKey = (System.Security.Cryptography.RSAParameters)InternalInternalInvoke(_callGetPublicKey);
+                    InternalInternalInvoke(_callLogin);
+                }
 
                 Log.Warn("Session expired - automatic relogin succeeded.");
 
@@ -65,7 +67,7 @@ namespace Magellan.Client
         {   if ((call.MethodName == "GetPublicKey") && (_callGetPublicKey == null))
                 _callGetPublicKey = call;
 
-            if ((call.MethodName == "Login2") && (_callLogin == null))
+            if (call.MethodName == "Login2")
                 _callLogin = call;
 
             object result = null;
