@@ -32,6 +32,7 @@ namespace Models.Classification
                 // recomputed.
                 if (Keyboard.Modifiers == ModifierKeys.Control)
                 {
+                    if (!value) CheckDescendants();
                     if (Parent != null) Parent.CheckDescendantsRecursive();
                     return;
                 }
