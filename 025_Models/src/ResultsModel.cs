@@ -95,7 +95,7 @@ namespace Models
                 }
 
                 _showClearButton = value;
-                OnPropertyChanged("SearchedInResults");
+                OnPropertyChanged("ShowClearButton");
             }
         }
 
