@@ -67,12 +67,13 @@ namespace Models.Timeseries.Comparer
         }
 
         /// <summary>
-        /// x must be non-null because CompareTo is called on it. y is passed through to the value's
+        /// A null x sorts before any value, as string.Compare does. y is passed through to the value's
         /// own CompareTo.
         /// </summary>
         private int CompareValues(IComparable x, IComparable y)
         {
-            return SortDirection.Equals(ListSortDirection.Ascending) ? x.CompareTo(y) : -1 * x.CompareTo(y);
+            int result = x == null ? (y == null ? 0 : -1) : x.CompareTo(y);
+            return SortDirection.Equals(ListSortDirection.Ascending) ? result : -1 * result;
         }
     }
 }
