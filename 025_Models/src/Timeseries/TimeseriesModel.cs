@@ -118,7 +118,7 @@ namespace Models.Timeseries
                 }
                 _checked = value;
 
-                OnPropertyChanged("Checked");
+                OnPropertyChanged("IsChecked");
             }
         }
         
