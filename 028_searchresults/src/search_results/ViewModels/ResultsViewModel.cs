@@ -306,7 +306,7 @@ namespace search_results.ViewModels
 
         public void OnNavigatedTo(NavigationContext navigationContext)
         {
-            System.Windows.MessageBox.Show("OnNavigatedTo ResultsViewModel - load data");
+            Log.Debug("OnNavigatedTo ResultsViewModel - load data");
         }
 
         public bool IsNavigationTarget(NavigationContext navigationContext)
