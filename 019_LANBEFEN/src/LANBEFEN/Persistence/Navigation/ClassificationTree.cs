@@ -727,8 +727,10 @@ namespace LANBEFEN.Persistence.Navigation
 					{
 						ClassificationNode parent = (ClassificationNode)list[0];
 						list.RemoveAt(0);
-						// A repeated code leaves only the last node visited with that code.
-						m_hdictionaryByDS2KCode[parent.DS2KCode] = parent;
+						// A repeated code leaves only the last node visited with that code; nodes without a
+						// code are left out.
+						if(parent.DS2KCode != null)
+							m_hdictionaryByDS2KCode[parent.DS2KCode] = parent;
 						if(parent.children != null)
 						{
 							list.AddRange(parent.children);
