@@ -113,16 +113,22 @@ namespace Magellan.Tests
         public void ResultsModelCountsItsRowsAndClearsTheSelection()
         {
             var results = new ResultsModel(new ResultsFilter()) { Series = new System.Collections.ObjectModel.ObservableCollection<ITimeseriesModel>(Rows) };
+            var announced = new List<string>();
+            results.PropertyChanged += (s, e) => announced.Add(e.PropertyName);
+            ((TimeseriesModel)Rows[0]).PropertyChanged += (s, e) => announced.Add("row " + e.PropertyName);
             results.SearchedKeyword = " rate ";
+            Rows[0].IsChecked = true;
             Rows[0].IsSelected = true;
             results.SeriesSelected.Execute(Rows[1]);
             results.SetFocusedItem("not a row");
 
             Assert.Equal("10 timeseries for rate", results.ResultsCount);
             Assert.True(results.ShowClearButton);
+            Assert.Contains("ShowClearButton", announced);
             Assert.Single(results.CheckedSeries);
             Assert.True(results.IsSelection);
             results.ClearSelection();
+            Assert.Equal(2, announced.Count(a => a == "row IsChecked"));
             Assert.Empty(results.CheckedSeries);
             Assert.False(results.IsSelection);
         }

@@ -74,6 +74,11 @@ namespace Magellan.Tests
             Assert.True(window.SetEndDate(new DateTime(2025, 1, 1)));
             Assert.False(window.AreDatesValid);
             Assert.Equal(new DateTime(2023, 2, 1), window.StartDate);
+            // An end between period dates walks back to the first period and counts only those shown.
+            var whole = helper.GetAdjuster(rate);
+            Assert.True(whole.SetEndDate(new DateTime(2023, 6, 15)));
+            Assert.Equal(new DateTime(2022, 1, 15), whole.StartDate);
+            Assert.Equal(18, whole.Observations);
         }
 
         [Fact]
