@@ -105,11 +105,11 @@ namespace SeriesGraphPreview
         {
             ClearGraph();
 
-            bool dataValid = false;
+            bool allValuesMissing = false;
 
             if (_seriesList != null && _seriesList.Count > 0)
             {
-                dataValid = true;
+                allValuesMissing = true;
 
                 dundasChart.ChartAreas.Add(chartArea);
 
@@ -155,16 +155,16 @@ namespace SeriesGraphPreview
                         }
                     };
 
-                    bool valid;
-                    _helper.ConvertToDataPoints(series, addDataPointToSeries, out valid);
+                    bool areAllNA;
+                    _helper.ConvertToDataPoints(series, addDataPointToSeries, out areAllNA);
 
-                    // A single invalid series marks the whole set invalid.
-                    dataValid = dataValid && valid;
+                    // A single series with a value clears the flag for the whole set.
+                    allValuesMissing = allValuesMissing && areAllNA;
 
                     offset++;
                 }
 
-                if (dataValid)
+                if (allValuesMissing)
                 {
                     if (dundasChart.Series.Count > 0)
                     {
