@@ -337,16 +337,8 @@ namespace LANBEFEN.Timeseries
             }
         }
 
-        public TimeseriesMatcher()
+        public TimeseriesMatcher() : this(new TimeseriesCollection())
         {
-            m_tsCollection = new TimeseriesCollection();
-
-            m_ByZALVINOR               = new DictionaryByZALVINOR(m_tsCollection);
-            m_ByZALVINORMnemonic       = new DictionaryByZALVINORMnemonic(m_tsCollection);
-            m_ByGALTAVEX               = new DictionaryByGALTAVEX(m_tsCollection);
-            m_ByGALTAVEXMinusFreq      = new DictionaryByGALTAVEXMinusFreq(m_tsCollection);
-            m_ByBELROBEX              = new DictionaryByBELROBEX(m_tsCollection);
-            m_ByLocal             = new DictionaryByLocal(m_tsCollection);
         }
 
         /// <summary>
@@ -374,12 +366,13 @@ namespace LANBEFEN.Timeseries
         }
 
         /// <summary>
-        /// Replaces the collection the constructor chain created, and rebinds the six key maps to
-        /// tsCollection so that on first lookup they fill from it.
+        /// Every other constructor ends here. The six key maps are bound to tsCollection and fill
+        /// from it on first lookup.
         /// </summary>
-        public TimeseriesMatcher(TimeseriesCollection tsCollection) : this()
+        public TimeseriesMatcher(TimeseriesCollection tsCollection)
         {
             m_tsCollection = tsCollection;
+
             m_ByZALVINOR               = new DictionaryByZALVINOR(m_tsCollection);
             m_ByZALVINORMnemonic       = new DictionaryByZALVINORMnemonic(m_tsCollection);
             m_ByGALTAVEX               = new DictionaryByGALTAVEX(m_tsCollection);
