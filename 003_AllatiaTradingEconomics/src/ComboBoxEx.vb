@@ -9,7 +9,7 @@ Public Class ComboBoxEx
                 If DroppedDown Then
                     DroppedDown = False
                     ' Escape closes an open list here instead of being passed on.
-                    Return False
+                    Return True
                 End If
         End Select
         Return MyBase.IsInputKey(keyData)
