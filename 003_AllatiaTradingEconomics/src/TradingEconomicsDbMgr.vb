@@ -51,8 +51,8 @@ Public Class TradingEconomicsDbMgr
 
     Public Function ConfigurePreferences(server As String, username As String, password As String, ByRef prefs As String) As Boolean Implements IDatabaseManager.ConfigurePreferences
         mPrefs.ServerURL = server
-        Dim optionsDialog As New ServerPreferencesDialog()
-        optionsDialog.ApiKeyTextBox.Text = defaultApiKey
+        Using optionsDialog As New ServerPreferencesDialog()
+        optionsDialog.ApiKeyTextBox.Text = If(defaultApiKey IsNot Nothing AndAlso defaultApiKey.StartsWith("client ", StringComparison.Ordinal), defaultApiKey.Substring(7), defaultApiKey)
         If (optionsDialog.ShowDialog() = DialogResult.OK) Then
             defaultApiKey = optionsDialog.ApiKeyTextBox.Text
             ' A key entered as " abc " is returned and stored as "client abc". OpenDb passes on
@@ -63,6 +63,7 @@ Public Class TradingEconomicsDbMgr
             If (tradingeconomicsDatabase IsNot Nothing) Then tradingeconomicsDatabase.UpdateRegistrationKey(defaultApiKey)
             Return True
         End If
+        End Using
         Return False
     End Function
 
