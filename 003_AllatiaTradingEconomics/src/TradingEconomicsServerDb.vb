@@ -65,7 +65,7 @@ Public Class TradingEconomicsServerDb
     ''' exhausted the enumerator is cleared, so a new selection is needed.
     ''' </summary>
     Public Function SearchNext(ByRef objectId As String, ByRef attr As Object) As Boolean Implements IDatabase.SearchNext
-        If searchEnumerator.MoveNext Then
+        If searchEnumerator IsNot Nothing AndAlso searchEnumerator.MoveNext Then
             objectId = CType(searchEnumerator.Key, String)
             Dim item As Hashtable = CType(searchEnumerator.Value, Hashtable)
             attr = New Object(4, 1) {}
