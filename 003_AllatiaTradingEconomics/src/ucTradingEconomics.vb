@@ -37,6 +37,7 @@ Public Class ucTradingEconomics
         Dim vTabPage As TabPage = FindControlRecursive(TabControl1, "Indicators")
 
         If vTabPage.Controls.Count > 0 Then
+            bExists = True
             Dim searchGrid As DD_DataGridView = FindControlRecursive(vTabPage, "DD_DataGridView1")
 
             If searchGrid.Rows.Count > 0 Then
@@ -44,7 +45,7 @@ Public Class ucTradingEconomics
             End If
         End If
 
-        ' A panel is built only when no grid with rows is found on the page.
+        ' A panel is built only when the page holds no controls yet.
         If Not bExists Then
             Dim CP_Top As CommonPanel_Top
             CP_Top = New CommonPanel_Top(mPrefs, mfrmParent, Me)
