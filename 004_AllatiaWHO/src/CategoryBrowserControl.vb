@@ -203,6 +203,7 @@ Public Class CategoryBrowserControl
                     If TypeOf ctrl Is ucSearchResults Then
                         Dim usr As ucSearchResults = CType(ctrl, ucSearchResults)
                         ucPanel.Controls.Remove(ctrl)
+                        usr.Dispose()
                         Exit For
                     End If
                 Next
@@ -222,7 +223,7 @@ Public Class CategoryBrowserControl
                             Exit For
                         End If
                     Next
-                    usr.LoadCategory(categId, categId)
+                    If found Then usr.LoadCategory(categId, categId)
                 End If
 
                 ' When the path does not go through "Search By", or no search view is in the
