@@ -298,17 +298,19 @@ Public Class WHOServerDb
     ''' content to Nothing and returns False. Other exceptions propagate to the caller.
     ''' </summary>
     Private Function FetchUrl(url As String, ByRef content() As Byte, Optional requireJsonContentType As Boolean = True) As Boolean
+        Dim response As WebResponse = Nothing
         Try
             Dim request As HttpWebRequest = DirectCast(WebRequest.Create(url), HttpWebRequest)
 
             ' Get the response stream.
-            Dim receiveStream As Stream = request.GetResponse().GetResponseStream()
+            response = request.GetResponse()
+            Dim receiveStream As Stream = response.GetResponseStream()
 
             ' the response Content-Type and its encoding.
-            Dim contentType = request.GetResponse().Headers
+            Dim contentType = response.Headers
 
             ' the response Content-Length.
-            Dim contentLength As Long = request.GetResponse().ContentLength
+            Dim contentLength As Long = response.ContentLength
 
             Dim totalRead As Integer
             ' With a known length, exactly that many bytes are read; a stream that ends early
@@ -356,6 +358,8 @@ Public Class WHOServerDb
             MsgBox(ex.Message)
             ' Jumps past Return True so that failure always clears content.
             GoTo error_rtn
+        Finally
+            If response IsNot Nothing Then response.Close()
         End Try
         Return True
 error_rtn:
