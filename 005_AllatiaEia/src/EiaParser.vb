@@ -116,6 +116,7 @@ Public Class EiaParser
         If duplicateSeriesCount > 0 Then DebugBreak()
 
         duplicateCategoryCount = 0
+        Dim seenCategories As New Hashtable
         ' When the series loop stopped on EOF there are no categories to read. Otherwise t holds
         ' the last token ReadSeries read, and the category pass runs.
         If t <> JsonTokenType.JSON_EOF And t <> JsonTokenType.JSON_ERROR Then
@@ -131,6 +132,12 @@ Public Class EiaParser
                     ' We tolerate only end of file here.  Any other error we give up.  We might also want to tolerate final garbage, such as a stray "]" on category list.
 
                     Exit Do
+                End If
+
+                If seenCategories.ContainsKey(cid) Then
+                    duplicateCategoryCount += 1
+                Else
+                    seenCategories.Add(cid, Nothing)
                 End If
 
                 ' ReadCategory has already added or updated this entry with location 0, so this
@@ -370,6 +377,7 @@ Public Class EiaParser
         Dim ed As String = Nothing
         Dim updated As Date = Nothing
         Dim stype As String = Nothing
+        Dim obsRead As Boolean = False
 
         Do
             ReadToken()
@@ -444,6 +452,7 @@ Public Class EiaParser
             ElseIf val = "data" Then
                 If Not skipSeriesData Then
                     If Not ReadSeriesObservations() Then Return False
+                    obsRead = True
                 Else
                     j.SkipValue()
                 End If
@@ -531,12 +540,12 @@ Public Class EiaParser
         ' Observation ids are reformatted after the loop because "f" may come after "data" in the
         ' object. A monthly id such as "201801" becomes "2018M01", and hourly ids get the same
         ' conversion as start.
-        If freq = "M" Then
+        If obsRead AndAlso freq = "M" Then
             For i As Integer = 0 To seriesObsBufferCount - 1
                 Dim str As String = seriesObsBufferIds(i)
                 seriesObsBufferIds(i) = Left(str, 4) & "M" & Mid(str, 5)
             Next
-        ElseIf freq = "H" OrElse freq = "HL" Then
+        ElseIf obsRead AndAlso (freq = "H" OrElse freq = "HL") Then
             For i As Integer = 0 To seriesObsBufferCount - 1
                 Dim str As String = seriesObsBufferIds(i)
                 Dim nstr As String = Left(str, 4) & "-" & Mid(str, 5, 2) & "-" & Mid(str, 7, 2) & " " & Mid(str, 10, 2) & ":00"
@@ -1059,8 +1068,8 @@ Public Class EiaParser
         ' totalResults may keep the values the caller passed.
         Try
             Dim jsonContent As JObject
-            ' Encoding.ASCII turns any byte above 127 into '?'.
-            jsonContent = Newtonsoft.Json.Linq.JObject.Parse(Encoding.ASCII.GetString(content))
+            ' The reply is decoded as UTF-8.
+            jsonContent = Newtonsoft.Json.Linq.JObject.Parse(Encoding.UTF8.GetString(content))
             Dim retrieved As JToken = jsonContent("response")("numFound")
             Dim series As JToken = jsonContent("response")("docs")
 
