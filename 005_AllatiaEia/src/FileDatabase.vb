@@ -29,10 +29,15 @@ Public Class FileDatabase
     Public Sub New(filePath As String)
         tokenizer = New JsonReader
         tokenizer.AttachToFile(filePath, "")
-        parser = New EiaParser(tokenizer)
-        ' The whole file is scanned once here, so later reads and searches use the parser's
-        ' cached series and categories.
-        parser.ScanBulkFile(True, duplicateSeriesCount, duplicateCategoryCount)
+        Try
+            parser = New EiaParser(tokenizer)
+            ' The whole file is scanned once here, so later reads and searches use the parser's
+            ' cached series and categories.
+            parser.ScanBulkFile(True, duplicateSeriesCount, duplicateCategoryCount)
+        Catch
+            tokenizer.Detach()
+            Throw
+        End Try
     End Sub
 
     Public Sub Close() Implements IDatabase.Close
