@@ -50,7 +50,7 @@ Public Class ServerDatabaseManager
     End Sub
 
     Public Function ConfigurePreferences(ByVal server As String, ByVal username As String, ByVal password As String, ByRef prefs As String) As Boolean Implements IDatabaseManager.ConfigurePreferences
-        Dim dialog As ServerPreferencesDialog = New ServerPreferencesDialog()
+        Using dialog As ServerPreferencesDialog = New ServerPreferencesDialog()
         dialog.ApiKeyTextBox.Text = defaultApiKey
         If dialog.ShowDialog() = Windows.Forms.DialogResult.OK Then
             defaultApiKey = dialog.ApiKeyTextBox.Text
@@ -61,6 +61,7 @@ Public Class ServerDatabaseManager
         Else
             Return False
         End If
+        End Using
     End Function
 
     Public Function GetAttributes(ByVal clientInfo As String) As Object Implements EViewsAllatia.IDatabaseManager.GetAttributes
