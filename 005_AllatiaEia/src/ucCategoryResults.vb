@@ -61,6 +61,7 @@ Public Class ucCategoryResults
         Else
             ChildListView.Items.Insert(0, "Search By", "Search By", 2)
             ChildListView.Items(0).ToolTipText = Nothing
+            counter += 1
         End If
         For n As Integer = 0 To childCategoryIds.Count - 1
             ' Category items are keyed by their numeric id and series items by series name. Every
@@ -189,13 +190,13 @@ Public Class ucCategoryResults
         Dim count As Integer = 0
         For Each x As ListViewItem In ChildListView.SelectedItems
             Dim key As String = x.Name
-            If Not IsNumeric(key) And key <> ".." Then count += 1
+            If Not IsNumeric(key) And key <> ".." And key <> "Search By" Then count += 1
         Next
         Dim selectedSeriesIds(count - 1) As String
         count = 0
         For Each x As ListViewItem In ChildListView.SelectedItems
             Dim key As String = x.Name
-            If Not IsNumeric(key) And key <> ".." Then
+            If Not IsNumeric(key) And key <> ".." And key <> "Search By" Then
                 selectedSeriesIds(count) = key
                 count += 1
             End If
