@@ -295,7 +295,7 @@ ErrHandler:
                 ' Renaming is best effort, and a failure keeps Excel's default name.
                 On Error Resume Next
                 .ListObject.DisplayName = ExtractFileName(fn, False)
-                On Error GoTo 0
+                On Error GoTo ErrHandler
             End If
 
             ' False makes the refresh synchronous, so the table is filled before the function
@@ -403,8 +403,8 @@ ErrHandler:
 
 
     ''' <summary>
-    ''' This Sub has no handler of its own, so any error, including reading QueryTable from a list
-    ''' object without external data, goes to EV_RefreshAll's handler.
+    ''' This Sub has no handler of its own, so any error goes to EV_RefreshAll's handler. A list
+    ''' object without external data has no QueryTable and is skipped.
     ''' </summary>
     Private Sub RefreshAll2007()
 
@@ -422,11 +422,14 @@ ErrHandler:
 
             For j As Integer = 1 To count   'list is bound to a QT, but we are iterating the LOs to find it.
                 lo = los.Item(j)
+                qt = Nothing
+                On Error Resume Next
                 qt = lo.QueryTable
+                On Error GoTo 0
 
                 'EXCEL BUG (2007 & 2010): QT loses CommandText information when created as List using OLEDB
                 'This code leads to a Null Pointer Exception
-                If (IsEViewsQT(qt)) Then
+                If (qt IsNot Nothing AndAlso IsEViewsQT(qt)) Then
                     qt.Refresh(False) 'There can only be one item returned by QT.ResultRange.
                 End If
             Next
