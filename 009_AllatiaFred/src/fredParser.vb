@@ -447,7 +447,7 @@ Public Class FredParser
                     Dim s As Integer
                     s = unitsShort.IndexOf(" Chn. ")
                     If s >= 0 Then  'decide whether remove needed
-                        unitsShort = Left(unitsShort, s - 1) + Mid(unitsShort, s + 5)
+                        unitsShort = Left(unitsShort, s) + Mid(unitsShort, s + 6)
                     End If
                 End If
             ElseIf val = "title" Then
@@ -653,10 +653,10 @@ Public Class FredParser
             Loop
             ' A missing "date" field stores Nothing as the id for this observation.
             seriesObsBufferIds(cnt) = obsDate
-            ' CDbl parses with the current culture's number format. Any value text it rejects
+            ' The value text is parsed with the invariant number format. Any value text it rejects
             ' becomes NaN instead of stopping the read.
             Try
-                seriesObsBufferVals(cnt) = CDbl(obsValue)
+                seriesObsBufferVals(cnt) = Double.Parse(obsValue, Globalization.CultureInfo.InvariantCulture)
             Catch ex As Exception
                 ' values that cannot be converted become NaN
                 seriesObsBufferVals(cnt) = CDbl("NaN")
@@ -994,7 +994,7 @@ Public Class FredParser
             limitExceeded = True
             ' sort these items by the series count
             Dim tgi As FredTagGroupInfo = TagGroupLookup(groupId)
-            al.Sort(New tagComparer(tgi.tagSortField, True))
+            If (Len(tgi.tagSortField) > 0) Then al.Sort(New tagComparer(tgi.tagSortField, True))
             ' Drop unwanted items
             al.RemoveRange(itemLimit, al.Count - itemLimit)
             ' Insure the required item is present
