@@ -73,8 +73,13 @@ Partial Public Class BrowseControl : Inherits System.Windows.Forms.UserControl :
         SendMessage(EViewsAllatia.MessageId.RestoreDbWin)
     End Sub
     Public Sub HideDBWindow()
-        ' Clear removes the child views but does not dispose them.
+        ' Clear removes the child views, which are then disposed.
+        Dim children(Me.Controls.Count - 1) As Control
+        Me.Controls.CopyTo(children, 0)
         Me.Controls.Clear()
+        For Each child As Control In children
+            child.Dispose()
+        Next
     End Sub
 
     Public Function PrepareCurrentSelection(ByRef SelectedSeries As System.Collections.Hashtable) As Boolean
