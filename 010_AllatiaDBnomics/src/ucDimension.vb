@@ -52,6 +52,7 @@ Public Class ucDimension
                 width = newWidth + 20
             End If
         Next
+        g.Dispose()
         senderComboBox.DropDownWidth = width
     End Sub
     ' --------------------------------------------------------
@@ -70,10 +71,9 @@ Public Class ucDimension
         Dim lListStringCodeOnly As New List(Of String)
         ' purge the list of checkedcombobox - keep only the code
         For Each nextstring As String In lListString
-            ' Items are stored as "code - label", so the code is everything before the first "-",
-            ' with trailing spaces trimmed; a code that itself contains "-" would come back cut
-            ' short.
-            lListStringCodeOnly.Add(nextstring.Split("-"c)(0).TrimEnd)
+            ' Items are stored as "code - label", so the code is everything before the first " - "
+            ' separator, with trailing spaces trimmed.
+            lListStringCodeOnly.Add(nextstring.Split({" - "}, StringSplitOptions.None)(0).TrimEnd)
         Next
 
         RaiseEvent SelectDimensionsEvent(lDimensionString, lListStringCodeOnly.ToArray) ' set the new selected item in the checkeditems combobox of the parent dimension to force update of filtered items
