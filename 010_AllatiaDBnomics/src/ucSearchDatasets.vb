@@ -194,7 +194,7 @@ Public Class ucSearchDatasets
 
             End If
         Else
-            SelectionsLabel.Text = "Showing results: " & offset + 1 & " to " & mLimit
+            SelectionsLabel.Text = "Showing results: " & offset + 1 & " to " & Math.Min(mLimit, totalFound)
         End If
 
 
@@ -270,7 +270,7 @@ Public Class ucSearchDatasets
 
                 End If
             Else
-                SelectionsLabel.Text = "Showing results: " & offset + 1 & " to " & mLimit
+                SelectionsLabel.Text = "Showing results: " & offset + 1 & " to " & Math.Min(mLimit, totalFound)
             End If
 
         End If
@@ -295,7 +295,8 @@ Public Class ucSearchDatasets
 
         ' The page is read back from the box, so a number typed without pressing Enter decides
         ' where Next goes from.
-        mPageNumber = TotalPagesTB.Text
+        Dim typedPage As Integer
+        If Integer.TryParse(TotalPagesTB.Text, typedPage) Then mPageNumber = typedPage
 
         If mPageNumber < mTotalPages Then
 
@@ -320,7 +321,8 @@ Public Class ucSearchDatasets
 
     Private Sub PreviousPage_Click(sender As Object, e As EventArgs) Handles PreviousPage.Click
 
-        mPageNumber = TotalPagesTB.Text
+        Dim typedPage As Integer
+        If Integer.TryParse(TotalPagesTB.Text, typedPage) Then mPageNumber = typedPage
 
         If mPageNumber > 1 Then
 
@@ -414,6 +416,8 @@ Public Class ucSearchDatasets
 
         Dim selectedSeries As New List(Of String)
 
+        If ResultsGridView.SelectedCells.Count = 0 Then Exit Sub
+
         For Each ctl As Control In mfrmParent.Controls
             If TypeOf ctl Is ucSearchSeries Then
                 Dim fSearchSeries As ucSearchSeries = ctl
@@ -421,6 +425,7 @@ Public Class ucSearchDatasets
                 ' Exit For right after Remove keeps the loop from going on over the changed
                 ' collection. At most one ucSearchSeries stays in the parent.
                 mfrmParent.Controls.Remove(ctl)
+                ctl.Dispose()
                 Exit For
             End If
         Next
