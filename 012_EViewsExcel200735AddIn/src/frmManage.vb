@@ -150,8 +150,10 @@ L1:
         Dim qt As Excel.QueryTable
 
         For Each lo In rwsht.ListObjects
-            qt = lo.QueryTable
-            If IsEViewsQT(qt) Then AddQTtoGrid(lo.QueryTable)
+            If lo.SourceType = Excel.XlListObjectSourceType.xlSrcQuery Then
+                qt = lo.QueryTable
+                If IsEViewsQT(qt) Then AddQTtoGrid(lo.QueryTable)
+            End If
         Next
     End Sub
 
@@ -338,7 +340,7 @@ L1:
         Dim lo As Excel.ListObject
         For Each lo In rwsht.ListObjects
 
-            If LCase(lo.QueryTable.ResultRange.Address) = LCase(vsRangeAddress) Then
+            If lo.SourceType = Excel.XlListObjectSourceType.xlSrcQuery AndAlso LCase(lo.QueryTable.ResultRange.Address) = LCase(vsRangeAddress) Then
                 rqt = lo.QueryTable
                 bFound = True
                 Exit For
@@ -457,9 +459,9 @@ L1:
             Dim wbk As Excel.Workbook = app.ActiveWorkbook
             For i = 1 To wbk.Connections.Count
                 For j = 1 To wbk.Connections(i).Ranges.Count
-                    ' Only the first connection whose range address matches is deleted. If none
-                    ' matches, nothing is deleted.
-                    If wbk.Connections(i).Ranges(j).Address = rqt.ResultRange.Address Then
+                    ' Only the first connection whose range (sheet and address) matches is deleted.
+                    ' If none matches, nothing is deleted.
+                    If wbk.Connections(i).Ranges(j).Address = rqt.ResultRange.Address AndAlso wbk.Connections(i).Ranges(j).Worksheet.Name = rqt.ResultRange.Worksheet.Name Then
                         bFound = True
                         wbk.Connections(i).Delete()
                         Exit Sub
@@ -472,7 +474,7 @@ L1:
         ' This will also delete the Querytable!
         Dim lo As Excel.ListObject
         For Each lo In rwsht.ListObjects
-            If lo.QueryTable Is rqt Then
+            If lo.SourceType = Excel.XlListObjectSourceType.xlSrcQuery AndAlso lo.QueryTable Is rqt Then
                 bFound = True
                 lo.Delete()
                 Exit For
