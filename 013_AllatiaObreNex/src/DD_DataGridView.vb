@@ -69,8 +69,8 @@ Public Class DD_DataGridView
     End Sub
 
     Protected Overrides Sub OnMouseMove(ByVal e As MouseEventArgs)
-        ' Mouse moves reach the base grid and MouseMove listeners only once the pointer leaves the
-        ' drag box with the left button held.
+        ' While the left button is held on a row, mouse moves reach the base grid and MouseMove
+        ' listeners only once the pointer leaves the drag box.
         If Me.lastLeftMouseDownArgs IsNot Nothing AndAlso _
             (e.Button And Windows.Forms.MouseButtons.Left) = MouseButtons.Left AndAlso _
             (dragBoxFromMouseDown <> Rectangle.Empty AndAlso Not dragBoxFromMouseDown.Contains(e.X, e.Y)) Then
@@ -79,6 +79,14 @@ Public Class DD_DataGridView
             Me.Rows(rowIndexFromMouseDown).Selected = True
             MyBase.OnMouseMove(e)
 
+        ElseIf Me.lastLeftMouseDownArgs Is Nothing OrElse _
+            (e.Button And Windows.Forms.MouseButtons.Left) <> MouseButtons.Left Then
+            ' Listeners start a row drag only in multi-row mode, so the mode is off while moves that
+            ' did not start on a row, such as hovering or resizing a column, reach them.
+            Dim multiRowDrag As Boolean = AllowMultiRowDrag
+            AllowMultiRowDrag = False
+            MyBase.OnMouseMove(e)
+            AllowMultiRowDrag = multiRowDrag
         End If
 
     End Sub
