@@ -104,10 +104,10 @@ Public Class ucSearchDatasets
 
     Private Sub btnNext_Click(sender As Object, e As EventArgs) Handles btnNext.Click
         mSelectedDataSet = New ObreNexDataset
-        mSelectedDataSet.dsnamespace = datasetsGridView.SelectedCells(0).Value.ToString
-        mSelectedDataSet.dsname = datasetsGridView.SelectedCells(1).Value.ToString
+        mSelectedDataSet.dsnamespace = datasetsGridView.CurrentRow.Cells(0).Value.ToString
+        mSelectedDataSet.dsname = datasetsGridView.CurrentRow.Cells(1).Value.ToString
         ' The description taken here is the shortened grid text, not the full one.
-        mSelectedDataSet.dsdescription = datasetsGridView.SelectedCells(2).Value.ToString
+        mSelectedDataSet.dsdescription = datasetsGridView.CurrentRow.Cells(2).Value.ToString
         NextPageSelect()
     End Sub
 
@@ -115,9 +115,9 @@ Public Class ucSearchDatasets
         miDotCnt = 0
         UpdateStatusBarProgress(0)
         mSelectedDataSet = New ObreNexDataset
-        mSelectedDataSet.dsnamespace = datasetsGridView.SelectedCells(0).Value.ToString
-        mSelectedDataSet.dsname = datasetsGridView.SelectedCells(1).Value.ToString
-        mSelectedDataSet.dsdescription = datasetsGridView.SelectedCells(2).Value.ToString
+        mSelectedDataSet.dsnamespace = datasetsGridView.CurrentRow.Cells(0).Value.ToString
+        mSelectedDataSet.dsname = datasetsGridView.CurrentRow.Cells(1).Value.ToString
+        mSelectedDataSet.dsdescription = datasetsGridView.CurrentRow.Cells(2).Value.ToString
         NextPageSelect()
     End Sub
 
@@ -142,6 +142,7 @@ Public Class ucSearchDatasets
         For Each ctl As Control In mfrmParent.Controls
             If TypeOf (ctl) Is ucSelectBatch OrElse TypeOf (ctl) Is ucSelectTimeSeries Then
                 mfrmParent.Controls.Remove(ctl)
+                ctl.Dispose()
                 Exit For
             End If
         Next
@@ -256,12 +257,14 @@ Public Class ucSearchDatasets
         If Not filterTextBox.Text.Equals(grayedText) Then
             If mds.Tables.Count > 0 Then
                 Dim dv As DataView
-                dv = New DataView(mds.Tables(0))
+                dv = mdv
 
-                ' Empty text leaves the new view unfiltered, so every row shows again.
+                ' Empty text clears the filter, so every row shows again.
                 If Not filterTextBox.Text.Equals(grayedText) AndAlso filterTextBox.TextLength > 0 Then
                     Dim searchfilter As String = String.Format("Namespace like '%{0}%' Or Name like '%{0}%' Or Description like '%{0}%'", EscapeFilterText(filterTextBox.Text))
                     dv.RowFilter = searchfilter
+                Else
+                    dv.RowFilter = ""
                 End If
 
                 datasetsGridView.DataSource = dv
