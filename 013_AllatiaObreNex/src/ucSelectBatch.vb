@@ -402,7 +402,7 @@ Public Class ucSelectBatch
                     ' The Batch entity metadata supplies the column tooltips below.
                     htMetaData = mPrefs.parser.GetEntityMetadata(mDataSetInfo.dsnamespace, "Batch", obreNexAPI, htNamespaceMetaData)
 
-                    If ht IsNot Nothing And ht.Count > 0 Then
+                    If ht IsNot Nothing AndAlso ht.Count > 0 Then
                         Dim tmpHash As New Hashtable
                         Dim i As Integer = 0
                         Dim cptr As Integer
@@ -470,7 +470,9 @@ Public Class ucSelectBatch
                         ' are added without a type, so they are String.
                         For uCtr = 0 To CType((tmpHash.Count - 1), Integer)
                             uColName = CStr(tmpHash(uCtr))
-                            dt1.Columns.Add(uColName)
+                            If Not dt1.Columns.Contains(uColName) Then
+                                dt1.Columns.Add(uColName)
+                            End If
                         Next
 
                         Dim kvp As DictionaryEntry
@@ -535,6 +537,11 @@ Public Class ucSelectBatch
                         Next
 
                     End If
+
+                    ' mUrlBrowse is assigned on every valid pass, so the Browse link ends up with the value
+                    ' from the last valid identifier processed.
+                    latest = latest.Replace("format=json", "format=HTML")
+                    mUrlBrowse = latest
                 Else        ' element is not valid
                     ' The message shows "=" as ":", for example "isin:ABC is not valid."
                     selectionOption = selectionOption.Replace("=", ":")
@@ -542,11 +549,6 @@ Public Class ucSelectBatch
                     SelectEntity(mCurrentFilter)
                     TextBox1.Focus()
                 End If
-
-                ' mUrlBrowse is assigned on every pass, so the Browse link ends up with the value
-                ' from the last identifier processed.
-                latest = latest.Replace("format=json", "format=HTML")
-                mUrlBrowse = latest
             Next
 
            
@@ -632,6 +634,7 @@ Public Class ucSelectBatch
                     ' The loop exits right after Remove because changing the collection would
                     ' break the For Each enumeration. At most one ucSelectVariables is removed.
                     mfrmParent.Controls.Remove(obj)
+                    obj.Dispose()
                     Exit For
                 End If
             Next obj
@@ -705,12 +708,14 @@ Public Class ucSelectBatch
     End Sub
 
     Private Sub filterTextBox_Click(sender As Object, e As EventArgs) Handles filterTextBox.Click
-        ' The current box text becomes the skip value. The first click stores the placeholder.
+        ' Only a click while the placeholder shows clears the box, and the skip value stays the placeholder.
         ' Clearing the box fires TextChanged, and with empty text no RowFilter is set, so all rows
         ' show.
-        grayedText = filterTextBox.Text
-        filterTextBox.Text = ""
-        filterTextBox.ForeColor = Color.Black
+        If filterTextBox.Text.Equals(grayedText) Then
+            grayedText = filterTextBox.Text
+            filterTextBox.Text = ""
+            filterTextBox.ForeColor = Color.Black
+        End If
     End Sub
 
     Private Sub filterResults()
