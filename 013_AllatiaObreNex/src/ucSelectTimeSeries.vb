@@ -199,9 +199,13 @@ Partial Public Class ucSelectTimeSeries
             End If
         End While
         lookupList.Sort()
+        identifierCB.Items.Clear()
         For Each sLookupField As String In lookupList
             identifierCB.Items.Add(sLookupField)
         Next
+        If identifierCB.Items.Count > 0 Then
+            identifierCB.SelectedIndex = 0
+        End If
         TextBox1.Visible = True
         TextBox1.Enabled = True
 
@@ -483,7 +487,7 @@ Partial Public Class ucSelectTimeSeries
             ' Some fields are not offered as series: asOf, asOfDateTime, any name containing
             ' "batch", isin, cusip, and names ending in lowercase "id". So "securityid" is skipped
             ' but "SecurityId" is kept.
-            If variable.Equals("asOf") Or variable.Equals("asOfDateTime") Or variable.Contains("batch") Or variable.Equals("isin") Or variable.Equals("cusip") Or variable.Substring(variable.Length - 2).Equals("id") Then
+            If variable.Equals("asOf") OrElse variable.Equals("asOfDateTime") OrElse variable.Contains("batch") OrElse variable.Equals("isin") OrElse variable.Equals("cusip") OrElse variable.EndsWith("id", StringComparison.Ordinal) Then
                 Continue For
             End If
             Dim varDescriptionU As String = ""
@@ -511,7 +515,7 @@ Partial Public Class ucSelectTimeSeries
             End If
             If vht IsNot Nothing Then
                 Dim entity_type As String = ""
-                If varmetadata.ContainsKey("type") Then
+                If varmetadata IsNot Nothing AndAlso varmetadata.ContainsKey("type") Then
                     entity_type = varmetadata("type")
                 End If
                 Dim mVariableMetaHT As System.Collections.Hashtable = mPrefs.parser.GetVariableMetadata(mDataSetInfo.dsnamespace, entity_type, err)
@@ -529,8 +533,8 @@ Partial Public Class ucSelectTimeSeries
                         vnamelist.Add(Name)
                         ds("SeriesIco") = imgArray
                         ds("Name") = Name
-                        ds("Type") = locvarvarmetadata("type")
-                        ds("Description") = locvarvarmetadata("description")
+                        ds("Type") = If(locvarvarmetadata Is Nothing, "", locvarvarmetadata("type"))
+                        ds("Description") = If(locvarvarmetadata Is Nothing, "", locvarvarmetadata("description"))
                         vdt.Rows.Add(ds)
                     Next
                 End While
@@ -543,6 +547,7 @@ Partial Public Class ucSelectTimeSeries
                 vdt.Rows.Add(ds)
             End If
         Next
+        mds.Tables.Clear()
         If mds.Tables.Contains(mCurrentFilter) = False Then
             mds.Tables.Add(vdt)
         End If
@@ -727,11 +732,11 @@ Partial Public Class ucSelectTimeSeries
                 Next
 
                 If list.Count > 0 Then
-                    ' Assigning the Double extremes to Long rounds them to whole numbers, so the
+                    ' The Double extremes are widened outward to whole numbers, so the
                     ' axis bounds are integers. Values from 10.2 to 35.9 give a minimum of 10 and
                     ' a maximum of 36.
-                    Dim iMax As Long = list.Max()
-                    Dim iMin As Long = list.Min()
+                    Dim iMax As Long = CLng(Math.Ceiling(list.Max()))
+                    Dim iMin As Long = CLng(Math.Floor(list.Min()))
                     ' The axis gets five steps between the rounded bounds: (36 - 10) / 5 = 5.2,
                     ' stored in a Long as 5.
                     Dim iInterval As Long = (iMax - iMin) / 5
@@ -869,7 +874,10 @@ Partial Public Class ucSelectTimeSeries
             e.Handled = True
             e.SuppressKeyPress = True
         End If
-        mSelectedVariables.Add(CType(VariablesDataGridView.Rows(VariablesDataGridView.CurrentCell.RowIndex).Cells(1).Value, String))
+        mSelectedVariables.Clear()
+        For Each vRow As DataGridViewRow In VariablesDataGridView.SelectedRows
+            mSelectedVariables.Add(CType(vRow.Cells(1).Value, String))
+        Next
         If VariablesDataGridView.CurrentCell.RowIndex > -1 Then
             mCurrentPreviewVariable = CType(VariablesDataGridView.Rows(VariablesDataGridView.CurrentCell.RowIndex).Cells(1).Value, String)
             mCurrentPreviewVariableType = CType(VariablesDataGridView.Rows(VariablesDataGridView.CurrentCell.RowIndex).Cells(2).Value, String)
@@ -972,11 +980,13 @@ Partial Public Class ucSelectTimeSeries
     End Sub
     Private grayedText As String = "Click here enter text"
     Private Sub filterTextBox_Click(sender As Object, e As EventArgs) Handles filterTextBox.Click
-        ' Whatever the box holds when clicked becomes the new placeholder, and the box is cleared.
+        ' While the placeholder is shown, a click clears the box.
         ' Clearing raises TextChanged, which shows all rows.
-        grayedText = filterTextBox.Text
-        filterTextBox.Text = ""
-        filterTextBox.ForeColor = Color.Black
+        If filterTextBox.ForeColor = Color.Gray Then
+            grayedText = filterTextBox.Text
+            filterTextBox.Text = ""
+            filterTextBox.ForeColor = Color.Black
+        End If
     End Sub
     Private Sub SelectSeries1(ByVal Message As EViewsAllatia.MessageId)
         ' Save the list of active column indexes for all selected cells
@@ -1035,7 +1045,7 @@ Partial Public Class ucSelectTimeSeries
 
         Dim iColCnt As Integer = VariablesDataGridView.ColumnCount
 
-        If VariablesDataGridView.AllowMultiRowDrag Then
+        If VariablesDataGridView.AllowMultiRowDrag AndAlso e.Button <> MouseButtons.None Then
             Dim hshColInfo As Hashtable = New Hashtable
 
             Dim mSeriesBatchName As String = mDataSetInfo.dsnamespace + "__" + mCurrentFilter + "__"
@@ -1067,7 +1077,7 @@ Partial Public Class ucSelectTimeSeries
                 Dim dsBrowseControl As BrowseControl = mfrmParent
 
                 If dsBrowseControl.PrepareCurrentSelection(hshColInfo) Then
-                    ' A left button gives a plain drag. Any other button state, including none,
+                    ' A left button gives a plain drag. Any other pressed button
                     ' gives a drag as link.
                     Dim vbResult As Object = dsBrowseControl.SendMessage(If(e.Button = MouseButtons.Left, EViewsAllatia.MessageId.DragSelected, EViewsAllatia.MessageId.DragSelectedAsLink), Nothing)
                     If vbResult IsNot Nothing Then
