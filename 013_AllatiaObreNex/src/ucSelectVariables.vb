@@ -129,6 +129,10 @@ Public Class ucSelectVariables
 
     End Sub
     Private Sub BackgroundWorker1_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+        If e.Error IsNot Nothing Then
+            mVarsList = Nothing
+            MessageBox.Show(e.Error.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End If
     End Sub
     Private Sub FillDataGrid2()
 
@@ -155,9 +159,8 @@ Public Class ucSelectVariables
             ' Value As Hashtable 
             Dim vartype As String = ""
 
-            ' Bookkeeping fields are skipped, including any name ending in "id". A name shorter
-            ' than two characters makes Substring throw.
-            If Not variableName.Equals("asOf") And Not variableName.Equals("asOfDateTime") And Not variableName.Contains("batch") And Not variableName.Equals("isin") And Not variableName.Equals("cusip") And Not variableName.Substring((variableName.Length - 2)).Equals("id") Then
+            ' Bookkeeping fields are skipped, including any name ending in "id".
+            If Not variableName.Equals("asOf") And Not variableName.Equals("asOfDateTime") And Not variableName.Contains("batch") And Not variableName.Equals("isin") And Not variableName.Equals("cusip") And Not variableName.EndsWith("id", StringComparison.Ordinal) Then
                 description = ""
 
                 Dim ht As Dictionary(Of String, String) = mEntityMetaHT(variableName)
@@ -185,12 +188,12 @@ Public Class ucSelectVariables
                 End If
 
                 ' A non-Nothing value expands the variable into one row per lookup, named
-                ' variable.key.lookup, for example "A.B.C". This path needs entity metadata for
-                ' the variable, because ht is not null-checked here.
+                ' variable.key.lookup, for example "A.B.C". Without entity metadata for the
+                ' variable, the type stays empty.
                 If Not varValue Is Nothing Then
                     mytype = ""
                     'get the type
-                    If ht.ContainsKey("type") Then
+                    If Not ht Is Nothing AndAlso ht.ContainsKey("type") Then
                         mytype = ht("type")
                     End If
 
@@ -211,8 +214,8 @@ Public Class ucSelectVariables
                             row("Name") = thisVariableName
                             ' Type and description come from the lookup's variable metadata. The
                             ' icon still comes from the parent variable's type.
-                            row("Type") = ht2("type")
-                            row("Description") = ht2("description")
+                            row("Type") = If(ht2 Is Nothing, "", ht2("type"))
+                            row("Description") = If(ht2 Is Nothing, "", ht2("description"))
                             dtSeries.Rows.Add(row)
                         Next
                     Next
@@ -270,10 +273,12 @@ Public Class ucSelectVariables
 
         OpenToolStripMenuItem.Enabled = True
         CopyStripMenuItem.Enabled = True
-        ' The grid must hold at least one row, because the next line reads Rows(0).
+        ' The first row, when there is one, sets the default preview.
         OpenLinkToolStripMenuItem.Enabled = True
         'set preview variable
-        mCurrentPreviewVariable = VariablesDataGridView.Rows(0).Cells(1).Value
+        If VariablesDataGridView.Rows.Count > 0 Then
+            mCurrentPreviewVariable = VariablesDataGridView.Rows(0).Cells(1).Value
+        End If
 
         ' The first numeric row replaces the default preview, so the chart opens on something
         ' plottable.
@@ -443,11 +448,11 @@ Public Class ucSelectVariables
                 Next
 
                 If thevalues.Count > 0 Then
-                    ' Assigning a Double to a Long rounds to the nearest whole number, with ties
-                    ' going to even. For example, values 10.6 to 63.2 give minn 11, maxx 63 and
-                    ' interv 52 / 5 = 10.4, which becomes 10.
-                    Dim maxx As Long = thevalues.Max()
-                    Dim minn As Long = thevalues.Min()
+                    ' The maximum is rounded up and the minimum down, so every value lies within
+                    ' the axis. For example, values 10.6 to 63.2 give minn 10, maxx 64 and
+                    ' interv 54 / 5 = 10.8, which becomes 11.
+                    Dim maxx As Long = Math.Ceiling(thevalues.Max())
+                    Dim minn As Long = Math.Floor(thevalues.Min())
                     ' When the spread is under 2.5, interv rounds to 0. For example, maxx 3 and
                     ' minn 2 give 1 / 5 = 0.2, which becomes 0.
                     Dim interv As Long = (maxx - minn) / 5
@@ -527,7 +532,7 @@ Public Class ucSelectVariables
             ' instead.
             e.Cancel = True
 
-            VariablesDataGridView.Rows(VariablesDataGridView.CurrentCell.RowIndex).ErrorText = e.Context.ToString + ";" + e.Exception.Message
+            VariablesDataGridView.Rows(e.RowIndex).ErrorText = e.Context.ToString + ";" + e.Exception.Message
         Catch ex As Exception
             Me.Cursor = Cursors.Default
             MessageBox.Show(ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -555,10 +560,11 @@ Public Class ucSelectVariables
 
         VariablesDataGridView.Rows(VariablesDataGridView.CurrentCell.RowIndex).Selected = True
 
-        ' This runs on every key release, even repeated releases on the same row. For example, two
-        ' releases on one row leave Count = 2, and the Sorted handler then restores selection from
-        ' this list instead of from the preview variable.
-        mSelectedVariables.Add(VariablesDataGridView.Rows(VariablesDataGridView.CurrentCell.RowIndex).Cells(1).Value)
+        ' On every key release the list is rebuilt from the rows now selected.
+        mSelectedVariables.Clear()
+        For Each selRow As DataGridViewRow In VariablesDataGridView.SelectedRows
+            mSelectedVariables.Add(selRow.Cells(1).Value)
+        Next
 
         If VariablesDataGridView.CurrentCell.RowIndex > -1 Then
             Dim keyCode = e.KeyCode
@@ -687,11 +693,13 @@ Public Class ucSelectVariables
         filterResults()
     End Sub
     Private Sub filterTextBox_Click(sender As Object, e As EventArgs) Handles filterTextBox.Click
-        ' Each click clears the box, and whatever it held becomes the text filterResults skips.
+        ' A click clears the box only while it shows the placeholder.
         ' Clearing raises TextChanged with "", which shows all rows.
-        grayedText = filterTextBox.Text
-        filterTextBox.Text = ""
-        filterTextBox.ForeColor = Color.Black
+        If filterTextBox.Text.Equals(grayedText) Then
+            grayedText = filterTextBox.Text
+            filterTextBox.Text = ""
+            filterTextBox.ForeColor = Color.Black
+        End If
     End Sub
     Private Sub SelectSeries()
 
@@ -794,9 +802,9 @@ Public Class ucSelectVariables
 
         Dim numCols As Integer = VariablesDataGridView.ColumnCount
 
-        ' This runs on every mouse move while rows are selected. It rebuilds the selection and
-        ' starts a drag whenever the parent returns bytes.
-        If VariablesDataGridView.AllowMultiRowDrag = True Then
+        ' This runs on every mouse move with a button pressed while rows are selected. It rebuilds
+        ' the selection and starts a drag whenever the parent returns bytes.
+        If VariablesDataGridView.AllowMultiRowDrag = True AndAlso e.Button <> MouseButtons.None Then
             Dim currentSeriesColl As New Hashtable
             Dim somestring As String = mDataSetInfo.dsnamespace & "__" & mCurrentEntity & "__"
 
@@ -820,8 +828,7 @@ Public Class ucSelectVariables
                 Dim frmq As BrowseControl = mfrmParent
                 If frmq.PrepareCurrentSelection(currentSeriesColl) Then
                     Dim messag As MessageId
-                    ' Any other button state, including no button during a plain hover, asks for
-                    ' the link form.
+                    ' Any other pressed button asks for the link form.
                     If (e.Button = MouseButtons.Left) Then
                         messag = MessageId.DragSelected
                     Else
