@@ -108,7 +108,7 @@ Public Class NOAADatabase
 	Function SearchByBrowser(browserArgs As Object, ByRef attrNames As String) As Object Implements EViewsAllatia.IDatabase.SearchByBrowser
 		Dim list As New List(Of String)
 		Dim datasetAttrs As New Hashtable
-		Dim f As New frmMain(manager)
+		Using f As New frmMain(manager)
 		Dim result As DialogResult = f.ShowDialog
 		If result = DialogResult.OK Then
 			list = f.mSelectedSeriesIds
@@ -145,6 +145,7 @@ Public Class NOAADatabase
 			' than as an empty result.
 			Throw New System.Runtime.InteropServices.COMException("", -2147220090)
 		End If
+		End Using
 		Return Nothing
 	End Function
 
@@ -161,7 +162,7 @@ Public Class NOAADatabase
 			attr(1, 0) = "freq" : attr(1, 1) = seriesAttrs("freq")
 			attr(2, 0) = "start" : attr(2, 1) = seriesAttrs("start")
 			attr(3, 0) = "end" : attr(3, 1) = seriesAttrs("end")
-			attr(4, 0) = "last_update" : attr(4, 1) = seriesAttrs("end")
+			attr(4, 0) = "last_update" : attr(4, 1) = seriesAttrs("last_update")
 
 			Return True
 		Else

@@ -382,7 +382,7 @@ Public Class clsJsonResponseReader
             For Each stationStartTime As DictionaryEntry In stationStartIndex
                 Dim stationAttributes As New Hashtable
                 stationAttributes.Add("freq", datasetInfo.Item("freq"))
-                stationAttributes.Add("last_update", datasetInfo.Item("last_update"))
+                stationAttributes.Add("last_update", datasetInfo.Item("maxdate"))
                 stationAttributes.Add("description", stationStartTime.Key)
                 stationAttributes.Add("start", startDate)
                 Dim newId As String
