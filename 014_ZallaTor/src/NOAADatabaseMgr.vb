@@ -29,7 +29,7 @@ Public Class NOAADatabaseMgr
 	Function ConfigurePreferences(server As String, username As String, password As String, ByRef prefs As String) As Boolean Implements EViewsAllatia.IDatabaseManager.ConfigurePreferences
 		' The server is stored even if the dialog is then cancelled.
 		mPrefs.ServerURL = server
-		Dim f As New frmPreferences()
+		Using f As New frmPreferences()
 		f.ApiKeyTextBox.Text = mPrefs.APIKey
 		If f.ShowDialog() = DialogResult.OK Then
 			mPrefs.APIKey = f.ApiKeyTextBox.Text
@@ -39,6 +39,7 @@ Public Class NOAADatabaseMgr
 		Else
 			Return False
 		End If
+		End Using
 		Return True
 	End Function
 	Function GetAPIKey() As String
