@@ -187,9 +187,8 @@ Public Class clsJsonResponseReader
                 Dim results1 As Dictionary(Of String, String) = AddMissingData(vFreq, results)
                 Me.ConvertHT_2_ObjectArray(results1, vals, ids)
             Else
-                ' dStartTime and dEndTime hold the bounds of the last slice built above. The CStr
-                ' round trip relies on the current culture parsing its own date format.
-                Dim results1 As Dictionary(Of String, String) = AddAllNAs(vFreq, CStr(dStartTime), CStr(dEndTime))
+                ' The start and end attributes bound the whole requested period.
+                Dim results1 As Dictionary(Of String, String) = AddAllNAs(vFreq, CStr(dataSetInfo.Item("start")), CStr(dataSetInfo.Item("end")))
                 Me.ConvertHT_2_ObjectArray(results1, vals, ids)
             End If
 
@@ -461,15 +460,20 @@ Public Class clsJsonResponseReader
         seriesAttributeInfo.Add("datatype", oId.datatypeID)
 
         'get the dataset information
-        Dim dsInfo As Hashtable = ReadDataSetInfo(oId.datasetID)
+        Dim dsInfo As Hashtable = ReadDataSetInfo(oId.datasetID.ToUpper)
         seriesAttributeInfo.Add("dataset", oId.datasetID)
 
         seriesAttributeInfo.Add("dataset name", dsInfo.Item("name"))
         Dim dsMaxDate As DateTime = Convert.ToDateTime(dsInfo.Item("maxdate"))
 
-        ' fromTime must hold 8 digits as YYYYMMDD. ParseObjectId leaves it empty when the id does
-        ' not end in a date, and Substring then throws.
-        Dim startTime As New DateTime(oId.fromTime.Substring(0, 4), oId.fromTime.Substring(4, 2), oId.fromTime.Substring(6, 2))
+        ' fromTime holds 8 digits as YYYYMMDD. ParseObjectId leaves it empty when the id does
+        ' not end in a date, and the dataset's mindate is used instead.
+        Dim startTime As DateTime
+        If oId.fromTime.Length > 0 Then
+            startTime = New DateTime(oId.fromTime.Substring(0, 4), oId.fromTime.Substring(4, 2), oId.fromTime.Substring(6, 2))
+        Else
+            startTime = Convert.ToDateTime(dsInfo.Item("mindate"))
+        End If
         Dim startDate As String = startTime.ToString("yyyy-MM-dd")
         Dim freq As String = dsInfo.Item("freq")
 
@@ -548,6 +552,19 @@ Public Class clsJsonResponseReader
                 msContents = DownloadData(frmParent, uri2, msContentType, "results for " & seriesAttributeInfo.Item("description"))
 
                 Dim rstListLastObs As List(Of KeyValuePair(Of String, String)) = ParseDataResponse(msContents)
+                If rstListLastObs.Count = 0 Then
+                    ' The window held no records, so the latest record of the whole range is read.
+                    Dim uri3 As String = mPrefs.ServerURL
+                    uri3 += "/data?datasetid=" & seriesAttributeInfo.Item("dataset") &
+                   "&stationid=" & seriesAttributeInfo.Item("description") &
+                   "&datatypeid=" & seriesAttributeInfo.Item("datatype") &
+                   "&startdate=" & startTime.ToString("yyyy-MM-dd") &
+                   "&enddate=" & toTime &
+                   "&sortorder=desc" &
+                   "&limit=1"
+                    msContents = DownloadData(frmParent, uri3, msContentType, "results for " & seriesAttributeInfo.Item("description"))
+                    rstListLastObs = ParseDataResponse(msContents)
+                End If
 
                 ' so we need the last date of this list item to use as the end date below
                 Dim endDateTime As DateTime = CDate(rstListLastObs(0).Key)
@@ -721,7 +738,7 @@ Public Class clsJsonResponseReader
 
         If clsDownloadCache.GetContent(vURL1, sContent) Then
             If sContentType IsNot Nothing Then
-                sContentType = clsDownloadCache.GetContentType(vURL)
+                rsContentType = clsDownloadCache.GetContentType(vURL)
             End If
 
             Return sContent
@@ -737,7 +754,7 @@ Public Class clsJsonResponseReader
                 qResult = frmWait.ShowDialog(rfrmParent)
             Else
                 frmWait.StartPosition = FormStartPosition.CenterScreen
-                frmWait.ShowDialog()
+                qResult = frmWait.ShowDialog()
             End If
 
             Dim msErrorMsg As String = frmWait.GetErrorMsg
@@ -745,16 +762,18 @@ Public Class clsJsonResponseReader
             If qResult = DialogResult.Cancel Then
                 sError = "User cancelled"
                 rsErrorMsg = sError
+                frmWait.Dispose()
                 Return sError
             ElseIf qResult = DialogResult.No Then
                 sError = frmWait.GetErrorMsg
                 rsErrorMsg = sError
+                frmWait.Dispose()
                 Return sError
             End If
 
             sContentType = frmWait.GetContentType()
             If sContentType IsNot Nothing Then
-                sContentType = sContentType
+                rsContentType = sContentType
             End If
 
             sContent = frmWait.GetContent()
@@ -769,6 +788,7 @@ Public Class clsJsonResponseReader
             sContentType = frmWait.GetContentType()
             rsContentType = sContentType
         End If
+        frmWait.Dispose()
 
         ' This is reached only after a download that was not cancelled. Later requests with an
         ' identical URL return this content.
