@@ -109,6 +109,7 @@ Public Class frmWait
 
                 ' Error statuses throw WebException here and are reported from the catch below.
                 response = request.GetResponse()
+                mStatusCode = CType(response, HttpWebResponse).StatusCode
 
                 ' Any other status that does not throw, such as 204, still counts as a failure.
                 If CType(response, HttpWebResponse).StatusCode <> HttpStatusCode.OK Then
@@ -136,7 +137,9 @@ Public Class frmWait
                 If e.Response Is Nothing Then
                     msErrorMsg = e.Message
                 Else
+                    mStatusCode = CType(e.Response, HttpWebResponse).StatusCode
                     msErrorMsg = CType(e.Response, HttpWebResponse).StatusDescription
+                    e.Response.Close()
                 End If
             Finally
                 request = Nothing
