@@ -203,6 +203,7 @@ Public Class jobDownloadStationData
                             Else
                                 msErrorMsg = ex.Message
                             End If
+                            Exit Do
 
                         Finally
                             wRequest = Nothing
