@@ -557,6 +557,7 @@ Public Class uoPickDataTypes
                     ' so the same items in a different order do not match.
                     If chChild.mlocationCategoryId.Equals(locationCategoryId) And chChild.datasetId.Equals(datasetId) And String.Join(",", mlocationsList.ToArray).Equals(String.Join(",", chChild.locationIdsList.ToArray)) And String.Join(",", mdataTypesSelectedList.ToArray).Equals(String.Join(",", chChild.dataTypeIdslist.ToArray)) Then
                         mfrmParent.Controls.Remove(child)
+                        child.Dispose()
                         Exit For
                     End If
                 End If
