@@ -149,7 +149,7 @@ Public Class uoPickDataset
     Private Sub StationIdsRichEditBox_KeyUp(sender As Object, e As KeyEventArgs) Handles StationIdsRichEditBox.KeyUp
         ' ShortcutsEnabled is False, so the box's own Ctrl+V does nothing. This appends the
         ' clipboard text at the end instead, wherever the caret is.
-        If e.Control AndAlso e.KeyCode = Keys.V Then
+        If e.Control AndAlso e.KeyCode = Keys.V AndAlso Not StationIdsRichEditBox.ReadOnly Then
             StationIdsRichEditBox.Text += Clipboard.GetText
         End If
     End Sub
@@ -238,6 +238,10 @@ Public Class uoPickDataset
             Dim locationcategoryid As String = ""
             Dim serieIdsList1 As New List(Of KeyValuePair(Of String, String))
             Dim locationcategory As String = LocationCategoriesCB.SelectedItem
+            If locationcategory Is Nothing Then
+                MsgBox("You need to select a location category")
+                Return
+            End If
             If locationcategoriesHT IsNot Nothing Then
                 locationcategoryid = locationcategoriesHT(locationcategory)
             End If
@@ -299,6 +303,9 @@ Public Class uoPickDataset
 
         Dim selectedText As String = DataSetsCB.SelectedItem
         Dim idx As Integer = selectedText.LastIndexOf("-")
+        If idx < 0 Then
+            Return
+        End If
         'Get the dataset id from the name-datasetid
         mDataSetId = selectedText.Substring(idx + 2)
         ' This also runs on the programmatic selection made during loading.
