@@ -80,7 +80,11 @@ Public Class uoPickLocations
 
         ' The list is cleared before the request, so a cancel or error leaves it empty.
         LocationsListBox.Items.Clear()
-        ServerURL &= "/locations?sortfield=name&sortorder=asc&limit=" & Limit.ToString() & "&offset=" & offset & "&locationcategoryid=" & locationCategoryId & "&datasetid=" & datasetId
+        If locationCategoryId.Equals("stations") Then
+            ServerURL &= "/stations?sortfield=name&sortorder=asc&limit=" & Limit.ToString() & "&offset=" & offset & "&datasetid=" & datasetId
+        Else
+            ServerURL &= "/locations?sortfield=name&sortorder=asc&limit=" & Limit.ToString() & "&offset=" & offset & "&locationcategoryid=" & locationCategoryId & "&datasetid=" & datasetId
+        End If
 
         results = parser.DownloadData(mfrmParent, ServerURL, errorText, locationCategoryName, callbackText)
 
@@ -315,6 +319,7 @@ Public Class uoPickLocations
     Private Sub LocationsListBox_ItemCheck(sender As Object, e As ItemCheckEventArgs) Handles LocationsListBox.ItemCheck
         Dim b As Boolean = False
         Dim index As Integer = e.Index
+        If e.NewValue = CheckState.Indeterminate Then Return
         Dim state As CheckState = LocationsListBox.GetItemCheckState(index)
         Dim locationName As String = LocationsListBox.Items.Item(e.Index).ToString
         If selectedLocationsList.Count > 0 Then
@@ -359,9 +364,9 @@ Public Class uoPickLocations
 
         Else
             Dim listOfURLs As New List(Of String)
-            ' Builds one request per page of totalPages as currently set, at offsets 1, 1001, 2001
+            ' Builds one request per page of the unfiltered result count, at offsets 1, 1001, 2001
             ' and so on. Matching is then done here on the names, not by the service.
-            For i As Integer = 1 To totalPages
+            For i As Integer = 1 To (miResultCount + Limit - 1) \ Limit
                 Dim strURL As String = mPrefs.ServerURL
                 If locationCategoryId.Equals("stations") Then
                     strURL &= "/stations?sortfield=name&sortorder=asc&limit=" & Limit.ToString() & "&offset=" & offset & "&datasetid=" & datasetId
@@ -409,6 +414,7 @@ Public Class uoPickLocations
             Return False
         ElseIf result = Windows.Forms.DialogResult.OK Then
             Timer3.Enabled = False
+            Timer3_Tick(Nothing, Nothing)
             If LocationsListBox.Items.Count = 0 Then
                 If FilterTB.TextLength > 0 Then
                     SelectAllCB.Enabled = False
