@@ -275,7 +275,7 @@ Public Class uoPickStationDataTypes
 
         Me.Cursor = Cursors.Default
 
-        UpdateLabel()
+        If mds.Tables.Count > 0 Then UpdateLabel()
 
 
     End Sub
@@ -296,11 +296,13 @@ Public Class uoPickStationDataTypes
         frm2.StartPosition = FormStartPosition.CenterParent
 
         Dim aa As DialogResult = frm2.ShowDialog(Me)
+        frm2.Dispose()
 
         If aa = Windows.Forms.DialogResult.Cancel Then
             Return False
         ElseIf aa = Windows.Forms.DialogResult.OK Then
             Timer3.Enabled = False
+            Timer3_Tick(Timer3, EventArgs.Empty)
 
             Return True
         Else
@@ -366,10 +368,10 @@ Public Class uoPickStationDataTypes
         Dim rv As MsgBoxResult = MsgBoxResult.Ok
         Dim bAtLeastOneChecked As Boolean = False
 
-        ' Only rows bound to the grid (the current page or the filter result) are tested here and
+        ' The ticks are read from the full table, so rows on every page are tested here and
         ' passed on below.
-        For Each row As DataGridViewRow In StationsDataGridView.Rows
-            Dim bChecked As Boolean = row.Cells(0).Value
+        For Each row As DataRow In stationsDataTable.Rows
+            Dim bChecked As Boolean = row.Item("MyCheck")
             If bChecked Then
                 bAtLeastOneChecked = True
                 Exit For
@@ -447,20 +449,22 @@ Public Class uoPickStationDataTypes
 
         Else
             selectedStartDate = datasetloww.ToString("yyyyMMdd")
+            selectedStartDate2 = datasetloww
+            selectedEndDate2 = datasethigh
         End If
 
         ' rv is either the date dialog's DialogResult or the MsgBox result. DialogResult.OK and
         ' MsgBoxResult.Ok share the value 1. rv stays Ok when no dialog is shown.
         If rv = MsgBoxResult.Ok Then
 
-            For Each row As DataGridViewRow In StationsDataGridView.Rows
+            For Each row As DataRow In stationsDataTable.Rows
 
-                Dim bChecked As Boolean = row.Cells(0).Value
+                Dim bChecked As Boolean = row.Item("MyCheck")
                 If bChecked Then
 
-                    Dim stationId As String = row.Cells(1).Value
-                    Dim datatypeId As String = row.Cells(4).Value
-                    Dim locationId As String = row.Cells(3).Value
+                    Dim stationId As String = row.Item("StationId")
+                    Dim datatypeId As String = row.Item("DataTypeId")
+                    Dim locationId As String = row.Item("LocationId")
 
                     ' The name is built as
                     ' stationId.datatypeId.datasetId[.locationId].start[.end]. For example, S1,
@@ -581,7 +585,7 @@ Public Class uoPickStationDataTypes
                 Next
 
                 Dim myAction As Boolean = Not (StationsDataGridView.Rows(e.RowIndex).Cells(0).Value)
-                ToggleCheckbox(myAction)
+                ToggleCheckbox(myAction, e.RowIndex)
             End If
         End If
         UpdateLabel()
@@ -812,8 +816,8 @@ Public Class uoPickStationDataTypes
     End Sub
 
     ''' <summary>
-    ''' A page p past the first covers table indexes (p-1)*Limit+1 through p*Limit, or through the
-    ''' last row on the final page. For example, page 2 imports indexes 1001 to 2000.
+    ''' A page p covers table indexes (p-1)*Limit through p*Limit-1, or through the
+    ''' last row on the final page. For example, page 2 imports indexes 1000 to 1999.
     ''' </summary>
     Private Sub CreateNextPageView(offset As Integer)
 
@@ -826,7 +830,7 @@ Public Class uoPickStationDataTypes
         Dim remainder As Integer = stationsDataTable.Rows.Count Mod Limit
         If remainder > 0 Then totalPagesTemp += 1
         If totalPagesTemp > Me.pageNumber Then
-            desiredrows = Me.pageNumber * Limit
+            desiredrows = Me.pageNumber * Limit - 1
         Else
             desiredrows = stationsDataTable.Rows.Count - 1
         End If
@@ -834,7 +838,7 @@ Public Class uoPickStationDataTypes
         If Me.stationsDataTable.Rows.Count > 0 Then
             Me.dtn.TableName = "Clone"
 
-            For g As Integer = offset To desiredrows
+            For g As Integer = offset - 1 To desiredrows
                 Me.dtn.ImportRow(Me.stationsDataTable.Rows(g))
             Next
 
