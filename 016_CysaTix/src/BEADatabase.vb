@@ -117,7 +117,7 @@ Public Class BEADatabase
     Public Function SearchByBrowser(ByVal browserArgs As Object, ByRef attrNames As String) As Object Implements EViewsAllatia.IDatabase.SearchByBrowser
         ' Modal dialog. On OK its selection becomes the result set that SearchNext walks, one
         ' entry per call.
-        Dim myform As frmMain = New frmMain(mPrefs)
+        Using myform As frmMain = New frmMain(mPrefs)
         If myform.ShowDialog() = DialogResult.OK Then
             searchEnumerator = myform.mSelectedSeries.GetEnumerator()
         Else
@@ -125,6 +125,7 @@ Public Class BEADatabase
             'this tells ev to abort this operation
             Throw New COMException("", -2147220090)
         End If
+        End Using
         ' Results are not returned here. The host collects them through SearchNext.
         Return Nothing
     End Function
