@@ -83,7 +83,7 @@ Public Class FrmJobProgress
     ''' </summary>
     Private Sub Timer2_Tick(sender As Object, e As EventArgs) Handles Timer2.Tick
 
-        ProgressBar1.Value = mProgressCount
+        ProgressBar1.Value = Math.Min(mProgressCount, ProgressBar1.Maximum)
         ProgressLabel.Text = msProgressString
 
         If mbDone Then
