@@ -108,7 +108,7 @@ Public Class jobDownloadData
 
                 If DirectCast(response, HttpWebResponse).StatusCode <> HttpStatusCode.OK Then
                     msErrorMsg = "Could not get response object"
-                    Exit Sub
+                    Exit Try
                 End If
                 If response Is Nothing Then
                     msErrorMsg = "Could not get response object"
@@ -141,6 +141,7 @@ Public Class jobDownloadData
                 ' reports the exception message.
                 If Not wwe.Response Is Nothing Then
                     msErrorMsg = DirectCast(wwe.Response, HttpWebResponse).StatusDescription
+                    wwe.Response.Close()
                 Else
                     msErrorMsg = wwe.Message
                 End If
