@@ -60,7 +60,7 @@ Public Class jobDownloadOptions
             Dim dskey As String
 
             sUrl = mPrefs.ServerURL + "?UserID=" + mPrefs.APIKey + "&method=GetParameterValues" +
-                    "&datasetname=" + mdsInfo.dsName + "&ParameterName=" & oItem & "&resultformat=json"
+                    "&datasetname=" + Uri.EscapeDataString(mdsInfo.dsName) + "&ParameterName=" & Uri.EscapeDataString(CStr(oItem)) & "&resultformat=json"
 
             wiCurrentWorkUnit += 1
 
@@ -167,6 +167,7 @@ Public Class jobDownloadOptions
                 Catch wwe As WebException
                     If Not wwe.Response Is Nothing Then
                         msErrorMsg = DirectCast(wwe.Response, HttpWebResponse).StatusDescription
+                        wwe.Response.Close()
                     Else
                         msErrorMsg = wwe.Message
                     End If
