@@ -84,9 +84,7 @@ Public Class FrmJobProgress
 
     Private Sub Timer2_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer2.Tick
 
-        ' Updates beyond the last announced unit count exceed Maximum and make this assignment
-        ' throw.
-        Me.ProgressBar1.Value = mProgressCount
+        Me.ProgressBar1.Value = Math.Min(mProgressCount, Me.ProgressBar1.Maximum)
         Me.ProgressLabel.Text = msProgressString
         If mbDone Then
             Me.Timer2.Enabled = False
