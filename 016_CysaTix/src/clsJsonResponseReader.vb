@@ -665,7 +665,7 @@ Public Class clsJsonResponseReader
     Public Function GetDataSetParameters(dsetName As String) As SortedList
         Dim paramList As SortedList = Nothing
         Dim url As String = Me.mPrefs.ServerURL & "?UserID=" & Me.mPrefs.APIKey &
-                "&method=getparameterlist&datasetname=" & dsetName & "&resultformat=json"
+                "&method=getparameterlist&datasetname=" & Uri.EscapeDataString(dsetName) & "&resultformat=json"
         Dim sResp As String = ""
         Dim sErr As String = ""
         Dim contType As String = "" ' No content type expected

@@ -84,7 +84,7 @@ Public Class frmParameteroptions
         ''added 9/27/2018 to try out the get filtered parameter values instead of the entire parameter values list
         ''this should get just the dimension options though for the get everything one
         sURL = mPrefs.ServerURL & "?UserID=" & mPrefs.APIKey & "&method=GetParameterValuesFiltered" &
-            "&datasetname=" & msDatasetName & "&TargetParameter=" & mParam.parameterName & "&" & mlastFilters & "&resultformat=json"
+            "&datasetname=" & Uri.EscapeDataString(msDatasetName) & "&TargetParameter=" & Uri.EscapeDataString(mParam.parameterName) & "&" & mlastFilters & "&resultformat=json"
         sJson = parser.DownloadData(mfrmParent, sURL, sErrText, "Parameter Values", source)
         ' DownloadData signals a cancel by returning this exact text. Nothing is loaded then and
         ' the timer is not started.
@@ -100,7 +100,7 @@ Public Class frmParameteroptions
             ''   so need to get all the parameters for this api
             If APIErrInfo IsNot Nothing Then
                 sURL = mPrefs.ServerURL & "?UserID=" & mPrefs.APIKey & "&method=GetParameterValues" &
-                "&datasetname=" & msDatasetName & "&ParameterName=" & mParam.parameterName & "&resultformat=json"
+                "&datasetname=" & Uri.EscapeDataString(msDatasetName) & "&ParameterName=" & Uri.EscapeDataString(mParam.parameterName) & "&resultformat=json"
                 sJson = parser.DownloadData(mfrmParent, sURL, sErrText, "Parameter Values", source)
                 If sJson.Equals("User cancelled") Then
                     Exit Sub

@@ -107,9 +107,9 @@ Public Class frmPickDatasetParameters
 
         Dim selected As New Hashtable
         For Each combination As String() In New BuildSeriesList().Combine(choices.ToArray())
-            Dim url As String = mPrefs.ServerURL & "?UserID=" & mPrefs.APIKey & "&method=GetData&datasetname=" & mdsInfo.dsName
+            Dim url As String = mPrefs.ServerURL & "?UserID=" & mPrefs.APIKey & "&method=GetData&datasetname=" & Uri.EscapeDataString(mdsInfo.dsName)
             For i As Integer = 0 To names.Count - 1
-                url &= "&" & names(i) & "=" & combination(i)
+                url &= "&" & Uri.EscapeDataString(names(i)) & "=" & combination(i)
             Next
             url &= "&Year=ALL&resultformat=json"
 
