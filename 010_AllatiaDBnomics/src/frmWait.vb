@@ -91,6 +91,7 @@ Public Class frmWait
 				reqFTP.Method = "GET"
 				reqFTP.KeepAlive = False
 				response = reqFTP.GetResponse
+				mStatusCode = CType(response, HttpWebResponse).StatusCode
 
 				' Any status other than 200, even another 2xx code, ends with an error message and
 				' no content.
@@ -116,7 +117,9 @@ Public Class frmWait
 				' HTTP error responses carry a status description, and other failures carry only
 				' the exception message.
 				If Not webex.Response Is Nothing Then
+					mStatusCode = CType(webex.Response, HttpWebResponse).StatusCode
 					msErrorMsg = CType(webex.Response, HttpWebResponse).StatusDescription
+					webex.Response.Close()
 				Else
 					msErrorMsg = webex.Message
 				End If
