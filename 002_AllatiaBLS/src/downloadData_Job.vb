@@ -167,6 +167,7 @@ Public Class DownloadData_Job
                         ' the exception text.
                         If (ex.Response IsNot Nothing) Then
                             msErrorMsg = CType(ex.Response, HttpWebResponse).StatusDescription
+                            ex.Response.Close()
                         Else
                             msErrorMsg = ex.Message
                         End If

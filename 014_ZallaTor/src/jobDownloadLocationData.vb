@@ -140,6 +140,7 @@ Public Class jobDownloadLocationData
                             ' msErrorMsg is overwritten on each failure, so only the last failed
                             ' URL's message is kept.
                             msErrorMsg = CType(ex.Response, HttpWebResponse).StatusDescription
+                            ex.Response.Close()
                         Else
                             msErrorMsg = ex.Message
                         End If

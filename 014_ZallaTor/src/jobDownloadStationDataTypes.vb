@@ -214,6 +214,7 @@ Public Class jobDownloadStationDataTypes
                     If ex.Response IsNot Nothing Then
                         ' The loop continues with the next location after a failed request.
                         msErrorMsg = CType(ex.Response, HttpWebResponse).StatusDescription
+                        ex.Response.Close()
                     Else
                         msErrorMsg = ex.Message
                     End If
