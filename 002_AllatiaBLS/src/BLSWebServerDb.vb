@@ -80,7 +80,7 @@ Public Class BLSWebServerDb
     ''' set that SearchNext walks; Cancel tells the host to abort.
     ''' </summary>
     Public Function SearchByBrowser(ByVal browserArgs As Object, ByRef attrNames As String) As Object Implements EViewsAllatia.IDatabase.SearchByBrowser
-        Dim dlg As New frmEnterSeriesIds
+        Using dlg As New frmEnterSeriesIds
         If dlg.ShowDialog() <> DialogResult.OK Then
             Throw New COMException("", -2147220090)
         End If
@@ -91,6 +91,7 @@ Public Class BLSWebServerDb
             selected(id) = parser.GetSeriesAttributes(id, coll)
         Next
         searchEnumerator = selected.GetEnumerator()
+        End Using
         Return Nothing
     End Function
 

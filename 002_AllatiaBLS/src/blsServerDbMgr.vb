@@ -37,7 +37,7 @@ Public Class BlsServerDbMgr
     ''' in prefs in the "name:value" form that SetPreferences parses back.
     ''' </summary>
     Public Function ConfigurePreferences(server As String, username As String, password As String, ByRef prefs As String) As Boolean Implements IDatabaseManager.ConfigurePreferences
-        Dim dlg As New ServerPreferencesDialog
+        Using dlg As New ServerPreferencesDialog
 
         dlg.ApiKeyTextBox.Text = defaultApiKey
 
@@ -53,6 +53,7 @@ Public Class BlsServerDbMgr
         Else
             Return False
         End If
+        End Using
     End Function
 
     Public Function CopyDb(srcDatabaseId As String, destDatabaseId As String, server As String, username As String, password As String, overwrite As Boolean) As Boolean Implements IDatabaseManager.CopyDb

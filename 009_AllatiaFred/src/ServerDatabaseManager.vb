@@ -43,7 +43,7 @@ Public Class ServerDatabaseManager
     End Sub
 
     Public Function ConfigurePreferences(ByVal server As String, ByVal username As String, ByVal password As String, ByRef prefs As String) As Boolean Implements IDatabaseManager.ConfigurePreferences
-        Dim dialog As New ServerPreferencesDialog()
+        Using dialog As New ServerPreferencesDialog()
         dialog.ApiKeyTextBox.Text = defaultApiKey
         If dialog.ShowDialog() = DialogResult.OK Then
             defaultApiKey = Trim(dialog.ApiKeyTextBox.Text)
@@ -52,6 +52,7 @@ Public Class ServerDatabaseManager
         Else
             Return False
         End If
+        End Using
     End Function
 
     ''' <summary>

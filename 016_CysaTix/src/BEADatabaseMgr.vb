@@ -47,7 +47,7 @@ Imports EViewsAllatia
         ' The server is stored before the dialog, so it is kept even if the user cancels.
         mPrefs.ServerURL = server
 
-        Dim apiDlg As frmPreferences = New frmPreferences
+        Using apiDlg As frmPreferences = New frmPreferences
         apiDlg.ApiKeyTextBox.Text = mPrefs.APIKey
 
         If apiDlg.ShowDialog() = DialogResult.OK Then
@@ -59,6 +59,7 @@ Imports EViewsAllatia
         Else
             Return False
         End If
+        End Using
     End Function
 
     Public Function GetAPIKey() As String
