@@ -106,12 +106,15 @@ Public Class TradingEconomicsTests
         Dim db = Open("client not-a-key")
         Assert.Throws(Of COMException)(Sub() Read(db, "DEUCPI_Monthly", Nothing))
 
-        ' First OK with an empty key: a message asks for one and the dialog stays; then a key.
+        ' The dialog shows the saved key without its prefix. First OK with an empty key: a message
+        ' asks for one and the dialog stays; then a key.
+        Dim shown As String = Nothing
         Dim steps As New Queue(Of Func(Of Boolean))
         Dim dialog As Func(Of Form) = Function() Application.OpenForms.OfType(Of ServerPreferencesDialog).FirstOrDefault(Function(f) f.Visible)
         Dim prompt As Func(Of Form) = Function() Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Visible AndAlso Not TypeOf f Is ServerPreferencesDialog)
         steps.Enqueue(Function()
                           If dialog() Is Nothing Then Return False
+                          shown = Find(Of TextBox)(dialog(), "ApiKeyTextBox").Text
                           Find(Of TextBox)(dialog(), "ApiKeyTextBox").Text = " "
                           dialog().BeginInvoke(New MethodInvoker(Sub() Find(Of Button)(dialog(), "OKButton").PerformClick()))
                           Return True
@@ -137,6 +140,7 @@ Public Class TradingEconomicsTests
             ok = mgr.ConfigurePreferences(Server, "", "", prefs)
         End Using
         Assert.Equal(0, steps.Count)
+        Assert.Equal("not-a-key", shown)
         Assert.True(ok)
         Assert.Equal(Key, prefs)
 
@@ -199,5 +203,9 @@ Public Class TradingEconomicsTests
             Assert.Equal("Germany Share Index", Attribute(selected("DEUIND:IND_Daily"), "description"))
             Assert.Equal(17937.0, reads("DEUIND:IND_Daily")("03/15/2024"))
         End Using
+
+        ' A wildcard search hands over nothing, and the walk ends at once.
+        db.SearchByAttributes("*", "")
+        Assert.False(db.SearchNext(Nothing, Nothing))
     End Sub
 End Class
