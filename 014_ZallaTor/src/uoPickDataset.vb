@@ -223,6 +223,7 @@ Public Class uoPickDataset
                         uoPickDataType.datasetId.Equals(mDataSetId) And
                         String.Join(",", uoPickDataType.mlocationsList.ToArray).Equals(String.Join(",", locationList.ToArray)) Then
                         mfrmParent.Controls.Remove(ctl)
+                        ctl.Dispose()
                         Exit For
                     End If
                 End If
@@ -254,6 +255,7 @@ Public Class uoPickDataset
                     If uoPickLocation.locationCategoryId.Equals(locationcategoryid) And
                         uoPickLocation.datasetId.Equals(mDataSetId) Then
                         mfrmParent.Controls.Remove(ctl)
+                        ctl.Dispose()
                         Exit For
                     End If
                 End If

@@ -300,6 +300,7 @@ Public Class uoPickLocations
                     ' Exit For must follow Remove, because continuing to enumerate Controls after
                     ' changing it would throw.
                     mfrmParent.Controls.Remove(frm)
+                    frm.Dispose()
                     Exit For
                 End If
             End If
