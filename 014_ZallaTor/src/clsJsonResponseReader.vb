@@ -707,6 +707,7 @@ Public Class clsJsonResponseReader
             Dim frm As New FrmJobProgress(rJob)
             frm.StartPosition = FormStartPosition.CenterParent
             qResult = frm.ShowDialog(frmParent)
+            frm.Dispose()
         Else
             rJob.DownloadTask(Nothing)
         End If

@@ -134,6 +134,7 @@ Public Class uoPickDataTypes
         Dim frmProg As New FrmJobProgress(rJob)
         frmProg.StartPosition = FormStartPosition.CenterParent
         Dim rDialogResult As Windows.Forms.DialogResult = frmProg.ShowDialog(Me)
+        frmProg.Dispose()
         Desc2Label.Text = "Showing all available data types for the specified " & LCase(clsUtil.MakePluralLocationCategoryName(locationCategoryName)) & "."
 
         Me.Text = "Filter Data Types (Total Count= " & mColl.Count & " )"

@@ -411,6 +411,7 @@ Public Class uoPickLocations
         ' Returns True only when the "No Results found" line is shown. Cancel and every other
         ' outcome return False.
         result = frmJobProgress1.ShowDialog(Me)
+        frmJobProgress1.Dispose()
         If result = Windows.Forms.DialogResult.Cancel Then
             Return False
         ElseIf result = Windows.Forms.DialogResult.OK Then
