@@ -196,6 +196,9 @@ Public Class uoPickDataset
 
         Dim selectedText As String = DataSetsCB.SelectedItem
         Dim idx As Integer = selectedText.LastIndexOf("-")
+        If idx < 0 Then
+            Return
+        End If
         Dim datasethumanStr As String = selectedText.Substring(0, idx)
         Dim datasetkey As String = selectedText.Substring(idx + 2)
 
