@@ -74,6 +74,27 @@ Public Class NoaaDatabaseTests
     End Sub
 
     <Fact>
+    Public Sub AttributesAreReadForALowerCaseDatasetNoDateOrAnEndPastTheData()
+        Dim attr As Object = Nothing
+        Dim db = OpenDb("ApiKey:k")
+        db.ReadObjectAttributes("GHCND:USW00094789.TMAX.ghcnd.20200101", "", attr)
+        Assert.Equal("Daily Summaries", Attribute(attr, "dataset name"))
+        db.ReadObjectAttributes("GHCND:USW00094789.TMAX.GHCND.FIPS:36", "", attr)
+        Assert.Equal("2019-12-02T00:00:00", Attribute(attr, "start"))
+        db.ReadObjectAttributes("GHCND:USW00094789.TMAX.GHCND.20200101.20230101", "", attr)
+        Assert.Equal("2021-01-31T00:00:00", Attribute(attr, "end"))
+    End Sub
+
+    <Fact>
+    Public Sub PeriodWithoutDataIsReadAsNAFromItsStartToItsEnd()
+        Dim attr As Object = Nothing, vals As Object = Nothing, ids As Object = Nothing
+        OpenDb("ApiKey:k").ReadObject("GHCND:USW00094728.PRCP.GHCND.20100101.20111231", "", attr, vals, ids)
+        Assert.Equal(730, ids.Length)
+        Assert.Equal("01/01/2010 00:00:00", ids(0))
+        Assert.True(Double.IsNaN(vals(729)))
+    End Sub
+
+    <Fact>
     Public Sub DataTypeIdsWithDigitsAreRead()
         Dim attr As Object = Nothing
         OpenDb("ApiKey:k").ReadObjectAttributes("GHCND:USW00094728.WT01.GHCND.20191201", "", attr)
