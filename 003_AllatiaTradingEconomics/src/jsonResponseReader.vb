@@ -1109,7 +1109,7 @@ Public Class jsonResponseReader
         rsErrorMsg = ""
         If clsDownloadCache.GetContent(serverURL, vDataString) = True Then
             If Not vContentType Is Nothing Then
-                vContentType = clsDownloadCache.GetContentType(vURL)
+                rsContentType = clsDownloadCache.GetContentType(vURL)
             End If
 
             Return vDataString
@@ -1117,7 +1117,7 @@ Public Class jsonResponseReader
 
         ' The registration key goes to the dialog, not into the URL, so it is not part of the
         ' cache key.
-        Dim frmDownloading As frmWait = New frmWait(vDisplayMessage, vURL, registrationKey)
+        Using frmDownloading As frmWait = New frmWait(vDisplayMessage, vURL, registrationKey)
         ' The service takes the stored "client KEY" text as its Authorization header.
         frmDownloading.KeyHeader = "Authorization"
         Dim rlt As DialogResult = DialogResult.OK
@@ -1144,12 +1144,14 @@ Public Class jsonResponseReader
             Return vDataString
         Else
             vContentType = frmDownloading.GetContentType()
+            rsContentType = vContentType
 
             vDataString = frmDownloading.GetContent()
             clsDownloadCache.AddFile(serverURL, vDataString, vContentType)
 
             Return vDataString
         End If
+        End Using
 
     End Function
 

@@ -737,7 +737,7 @@ Public Class jsonResponseReader
 
         ' Create the waiting window and show it
         ' We need to use a new thread to do the actual downloading
-        Dim wForm As New frmWait(vDisplayMessage, vURL)
+        Using wForm As New frmWait(vDisplayMessage, vURL)
         Dim wResult As DialogResult = DialogResult.OK
 
         If rfrmParent IsNot Nothing Then
@@ -787,6 +787,7 @@ Public Class jsonResponseReader
             Return wResponseText
 
         End If
+        End Using
 
     End Function
 

@@ -44,11 +44,11 @@ Public Class clsJsonResponseReader
         Dim sCacheKey As String = vURL
         'Check vcache first
         If clsDownloadCache.GetContent(sCacheKey, sContent) Then
-            If Not contType Is Nothing Then contType = clsDownloadCache.GetContentType(vURL)
+            If Not contType Is Nothing Then rsContentType = clsDownloadCache.GetContentType(vURL)
             Return sContent
         End If
 
-        Dim frmWaitR As New frmWait(vDisplayMessage, vURL, Me.mPrefs.APIKey)
+        Using frmWaitR As New frmWait(vDisplayMessage, vURL, Me.mPrefs.APIKey)
         Dim rBtn As DialogResult = DialogResult.OK
         If frmMain.sbDisplayed Then
             ' show the dialog with no model
@@ -57,7 +57,7 @@ Public Class clsJsonResponseReader
                 rBtn = frmWaitR.ShowDialog(DirectCast(rfrmParent, IWin32Window))
             Else
                 frmWaitR.StartPosition = FormStartPosition.CenterScreen
-                frmWaitR.ShowDialog()
+                rBtn = frmWaitR.ShowDialog()
             End If
 
             errStr = frmWaitR.GetErrorMsg
@@ -77,7 +77,7 @@ Public Class clsJsonResponseReader
             End If
 
             contType = frmWaitR.GetContentType()
-            If Not contType Is Nothing Then contType = contType
+            If Not contType Is Nothing Then rsContentType = contType
             sContent = frmWaitR.GetContent
         Else
             ' Download synchronous
@@ -87,8 +87,10 @@ Public Class clsJsonResponseReader
 
             frmWaitR.DownloadTask1(inputParams)
             sContent = frmWaitR.GetContent
-            rsContentType = (contType = frmWaitR.GetContentType)
+            contType = frmWaitR.GetContentType
+            rsContentType = contType
         End If
+        End Using
 
         'Add the downloaded file to the vcache
         clsDownloadCache.AddFile(sCacheKey, sContent, contType)
