@@ -345,7 +345,7 @@ Public Class FredParser_v2
     Else
       Dim pos5 As Integer = unitsShort.IndexOf(" Chn. ")
       If pos5 >= 0 Then
-        unitsShort = Left(unitsShort, pos5 - 1) & Mid(unitsShort, pos5 + 5)
+        unitsShort = Left(unitsShort, pos5) & Mid(unitsShort, pos5 + 6)
       End If
     End If
 
