@@ -1112,7 +1112,7 @@ Public Class FredParser_v2
       limitExceeded = True
 
       Dim tag As FredTagGroupInfo = TagGroupLookup(groupId)
-      c.Sort(New tagComparer(tag.tagSortField, True))
+      If Len(tag.tagSortField) > 0 Then c.Sort(New tagComparer(tag.tagSortField, True))
 
       c.RemoveRange(itemLimit, c.Count - itemLimit)
 
