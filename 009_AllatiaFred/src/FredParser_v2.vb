@@ -111,9 +111,7 @@ Public Class FredParser_v2
   ''' </summary>
   Public Function ReadErrorReply(content() As Byte, ByRef errorCode As Integer, ByRef errorMessage As String) As Boolean
     Try
-      ' Bytes above 127 decode as "?", so non-ASCII text in any reply read this way is not
-      ' preserved.
-      Dim json As String = ASCII.GetString(content)
+      Dim json As String = UTF8.GetString(content)
       Dim obj As JObject = JObject.Parse(json)
       errorCode = obj.Item("error_code")
       errorMessage = obj.Item("error_message")
@@ -144,7 +142,7 @@ Public Class FredParser_v2
     Dim rc As Boolean = False
 
     Try
-      Dim json As String = ASCII.GetString(content)
+      Dim json As String = UTF8.GetString(content)
       Dim obj As JObject = JObject.Parse(json)
       Dim arr As JToken = obj.Item("seriess")
       If arr.Type = JTokenType.Array Then
@@ -424,7 +422,7 @@ Public Class FredParser_v2
 
   Public Function ReadSeriesObservationsReply(content() As Byte) As Boolean
     Try
-      Dim json As String = ASCII.GetString(content)
+      Dim json As String = UTF8.GetString(content)
       Dim obj As JObject = JObject.Parse(json)
       Dim arr As JToken = obj.Item("observations")
       If arr.Type = JTokenType.Array Then
@@ -487,7 +485,7 @@ Public Class FredParser_v2
 
   Public Function ReadSeriesVintagesReply(content() As Byte, ByRef updates() As String) As Boolean
     Try
-      Dim json As String = ASCII.GetString(content)
+      Dim json As String = UTF8.GetString(content)
       Dim obj As JObject = JObject.Parse(json)
       Dim arr As JToken = obj.Item("vintage_dates")
       If arr.Type = JTokenType.Array Then
@@ -517,7 +515,7 @@ Public Class FredParser_v2
 
   Public Function ReadReleaseDatesReply(content() As Byte, ByRef updates() As String) As Boolean
     Try
-      Dim json As String = ASCII.GetString(content)
+      Dim json As String = UTF8.GetString(content)
       Dim obj As JObject = JObject.Parse(json)
       Dim arr As JToken = obj.Item("release_dates")
       If arr.Type = JTokenType.Array Then
@@ -547,7 +545,7 @@ Public Class FredParser_v2
     Dim c As Integer = 0
     Try
       Dim arr As JToken
-      Dim json As String = ASCII.GetString(content)
+      Dim json As String = UTF8.GetString(content)
       Dim obj As JObject = JObject.Parse(json)
       arr = obj.Item("categories")
       ' rc is set before the loop and exceptions are swallowed, so a failure partway through
@@ -633,7 +631,7 @@ Public Class FredParser_v2
 
   Public Function ReadChildSeriesReply(content() As Byte, parentId As Integer) As Boolean
     Try
-      Dim json As String = ASCII.GetString(content)
+      Dim json As String = UTF8.GetString(content)
       Dim obj As JObject = JObject.Parse(json)
       Dim arr As JToken = obj.Item("seriess")
       If arr.Type = JTokenType.Array Then
@@ -649,7 +647,7 @@ Public Class FredParser_v2
     Dim rc As Boolean = False
     Try
       Dim arr As JToken
-      Dim json As String = ASCII.GetString(content)
+      Dim json As String = UTF8.GetString(content)
       Dim obj As JObject = JObject.Parse(json)
       arr = obj.Item("sources")
       If arr.Type = JTokenType.Array Then
@@ -697,7 +695,7 @@ Public Class FredParser_v2
     Dim rc As Boolean = False
     Try
       Dim arr As JToken
-      Dim json As String = ASCII.GetString(content)
+      Dim json As String = UTF8.GetString(content)
       Dim obj As JObject = JObject.Parse(json)
       arr = obj.Item("releases")
       If arr.Type = JTokenType.Array Then
@@ -745,7 +743,7 @@ Public Class FredParser_v2
     Dim rc As Boolean = False
     Try
       Dim arr As JToken
-      Dim json As String = ASCII.GetString(content)
+      Dim json As String = UTF8.GetString(content)
       Dim obj As JObject = JObject.Parse(json)
       arr = obj.Item("release_dates")
       If arr.Type = JTokenType.Array Then
@@ -1147,7 +1145,7 @@ Public Class FredParser_v2
     Dim rc As Boolean = False
     Try
       Dim arr As JToken
-      Dim json As String = ASCII.GetString(content)
+      Dim json As String = UTF8.GetString(content)
       Dim obj As JObject = JObject.Parse(json)
       arr = obj.Item("tags")
       If arr.Type = JTokenType.Array Then
