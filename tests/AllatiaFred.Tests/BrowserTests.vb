@@ -78,6 +78,7 @@ Public Class BrowserTests
         Pick("10", "Open")
         Pick("18", "Open")
         Assert.Equal({"GDP", "GDPC1", "GDPDEF"}, Rows())
+        Assert.Equal("Real Gross Domestic Product (Q,SAAR,Bil. of 2017 $)", list.Items("GDPC1").Text)
 
         picker.Value = New Date(2024, 2, 1)
         Pick("GDPC1", "Open")

@@ -107,4 +107,12 @@ Public Class FredDatabaseTests
         db.SearchByAttributes("UNRATE?@20231210|", "description,freq")
         Assert.Equal({"UNRATE@20231210 Monthly", "UNRATENSA@20231210 Monthly"}, Walk(db))
     End Sub
+
+    <Fact>
+    Public Sub SeriesNamesOutsideAsciiKeepTheirLetters()
+        Dim parser As New FredParser_v2(), attr As Object = Nothing
+        Assert.True(parser.ReadSeriesAttributesReply(Text.Encoding.UTF8.GetBytes("{""seriess"":[{""id"":""X"",""title"":""Índice São Paulo"",""frequency"":""Monthly"",""units_short"":""%"",""last_updated"":""2024-01-12 07:44:02-06""}]}")))
+        parser.ReadSeriesAttributesFromCache(attr)
+        Assert.Equal("Índice São Paulo", Attribute(attr, "description"))
+    End Sub
 End Class
