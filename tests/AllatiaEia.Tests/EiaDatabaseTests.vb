@@ -164,6 +164,12 @@ Public Class EiaDatabaseTests
         db = OpenServer()
         Using form = ShowBrowser()
             Assert.Equal({"Search By", "Electricity", "Petroleum"}, Rows())
+            Dim list = Find(Of ListView)("ChildListView")
+            Assert.Equal("Category Id: 1", list.Items("1").ToolTipText)
+            ' the search entry is no series to open
+            list.Items("Search By").Selected = True
+            list.ContextMenuStrip.Items("OpenToolStripMenuItem2").PerformClick()
+            Assert.DoesNotContain(MessageId.PreviewSelected, messages)
             ClickRows("ChildListView", "Electricity")
             ClickRows("ChildListView", "Net generation")
             Assert.Equal({"..", "Net generation : all fuels : United States : all sectors : annual",
@@ -292,5 +298,31 @@ Public Class EiaDatabaseTests
         Finally
             File.Delete(bulk)
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub FileDatabaseCountsDuplicateCategoriesAndRereadsAnHourlySeriesAfterItsAttributes()
+        Dim bulk = Path.GetTempFileName()
+        Dim category = "{""category_id"":""7"",""parent_category_id"":""0"",""name"":""Demand"",""childseries"":[""EBA.US.D.HL""]}"
+        File.WriteAllText(bulk, "{""series_id"":""EBA.US.D.HL"",""name"":""Demand"",""f"":""HL"",""start"":""20180613T05-05"",""end"":""20180613T06-05"",""data"":[[""20180613T06-05"",2],[""20180613T05-05"",1]]}" & vbLf & category & vbLf & category & vbLf)
+        Try
+            Dim mgr As IDatabaseManager = New FileDatabaseManager()
+            mgr.GetAttributes(Client)
+            db = mgr.OpenDb(bulk, OpenCreateMode.OC_OPEN, ReadWriteMode.ReadOnly, "", "", "")
+            Assert.EndsWith("1 duplicate categories found", CStr(db.GetAttributes()(0, 1)))
+            Dim attr As Object = Nothing
+            Assert.Equal({"2018-06-13 11:00 2", "2018-06-13 10:00 1"}, Read("EBA.US.D.HL", attr))
+            db.ReadObjectAttributes("EBA.US.D.HL", "", attr)
+            Assert.Equal("2018-06-13 10:00", Attribute(attr, "start"))
+            db.Close()
+        Finally
+            File.Delete(bulk)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub KeywordSearchReplyKeepsNamesOutsideAscii()
+        Dim reply = Text.Encoding.UTF8.GetBytes("{""response"":{""numFound"":1,""docs"":[{""series_id"":""X"",""name"":[""Québec"",""coal""]}]}}")
+        Assert.Equal("Québec coal ", New EiaParser(New JsonReader()).ParseSeriesByKeywordSearch(reply, 10, 0, 0)("X"))
     End Sub
 End Class
