@@ -197,8 +197,8 @@ Public Class ucSearchSeries
                 SelectionsLabel.Text = "Showing results: " & CStr(offset) & " to " & CStr(totalFound)
             End If
         Else
-            ' The first page always reports 1 to 15.
-            SelectionsLabel.Text = "Showing results: " & CStr(offset + 1) & " to " & CStr(mLimit)
+            ' The first page reports 1 to 15, or to the total found when fewer.
+            SelectionsLabel.Text = "Showing results: " & CStr(offset + 1) & " to " & CStr(Math.Min(mLimit, totalFound))
         End If
 
 
@@ -399,9 +399,10 @@ Public Class ucSearchSeries
         Timer1.Enabled = True
     End Sub
     Private Sub NextPage_Click(sender As Object, e As EventArgs) Handles NextPage.Click
-        ' TotalPagesTB must hold a plain integer here, which is why Timer1_Tick leaves only the
-        ' page number in it.
-        mPageNumber = TotalPagesTB.Text
+        ' A plain integer in TotalPagesTB sets the page, which is why Timer1_Tick leaves only the
+        ' page number in it; other text keeps the current page.
+        Dim typedPage As Integer
+        If Integer.TryParse(TotalPagesTB.Text, typedPage) Then mPageNumber = typedPage
         If mPageNumber < mTotalPages Then
             ' Moving from page 2 to page 3 with 15 per page gives offset 2 * 15 + 1 = 31, the
             ' first result of page 3 counted from 1.
@@ -413,7 +414,8 @@ Public Class ucSearchSeries
         Timer1.Enabled = True
     End Sub
     Private Sub PreviousPage_Click(sender As Object, e As EventArgs) Handles PreviousPage.Click
-        mPageNumber = TotalPagesTB.Text
+        Dim typedPage As Integer
+        If Integer.TryParse(TotalPagesTB.Text, typedPage) Then mPageNumber = typedPage
         If mPageNumber > 1 Then
             mPageNumber = mPageNumber - 1
             If mPageNumber = 1 Then
