@@ -176,6 +176,10 @@ Public Class DBnomicsTests
                             Return datasets IsNot Nothing AndAlso Find(Of DataGridView)(datasets, "ResultsGridView").RowCount = 1
                         End Function, "datasets")
                 Assert.Equal("1 datasets found", Find(Of Label)(datasets, "TotalFoundLabel").Text)
+                Assert.Equal("Showing results: 1 to 1", Find(Of Label)(datasets, "SelectionsLabel").Text)
+                ' A page box that holds no number leaves the page as it is.
+                Find(Of TextBox)(datasets, "TotalPagesTB").Text = ""
+                Find(Of Button)(datasets, "NextPage").PerformClick()
                 Find(Of Button)(datasets, "btnNext").PerformClick()
 
                 Dim series As ucSearchSeries = Nothing
@@ -188,6 +192,7 @@ Public Class DBnomicsTests
                         End Function, "series and dimension lists")
                 Assert.Equal("16 series matching your search found", Find(Of Label)(series, "TotalFoundLabel").Text)
                 Assert.Equal("(Total pages: 2)", Find(Of Label)(series, "TotalPagesLbl").Text)
+                Find(Of TextBox)(series, "TotalPagesTB").Text = ""
                 Find(Of Button)(series, "NextPage").PerformClick()
                 WaitFor(Function() grid.RowCount = 1, "page 2")
                 Assert.Equal({"A.FR.PCPI_IX"}, Codes(grid))
@@ -204,6 +209,7 @@ Public Class DBnomicsTests
                 Check(series, "FREQ", "M - Monthly")
                 WaitFor(Function() grid.RowCount = 2, "France, monthly")
                 Assert.Equal({"M.FR.PCPIF_IX", "M.FR.PCPI_IX"}, Codes(grid).OrderBy(Function(c) c, StringComparer.Ordinal))
+                Assert.Equal("Showing results: 1 to 2", Find(Of Label)(series, "SelectionsLabel").Text)
 
                 For Each row As DataGridViewRow In grid.Rows
                     row.Selected = True
@@ -227,10 +233,19 @@ Public Class DBnomicsTests
                             main = Screen(Of ucDBNomicsMain)(browser)
                             Return main IsNot Nothing AndAlso Find(Of DataGridView)(main, "ProvidersGridView").RowCount = 2
                         End Function, "providers")
+                ' Next on a search that found no dataset stays on the empty list; Back leads to a new search.
+                Find(Of TextBox)(main, "SearchTB").Text = "nothing like this"
+                Find(Of Button)(main, "btnSearch").PerformClick()
+                Dim datasets As ucSearchDatasets = Nothing
+                WaitFor(Function()
+                            datasets = Screen(Of ucSearchDatasets)(browser)
+                            Return datasets IsNot Nothing
+                        End Function, "empty datasets screen")
+                Find(Of Button)(datasets, "btnNext").PerformClick()
+                Find(Of Button)(datasets, "btnBack").PerformClick()
                 Find(Of TextBox)(main, "SearchTB").Text = "unemployment"
                 Find(Of Button)(main, "btnSearch").PerformClick()
 
-                Dim datasets As ucSearchDatasets = Nothing
                 Dim results As DataGridView = Nothing
                 WaitFor(Function()
                             datasets = Screen(Of ucSearchDatasets)(browser)
