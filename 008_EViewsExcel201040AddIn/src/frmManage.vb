@@ -154,6 +154,7 @@ ErrHandler:
         Dim eQT As Excel.QueryTable
 
         For Each eLO In rwsht.ListObjects
+            If eLO.SourceType <> Excel.XlListObjectSourceType.xlSrcQuery Then Continue For
             eQT = eLO.QueryTable
             If IsEViewsQT(eQT) Then
                 AddQTtoGrid(eLO.QueryTable)
@@ -380,7 +381,7 @@ ErrHandler:
         GetQT2007 = False
 
         For Each eLO In rwsht.ListObjects
-            If LCase(eLO.QueryTable.ResultRange.Address(, , Excel.XlReferenceStyle.xlA1)) = LCase(vsRangeAddress) Then
+            If eLO.SourceType = Excel.XlListObjectSourceType.xlSrcQuery AndAlso LCase(eLO.QueryTable.ResultRange.Address(, , Excel.XlReferenceStyle.xlA1)) = LCase(vsRangeAddress) Then
                 rqt = eLO.QueryTable
                 GetQT2007 = True
                 Exit For
@@ -540,7 +541,7 @@ ErrHandler:
     End Sub
 
     ''' <summary>
-    ''' With vbKeepData, this deletes the workbook connection whose range address matches the
+    ''' With vbKeepData, this deletes the workbook connection whose sheet and range address match the
     ''' query's result range, and the cells stay. Without it, the whole list object that holds the
     ''' query is deleted. If neither is found, the query table itself is deleted, and any error from
     ''' that is suppressed.
@@ -566,7 +567,8 @@ ErrHandler:
                     '=================================================================================
                     'Won't find in Excel 2003 legacy qt compatibility mode for now not supported
                     If exlbk.Connections.Item(iC).Ranges.Item(iXr).Address(, , Microsoft.Office.Interop.Excel.XlReferenceStyle.xlA1) = _
-                            rqt.ResultRange.Address(, , Microsoft.Office.Interop.Excel.XlReferenceStyle.xlA1) Then
+                            rqt.ResultRange.Address(, , Microsoft.Office.Interop.Excel.XlReferenceStyle.xlA1) AndAlso _
+                            exlbk.Connections.Item(iC).Ranges.Item(iXr).Worksheet.Name = rqt.ResultRange.Worksheet.Name Then
                         bFnd = True
                         exlbk.Connections.Item(iC).Delete()
                         '=================================================================================
@@ -577,7 +579,7 @@ ErrHandler:
 
         Else
             For Each eLO In rwsht.ListObjects
-                If eLO.QueryTable Is rqt Then
+                If eLO.SourceType = Excel.XlListObjectSourceType.xlSrcQuery AndAlso eLO.QueryTable Is rqt Then
                     bFnd = True
                     eLO.Delete()
                     Exit For

@@ -11,7 +11,7 @@ using EViewsOleDb;
 namespace Microsoft.Office.Interop.Excel
 {
     public enum XlMousePointer { xlDefault = -4143, xlWait = 2 }
-    public enum XlListObjectSourceType { xlSrcRange = 1, xlSrcExternal = 0 }
+    public enum XlListObjectSourceType { xlSrcRange = 1, xlSrcExternal = 0, xlSrcQuery = 3 }
     public enum XlCmdType { xlCmdSql = 2, xlCmdTable = 3 }
     public enum XlReferenceStyle { xlA1 = 1, xlR1C1 = -4150 }
 
@@ -233,6 +233,8 @@ namespace Microsoft.Office.Interop.Excel
         readonly Worksheet sheet;
         internal ListObject(Worksheet sheet) { this.sheet = sheet; }
         public QueryTable QueryTable { get; internal set; }
+        /// <summary>Every table here comes from AddEx with its query, as Excel reports such a table.</summary>
+        public XlListObjectSourceType SourceType => XlListObjectSourceType.xlSrcQuery;
         public string DisplayName { get; set; }
 
         /// <summary>Deletes the table and clears its cells.</summary>
