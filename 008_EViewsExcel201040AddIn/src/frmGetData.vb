@@ -202,6 +202,7 @@ ErrHandler:
         Dim xlApp As Excel.Application = Globals.ThisAddIn.Application
         For Each ws As Excel.Worksheet In xlApp.ActiveWorkbook.Worksheets
             For Each lo As Excel.ListObject In ws.ListObjects
+                If lo.SourceType <> Excel.XlListObjectSourceType.xlSrcQuery Then Continue For
                 Dim qt As Excel.QueryTable = lo.QueryTable
                 If IsEViewsQT(qt) AndAlso LCase(qt.CommandText) = LCase(vsName) AndAlso _
                         InStr(1, qt.Connection, """" & msFile & """", CompareMethod.Text) > 0 Then
