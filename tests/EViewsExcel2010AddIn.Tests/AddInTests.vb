@@ -180,6 +180,28 @@ Public Class AddInTests
     End Sub
 
     <Fact>
+    Public Sub RemovingAQueryButKeepingItsDataLeavesTheSameRangeOnAnotherSheetLinked()
+        GetData("gdp")
+        Dim sheet1 As Excel.Worksheet = Sheet
+        CType(xl.ActiveWorkbook.Sheets("Sheet2"), Excel.Worksheet).Activate()
+        Dim sheet2 As Excel.Worksheet = Sheet
+        GetData("cpi")
+        User.WhenShown("Manage EViews Connections",
+            Sub(f)
+                User.Find(Of DataGridView)(f).CurrentCell = User.Find(Of DataGridView)(f).Rows(1).Cells(0)
+                User.WhenShown("Confirm", Sub(box) User.Click(box, "No"))
+                User.Click(f, "Remove")
+                User.Click(f, "Close")
+            End Sub)
+        Program.Ribbon.btnManage.PerformClick()
+
+        Assert.Equal(0, sheet2.ListObjects.Count)
+        Assert.Equal("cpi", sheet2.Range("B1").Value2)
+        Assert.Equal("gdp", sheet1.ListObjects.Item(1).QueryTable.CommandText)
+        Assert.Equal(1, xl.ActiveWorkbook.Connections.Count)
+    End Sub
+
+    <Fact>
     Public Sub RefreshAllRereadsTheChangedWorkfileOnTheActiveSheetOnly()
         GetData("gdp")
         CType(xl.ActiveWorkbook.Sheets("Sheet2"), Excel.Worksheet).Activate()
@@ -201,7 +223,7 @@ Public Class AddInTests
                                               File.Delete(workfile)
                                               User.WhenShown("Error", Sub(box)
                                                                           reported = True
-                                                                          User.Click(box, "Abort")
+                                                                          User.Click(box, "OK")
                                                                       End Sub)
                                               User.Click(f, "Fetch")
                                               User.Click(f, "Close")
@@ -209,6 +231,7 @@ Public Class AddInTests
         Program.Ribbon.btnGetData.PerformClick()
         Assert.True(reported)
         Assert.Null(Cell("A1"))
+        Assert.Equal(Excel.XlMousePointer.xlDefault, xl.Cursor)
     End Sub
 
     <Fact>
