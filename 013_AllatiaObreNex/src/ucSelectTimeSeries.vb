@@ -457,6 +457,10 @@ Partial Public Class ucSelectTimeSeries
     End Sub
 
     Private Sub BackgroundWorker2_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+        If e.Error IsNot Nothing Then
+            mVarsList = Nothing
+            MsgBox(e.Error.Message)
+        End If
     End Sub
 
     Private Sub BackgroundWorker2_ProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs)
