@@ -592,9 +592,11 @@ Partial Public Class ucSelectTimeSeries
         OpenLinkToolStripMenuItem.Enabled = True
 
         'Auto Preview variable 
-        mCurrentPreviewVariable = CType(VariablesDataGridView.Rows(0).Cells(1).Value, String)
-        ' The preview defaults to the first row and then moves to the first double or long row.
-        ' This needs the grid to have at least one row.
+        If VariablesDataGridView.Rows.Count > 0 Then
+            mCurrentPreviewVariable = CType(VariablesDataGridView.Rows(0).Cells(1).Value, String)
+        End If
+        ' The preview defaults to the first row, when there is one, and then moves to the first
+        ' double or long row.
         Dim sTypeU As String = ""
         For Each vRow As DataGridViewRow In VariablesDataGridView.Rows
             Dim sType As String = CType(vRow.Cells(2).Value, String)
