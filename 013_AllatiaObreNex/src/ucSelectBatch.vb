@@ -180,11 +180,10 @@ Public Class ucSelectBatch
             kvp = PKEnumerator.Current
 
             ' Identifier candidates are the keys "isin" and "cusip" exactly, plus any key ending
-            ' in "ID" ignoring case, for example "issuerId". Keys shorter than two characters make
-            ' Substring throw.
+            ' in "ID" ignoring case, for example "issuerId".
             Dim garralinKey As String = kvp.Key.ToString().ToUpper()
             If (kvp.Key.ToString().Equals("isin") OrElse kvp.Key.ToString().Equals("cusip") _
-                    OrElse garralinKey.Substring(garralinKey.Length - 2).Equals("ID")) Then
+                    OrElse garralinKey.EndsWith("ID", StringComparison.Ordinal)) Then
                 PKlist.Add(kvp.Key.ToString())
             End If
 
