@@ -82,6 +82,28 @@ Public Class ObreNexDatabaseTests
         Return parent.Controls.Find(name, True).OfType(Of T).First(Function(c) c.Visible)
     End Function
 
+    ''' <summary>Shows the browser on the form, picks the namespace in the list and presses Next.</summary>
+    Private Shared Sub OpenNamespace(form As Form, browser As BrowseControl, ns As String)
+        browser.Dock = DockStyle.Fill
+        form.Controls.Add(browser)
+        form.Show()
+        Dim namespaces As DataGridView = Nothing
+        For i = 1 To 100
+            Application.DoEvents()
+            namespaces = browser.Controls.Find("datasetsGridView", True).OfType(Of DataGridView).FirstOrDefault()
+            If namespaces IsNot Nothing AndAlso namespaces.Rows.Count > 0 Then Exit For
+            Thread.Sleep(50)
+        Next
+        namespaces.CurrentCell = namespaces.Rows.Cast(Of DataGridViewRow).First(Function(r) r.Cells(0).Value = ns).Cells(0)
+        Find(Of Button)(browser, "btnNext").PerformClick()
+    End Sub
+
+    ''' <summary>Clicks the entity's tab link, as a mouse click on it does.</summary>
+    Private Shared Sub ClickTab(screen As Control, entity As String)
+        Dim tab = Find(Of LinkLabel)(screen, entity)
+        GetType(LinkLabel).GetMethod("OnLinkClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(tab, {New LinkLabelLinkClickedEventArgs(tab.Links(0))})
+    End Sub
+
     <Fact>
     Public Sub TimeSeriesScreenHandsTheSelectionWithItsAttributesToTheHost()
         Dim db = Open(Password)
@@ -96,19 +118,7 @@ Public Class ObreNexDatabaseTests
                                              End If
                                          End Sub
         Using form As New Form With {.Width = 960, .Height = 800}
-            browser.Dock = DockStyle.Fill
-            form.Controls.Add(browser)
-            form.Show()
-            Dim namespaces As DataGridView = Nothing
-            For i = 1 To 100
-                Application.DoEvents()
-                namespaces = browser.Controls.Find("datasetsGridView", True).OfType(Of DataGridView).FirstOrDefault()
-                If namespaces IsNot Nothing AndAlso namespaces.Rows.Count > 0 Then Exit For
-                Thread.Sleep(50)
-            Next
-            namespaces.CurrentCell = namespaces.Rows.Cast(Of DataGridViewRow).First(Function(r) r.Cells(0).Value = "markets").Cells(0)
-            Find(Of Button)(browser, "btnNext").PerformClick()
-
+            OpenNamespace(form, browser, "markets")
             Dim screen = browser.Controls.OfType(Of ucSelectTimeSeries).Single()
             Find(Of TextBox)(screen, "TextBox1").Text = "XS0000000011"
             Find(Of Button)(screen, "submitBtn").PerformClick()
@@ -117,9 +127,29 @@ Public Class ObreNexDatabaseTests
             variables.ClearSelection()
             variables.Rows.Cast(Of DataGridViewRow).First(Function(r) r.Cells("Name").Value = "close").Selected = True
             variables.ContextMenuStrip.Items("CopyStripMenuItem").PerformClick()
+
+            ' Another entity's tab lists that entity's variables and identifier fields.
+            ClickTab(screen, "Yield")
+            Find(Of TextBox)(screen, "TextBox1").Text = "XS0000000011"
+            Find(Of Button)(screen, "submitBtn").PerformClick()
+            Assert.Equal({"curve.1Y.rate", "curve.5Y.rate"}, variables.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("Name").Value)))
+            Assert.Equal({"isin"}, Find(Of ComboBox)(screen, "identifierCB").Items.Cast(Of String))
         End Using
 
         Dim attributes = selected("markets__Price__isin=XS0000000011__close")
         Assert.Equal("Closing price in percent of par", Attribute(attributes, "description"))
+    End Sub
+
+    <Fact>
+    Public Sub BatchScreenListsTheBatchesOfEachIdentifierTyped()
+        Dim browser = DirectCast(Open(Password).SearchByBrowser(Nothing, ""), BrowseControl)
+        Using form As New Form With {.Width = 960, .Height = 800}
+            OpenNamespace(form, browser, "risk")
+            Dim screen = browser.Controls.OfType(Of ucSelectBatch).Single()
+            ClickTab(screen, "Exposure")
+            Find(Of TextBox)(screen, "TextBox1").Text = "P1, P2"
+            Find(Of Button)(screen, "submitBtn").PerformClick()
+            Assert.Equal(3, Find(Of DataGridView)(screen, "ResultsGridView").Rows.Count)
+        End Using
     End Sub
 End Class
