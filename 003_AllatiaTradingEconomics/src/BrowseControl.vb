@@ -47,7 +47,7 @@ Public Class BrowseControl
         MyBase.Dispose()
     End Sub
 
-    Public Sub NotifySeleted()
+    Public Sub NotifySelected()
         SendMessage(MessageId.CopySelected, Nothing)
         ' The copy request goes first, and the database window is restored after it.
         SendMessage(MessageId.RestoreDbWin, Nothing)

@@ -192,7 +192,7 @@ Public Class CommonPanel_Top
             If message = MessageId.PreviewSelected Then
                 mBrowse.NotifyTheSelection()
             Else
-                mBrowse.NotifySeleted()
+                mBrowse.NotifySelected()
             End If
         End If
     End Sub

@@ -68,7 +68,7 @@ Partial Public Class BrowseControl : Inherits System.Windows.Forms.UserControl :
         ' HandleDestroyed.
         Me.Dispose()
     End Sub
-    Public Sub NotifySeleted()
+    Public Sub NotifySelected()
         SendMessage(EViewsAllatia.MessageId.CopySelected)
         SendMessage(EViewsAllatia.MessageId.RestoreDbWin)
     End Sub

@@ -61,7 +61,7 @@ Public Class BrowseControl : Inherits UserControl : Implements EViewsAllatia.IDa
     ''' <summary>
     ''' Select to display ucSelectSeries under the ucDBProviders for the db selected in ucDBProviders
     ''' </summary>
-    Public Sub NotifySeleted()
+    Public Sub NotifySelected()
         Me.SendMessage(EViewsAllatia.MessageId.CopySelected)
 
     End Sub
