@@ -263,8 +263,7 @@ Public Class ucCategoryResults
         ' With nothing selected, the current category is opened. Otherwise the first selected
         ' series is opened, and a selection of only categories opens nothing.
         If (ChildListView.SelectedItems.Count = 0) Then
-            Dim categoryId = currentId
-            url = "https://www.eia.gov/opendata/qb.php?category=" & categoryId
+            url = "https://www.eia.gov/opendata/qb.php?category=" & currentId
             System.Diagnostics.Process.Start(url)
         Else
             Dim selectedSeriesIds() As String = GetSelectedSeriesIds()
