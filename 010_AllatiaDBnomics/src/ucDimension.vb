@@ -44,7 +44,7 @@ Public Class ucDimension
         Dim font As Font = senderComboBox.Font
 
         Dim newWidth As Integer
-        For Each s As String In DirectCast(sender, CheckedCombobox).Items
+        For Each s As String In senderComboBox.Items
             newWidth = CInt(g.MeasureString(s, font).Width)
             If width < newWidth Then
                 ' Adds 20 pixels of padding. Example: a 180-pixel item against a 150-pixel width
