@@ -196,10 +196,6 @@ ErrHandler:
             If mbCancelThread Then
                 Exit Do
             End If
-
-            If (mbCancelThread) Then
-                Exit Do
-            End If
         Loop While (mdrdr.Read())
 
 ShowResult:
