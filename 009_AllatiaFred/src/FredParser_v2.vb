@@ -280,35 +280,35 @@ Public Class FredParser_v2
     End If
 
     If freq IsNot Nothing Then
-      Dim pos4 As Integer = freq.IndexOf(", Ending ")
-      If pos4 >= 0 Then
-        ' ", Ending " is 9 characters and Mid is 1-based, so pos4 + 10 starts just after it.
+      Dim markerPos As Integer = freq.IndexOf(", Ending ")
+      If markerPos >= 0 Then
+        ' ", Ending " is 9 characters and Mid is 1-based, so markerPos + 10 starts just after it.
         ' "Weekly, Ending Friday" gives "Weekly(Friday)".
-        freq = Left(freq, pos4) & "(" & Mid(freq, pos4 + 10) & ")"
+        freq = Left(freq, markerPos) & "(" & Mid(freq, markerPos + 10) & ")"
       Else
-        pos4 = freq.IndexOf("-Years")
-        If pos4 >= 0 Then
+        markerPos = freq.IndexOf("-Years")
+        If markerPos >= 0 Then
           ' For example, "2-Years" becomes "2Year".
-          freq = Left(freq, pos4) & "Year"
+          freq = Left(freq, markerPos) & "Year"
         Else
           Dim hilo As String = Nothing
           Dim detectHilo As Boolean = False
           ' An end-of-period or beginning-of-period suffix becomes a convert_hilo attribute
           ' ("last" or "first") and is cut off, so "Monthly, End of Period" gives freq "Monthly".
           ' Only the first matching suffix counts.
-          pos4 = freq.IndexOf(", End of Period")
-          If pos4 >= 0 Then hilo = "last" : detectHilo = True
-          If Not detectHilo Then pos4 = freq.IndexOf(", End of Month") : If pos4 >= 0 Then hilo = "last" : detectHilo = True
-          If Not detectHilo Then pos4 = freq.IndexOf(", Beg. of Period") : If pos4 >= 0 Then hilo = "first" : detectHilo = True
+          markerPos = freq.IndexOf(", End of Period")
+          If markerPos >= 0 Then hilo = "last" : detectHilo = True
+          If Not detectHilo Then markerPos = freq.IndexOf(", End of Month") : If markerPos >= 0 Then hilo = "last" : detectHilo = True
+          If Not detectHilo Then markerPos = freq.IndexOf(", Beg. of Period") : If markerPos >= 0 Then hilo = "first" : detectHilo = True
           If Len(hilo) > 0 Then
             seriesAttributeBufferNames(acnt) = "convert_hilo"
             seriesAttributeBufferVals(acnt) = hilo
             acnt += 1
-            freq = Left(freq, pos4)
+            freq = Left(freq, markerPos)
           Else
             ' Any other suffix after the first comma is dropped.
-            pos4 = freq.IndexOf(",")
-            If pos4 >= 0 Then freq = Left(freq, pos4)
+            markerPos = freq.IndexOf(",")
+            If markerPos >= 0 Then freq = Left(freq, markerPos)
           End If
         End If
       End If
@@ -341,9 +341,9 @@ Public Class FredParser_v2
     If Left(unitsShort, 5) = "Index" Then
       unitsShort = "Index"
     Else
-      Dim pos5 As Integer = unitsShort.IndexOf(" Chn. ")
-      If pos5 >= 0 Then
-        unitsShort = Left(unitsShort, pos5) & Mid(unitsShort, pos5 + 6)
+      Dim chainedPos As Integer = unitsShort.IndexOf(" Chn. ")
+      If chainedPos >= 0 Then
+        unitsShort = Left(unitsShort, chainedPos) & Mid(unitsShort, chainedPos + 6)
       End If
     End If
 
