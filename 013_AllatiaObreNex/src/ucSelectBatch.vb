@@ -251,11 +251,11 @@ Public Class ucSelectBatch
                     ' AutoScroll applies.
                     If mEntitiesList.Count <= 6 Then
 
-                        Dim thisHeightColumnStyle As New ColumnStyle
-                        thisHeightColumnStyle.SizeType = SizeType.Percent
-                        thisHeightColumnStyle.Width = CInt(100 / EntitiesTabsLayoutPanel1.ColumnCount)
+                        Dim tabColumnStyle As New ColumnStyle
+                        tabColumnStyle.SizeType = SizeType.Percent
+                        tabColumnStyle.Width = CInt(100 / EntitiesTabsLayoutPanel1.ColumnCount)
 
-                        EntitiesTabsLayoutPanel1.ColumnStyles.Add(thisHeightColumnStyle)
+                        EntitiesTabsLayoutPanel1.ColumnStyles.Add(tabColumnStyle)
 
                     End If
 
@@ -363,7 +363,7 @@ Public Class ucSelectBatch
         Dim htMetaData As New Hashtable
         Dim htNamespaceMetaData As New Hashtable
         Dim latest As String = ""
-        Dim obreNexAPI As New ObreNexAPIError
+        Dim apiError As New ObreNexAPIError
 
         Me.Cursor = Cursors.WaitCursor
         Application.DoEvents()
@@ -393,13 +393,13 @@ Public Class ucSelectBatch
             For Each anId As String In sIds.sIdentifierValues
                 Dim selectionOption = sIds.sIdentifier & "=" & anId
 
-                If mPrefs.parser.CheckSeriesKeyExist(mDataSetInfo.dsnamespace, mCurrentFilter, selectionOption, obreNexAPI) = True Then
+                If mPrefs.parser.CheckSeriesKeyExist(mDataSetInfo.dsnamespace, mCurrentFilter, selectionOption, apiError) = True Then
 
                     Dim ht As New Hashtable
                     Dim keyList As New List(Of String)
-                    ht = mPrefs.parser.GetLatest(mDataSetInfo.dsnamespace, mCurrentFilter, sIds.sIdentifier, anId, keyList, obreNexAPI, latest)
+                    ht = mPrefs.parser.GetLatest(mDataSetInfo.dsnamespace, mCurrentFilter, sIds.sIdentifier, anId, keyList, apiError, latest)
                     ' The Batch entity metadata supplies the column tooltips below.
-                    htMetaData = mPrefs.parser.GetEntityMetadata(mDataSetInfo.dsnamespace, "Batch", obreNexAPI, htNamespaceMetaData)
+                    htMetaData = mPrefs.parser.GetEntityMetadata(mDataSetInfo.dsnamespace, "Batch", apiError, htNamespaceMetaData)
 
                     If ht IsNot Nothing AndAlso ht.Count > 0 Then
                         Dim tmpHash As New Hashtable
@@ -720,9 +720,9 @@ Public Class ucSelectBatch
     Private Sub filterResults()
         If Not filterTextBox.Text.Equals(grayedText) Then
 
-            ' Despite its name, this is the number of dt1 columns. It assumes the grid columns
+            ' This is the number of dt1 columns. It assumes the grid columns
             ' match dt1 by index.
-            Dim rowCount As Integer = dt1.Columns.Count
+            Dim columnCount As Integer = dt1.Columns.Count
             Dim firstItem As Boolean = True
             Dim filterName As String = ""
             Dim filterExp As String = ""
@@ -730,7 +730,7 @@ Public Class ucSelectBatch
 
             ' Column names "id" and "name" with filter "ab" give "id like '%ab%' Or name like
             ' '%ab%'".
-            For i As Integer = 0 To rowCount - 1
+            For i As Integer = 0 To columnCount - 1
                 filterName = ResultsGridView.Columns(i).Name
                 If firstItem Then
                     filterExp = filterName + String.Format(" like '%{0}%'", filterValue)

@@ -402,7 +402,7 @@ Public Class ucSelectVariables
             RichTextBox1.Text = "No preview avaiable for multiple selections"
             Exit Sub
         End If
-        Dim vError As String = ""
+        Dim seriesUrl As String = ""
         Dim variableValues As List(Of String) = New List(Of String)
         Dim entityHt As New Hashtable
         Dim vApiError As New ObreNexAPIError
@@ -411,24 +411,24 @@ Public Class ucSelectVariables
         Me.Cursor = Cursors.WaitCursor
         System.Windows.Forms.Application.DoEvents()
 
-        Dim somestring As String = mDataSetInfo.dsnamespace & "__" & mCurrentEntity & "__"
+        Dim seriesPrefix As String = mDataSetInfo.dsnamespace & "__" & mCurrentEntity & "__"
         Dim myvariable As String = mCurrentPreviewVariable
         Dim identifieritem As String = mIdentifier
         Dim vseriesName As String = ""
         ' Unlike the keys built for export and drag, the identifier keeps its "=" here.
-        vseriesName = somestring & identifieritem & "__" & mBatchId & "__" & myvariable
+        vseriesName = seriesPrefix & identifieritem & "__" & mBatchId & "__" & myvariable
         Dim rawJson As New Object()
         Dim myTagListValue As New Object()
         Dim myKey As New Object()
 
         Dim ds As Boolean
-        ' On success, vError carries the series' JSON URL. It is rewritten to the HTML form and
+        ' On success, seriesUrl carries the series' JSON URL. It is rewritten to the HTML form and
         ' kept for the browse link.
-        ds = mPrefs.parser.ReadSeries(vseriesName, myKey, rawJson, myTagListValue, vApiError, vError)
+        ds = mPrefs.parser.ReadSeries(vseriesName, myKey, rawJson, myTagListValue, vApiError, seriesUrl)
         If ds Then
 
-            vError = vError.Replace("format=json", "format=HTML")
-            mUrlBrowse = vError
+            seriesUrl = seriesUrl.Replace("format=json", "format=HTML")
+            mUrlBrowse = seriesUrl
 
             ' Only double and long series are charted.
             If mCurrentPreviewVariableType.Equals("double") OrElse mCurrentPreviewVariableType.Equals("long") Then
@@ -457,7 +457,7 @@ Public Class ucSelectVariables
                     ' minn 2 give 1 / 5 = 0.2, which becomes 0.
                     Dim interv As Long = (maxx - minn) / 5
                     Try
-                    Dim series4 As DataVisualization.Charting.Series
+                    Dim lineSeries As DataVisualization.Charting.Series
                     With Me.Chart1.ChartAreas(0)
                         .AxisY.Minimum = minn
                         .AxisY.Maximum = maxx
@@ -471,21 +471,21 @@ Public Class ucSelectVariables
                     End With
 
 
-                    series4 = New DataVisualization.Charting.Series
-                    series4.ChartType = DataVisualization.Charting.SeriesChartType.Line
-                    series4.Name = myvariable
-                    Chart1.Series.Add(series4)
-                    For index5 As Integer = 0 To myTagListValue.Length - 1
-                        If (myTagListValue(index5) IsNot Nothing) Then
+                    lineSeries = New DataVisualization.Charting.Series
+                    lineSeries.ChartType = DataVisualization.Charting.SeriesChartType.Line
+                    lineSeries.Name = myvariable
+                    Chart1.Series.Add(lineSeries)
+                    For pointIndex As Integer = 0 To myTagListValue.Length - 1
+                        If (myTagListValue(pointIndex) IsNot Nothing) Then
                             ' Tags are parsed with the current culture's rules, and an unparseable
                             ' tag throws FormatException. A Nothing tag drops its value as well,
                             ' so the point count can be less than rawJson.Length.
-                            Dim dt As DateTime = DateTime.Parse(myTagListValue(index5))
+                            Dim dt As DateTime = DateTime.Parse(myTagListValue(pointIndex))
                             Dim formattedDate As String = dt.ToString("yyyy-MM-dd")
-                            series4.Points.AddXY(formattedDate, rawJson(index5))
+                            lineSeries.Points.AddXY(formattedDate, rawJson(pointIndex))
                         End If
                     Next
-                    ' Series was cleared above, so Series(0) is series4.
+                    ' Series was cleared above, so Series(0) is lineSeries.
                     Chart1.Series(0).IsVisibleInLegend = False
                     Chart1.Invalidate()
                     Catch ex As Exception ' Mono's chart is a stub without chart areas.
@@ -712,7 +712,7 @@ Public Class ucSelectVariables
 
             Dim numCols As Integer = tableObj.Columns.Count
             Dim tableName As String = tableObj.TableName
-            Dim somestring As String = mDataSetInfo.dsnamespace & "__" & tableName & "__"
+            Dim seriesPrefix As String = mDataSetInfo.dsnamespace & "__" & tableName & "__"
             For Each row As DataRow In tableObj.Rows
                 Dim mySelectString As String = ""
                 Dim insideHash As New Hashtable
@@ -725,7 +725,7 @@ Public Class ucSelectVariables
                     Next
                     Dim mIdentifierStr As String = mIdentifier.Replace("=", ":")
                     Dim mBatchStr As String = mBatchId.Replace("=", ":")
-                    mySelectString = somestring & mIdentifierStr & "__" & mBatchStr & "__" & row("Name")
+                    mySelectString = seriesPrefix & mIdentifierStr & "__" & mBatchStr & "__" & row("Name")
                     currentSeriesColl.Add(mySelectString, insideHash)
                 End If
             Next
@@ -754,7 +754,7 @@ Public Class ucSelectVariables
 
         Dim numCols As Integer = VariablesDataGridView.ColumnCount
         Dim currentSeriesColl As New Hashtable
-        Dim somestring As String = mDataSetInfo.dsnamespace & "__" & mCurrentEntity & "__"
+        Dim seriesPrefix As String = mDataSetInfo.dsnamespace & "__" & mCurrentEntity & "__"
 
         Me.Cursor = Cursors.WaitCursor
         System.Windows.Forms.Application.DoEvents()
@@ -772,7 +772,7 @@ Public Class ucSelectVariables
                 Next
                 Dim mIdentifierStr As String = mIdentifier.Replace("=", ":")
                 Dim mBatchStr As String = mBatchId.Replace("=", ":")
-                mySelectString = somestring & mIdentifierStr & "__" & mBatchStr & "__" & VariablesDataGridView.Rows(row.Index).Cells("Name").Value
+                mySelectString = seriesPrefix & mIdentifierStr & "__" & mBatchStr & "__" & VariablesDataGridView.Rows(row.Index).Cells("Name").Value
                 ' Hashtable.Add throws ArgumentException if two selected rows produce the same
                 ' key.
                 currentSeriesColl.Add(mySelectString, insideHash)
@@ -783,13 +783,13 @@ Public Class ucSelectVariables
             MsgBox("No series selected.")
         Else
 
-            Dim frmq As BrowseControl = mfrmParent
-            If frmq.PrepareCurrentSelection(currentSeriesColl) Then
+            Dim parentControl As BrowseControl = mfrmParent
+            If parentControl.PrepareCurrentSelection(currentSeriesColl) Then
                 ' Export sends AddSelected first, then the export message itself.
                 If (Message = MessageId.ExportToWorkfile) Then
-                    frmq.SendMessage(MessageId.AddSelected, Nothing)
+                    parentControl.SendMessage(MessageId.AddSelected, Nothing)
                 End If
-                frmq.SendMessage(Message, Nothing)
+                parentControl.SendMessage(Message, Nothing)
             End If
         End If
         Me.Cursor = Cursors.Default
@@ -806,7 +806,7 @@ Public Class ucSelectVariables
         ' the selection and starts a drag whenever the parent returns bytes.
         If VariablesDataGridView.AllowMultiRowDrag = True AndAlso e.Button <> MouseButtons.None Then
             Dim currentSeriesColl As New Hashtable
-            Dim somestring As String = mDataSetInfo.dsnamespace & "__" & mCurrentEntity & "__"
+            Dim seriesPrefix As String = mDataSetInfo.dsnamespace & "__" & mCurrentEntity & "__"
 
             If VariablesDataGridView.SelectedRows.Count > 0 Then
                 For Each row As DataGridViewRow In VariablesDataGridView.SelectedRows
@@ -819,22 +819,22 @@ Public Class ucSelectVariables
                     Next
                     Dim mIdentifierStr As String = mIdentifier.Replace("=", ":")
                     Dim mBatchStr As String = mBatchId.Replace("=", ":")
-                    mySelectString = somestring & mIdentifierStr & "__" & mBatchStr & "__" & VariablesDataGridView.Rows(row.Index).Cells("Name").Value
+                    mySelectString = seriesPrefix & mIdentifierStr & "__" & mBatchStr & "__" & VariablesDataGridView.Rows(row.Index).Cells("Name").Value
                     currentSeriesColl.Add(mySelectString, insideHash)
 
                 Next
 
 
-                Dim frmq As BrowseControl = mfrmParent
-                If frmq.PrepareCurrentSelection(currentSeriesColl) Then
-                    Dim messag As MessageId
+                Dim parentControl As BrowseControl = mfrmParent
+                If parentControl.PrepareCurrentSelection(currentSeriesColl) Then
+                    Dim dragMessage As MessageId
                     ' Any other pressed button asks for the link form.
                     If (e.Button = MouseButtons.Left) Then
-                        messag = MessageId.DragSelected
+                        dragMessage = MessageId.DragSelected
                     Else
-                        messag = MessageId.DragSelectedAsLink
+                        dragMessage = MessageId.DragSelectedAsLink
                     End If
-                    Dim result1 = frmq.SendMessage(messag, Nothing)
+                    Dim result1 = parentControl.SendMessage(dragMessage, Nothing)
                     If Not result1 Is Nothing Then
                         Dim myBytes As Byte() = CType(result1, Byte())
                         Dim myObject As New DataObject
