@@ -410,10 +410,10 @@ Partial Public Class ucSelectTimeSeries
                         miDotCnt1 += 1
                     End While
                     Cursor = Cursors.Default
-                    FillDataGrid1()
+                    FillDataGrid()
 
                     For Each vRow As DataGridViewRow In VariablesDataGridView.Rows
-                        ' FillDataGrid1 has just set mCurrentPreviewVariable to its auto-preview
+                        ' FillDataGrid has just set mCurrentPreviewVariable to its auto-preview
                         ' choice, so this selects and scrolls to that row.
                         If vRow.Cells.Item("Name").Value.Equals(mCurrentPreviewVariable) Then
                             VariablesDataGridView.Rows(vRow.Index).Selected = True
@@ -471,7 +471,7 @@ Partial Public Class ucSelectTimeSeries
     ''' are addressed by these positions (0 to 3) throughout this class, so the order must not
     ''' change.
     ''' </summary>
-    Private Sub FillDataGrid1()
+    Private Sub FillDataGrid()
 
         Dim err As New ObreNexAPIError
         If mVarsList Is Nothing Then
@@ -689,7 +689,7 @@ Partial Public Class ucSelectTimeSeries
 
         Dim err As New ObreNexAPIError
         ' These locals shadow the class fields of the same names, so a preview never changes the
-        ' tables that FillDataGrid1 and the entity code read.
+        ' tables that FillDataGrid and the entity code read.
         Dim mlookupFieldsHT As New Hashtable
         Dim mVariablesList As New List(Of String)
         Dim mEntityMetaHT As New Hashtable
@@ -819,7 +819,7 @@ Partial Public Class ucSelectTimeSeries
         Cursor = Cursors.Default
     End Sub
     Private Sub btnNext_Click(sender As Object, e As EventArgs) Handles btnNext.Click
-        SelectSeries1(EViewsAllatia.MessageId.ExportToWorkfile)
+        SelectSeries(EViewsAllatia.MessageId.ExportToWorkfile)
     End Sub
 
     ''' <summary>
@@ -856,7 +856,7 @@ Partial Public Class ucSelectTimeSeries
                     StatusLabel.Text = "Getting variable names..."
                     mVarsList = mPrefs.parser.GetLatestVariables(mDataSetInfo.dsnamespace, mCurrentFilter, mId.sIdentifier, mId.sIdentifierValues(0), "", err)
                     mEntityMetaHT = mPrefs.parser.GetEntityMetadata(mDataSetInfo.dsnamespace, mCurrentFilter, err, mlookupFieldsHT)
-                    FillDataGrid1()
+                    FillDataGrid()
                     ToolStripProgressBar1.Value = 0
                     ToolStripProgressBar1.Visible = False
                     StatusLabel.Text = mDataSetInfo.dsnamespace + " / " + mCurrentFilter + " / " + "timeseries "
@@ -949,7 +949,7 @@ Partial Public Class ucSelectTimeSeries
                 ' Empty text leaves the view without a RowFilter, so every row is shown again.
                 If filterTextBox.TextLength > 0 Then
                     Dim frf As String
-                    ' These column names must match the ones FillDataGrid1 creates. The text is
+                    ' These column names must match the ones FillDataGrid creates. The text is
                     ' matched anywhere in each of the three columns.
                     Dim _format As String = "Name like '%{0}%' Or Type like '%{0}%' Or Description like '%{0}%'"
                     frf = String.Format(_format, EscapeRowFilterValue(filterTextBox.Text))
@@ -994,7 +994,7 @@ Partial Public Class ucSelectTimeSeries
             filterTextBox.ForeColor = Color.Black
         End If
     End Sub
-    Private Sub SelectSeries1(ByVal Message As EViewsAllatia.MessageId)
+    Private Sub SelectSeries(ByVal Message As EViewsAllatia.MessageId)
         ' Save the list of active column indexes for all selected cells
         Dim iColCnt As Integer = VariablesDataGridView.ColumnCount
         Dim hshColInfo As Hashtable = New Hashtable
@@ -1099,11 +1099,11 @@ Partial Public Class ucSelectTimeSeries
     End Sub
 
     Private Sub CopyStripMenuItem_Click(sender As Object, e As EventArgs) Handles CopyStripMenuItem.Click
-        SelectSeries1(EViewsAllatia.MessageId.CopySelected)
+        SelectSeries(EViewsAllatia.MessageId.CopySelected)
     End Sub
 
     Private Sub OpenToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles OpenToolStripMenuItem.Click
-        SelectSeries1(EViewsAllatia.MessageId.PreviewSelected)
+        SelectSeries(EViewsAllatia.MessageId.PreviewSelected)
     End Sub
 
     Private Sub OpenLinkToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles OpenLinkToolStripMenuItem.Click

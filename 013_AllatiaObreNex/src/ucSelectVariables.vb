@@ -82,7 +82,7 @@ Public Class ucSelectVariables
             miDotCnt += 1
         Loop
 
-        FillDataGrid2()
+        FillDataGrid()
         ToolStripProgressBar1.Value = 0
         Me.Cursor = Cursors.Default
         ToolStripProgressBar1.Visible = False
@@ -134,7 +134,7 @@ Public Class ucSelectVariables
             MessageBox.Show(e.Error.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End If
     End Sub
-    Private Sub FillDataGrid2()
+    Private Sub FillDataGrid()
 
 
         Dim vApiError As New ObreNexAPIError
