@@ -50,9 +50,8 @@ Public Class ucSearchDatasets
         mdatasetsHT = mPrefs.parser.GetDatasets(allatiaError)
         For Each ds In mdatasetsHT
             Dim de As DictionaryEntry = ds
-            Dim sns = New ObreNexDataset
             Dim row As DataRow = garralinDT.NewRow
-            sns = CType(de.Value, ObreNexDataset)
+            Dim sns As ObreNexDataset = CType(de.Value, ObreNexDataset)
             row("Namespace") = sns.dsnamespace
             row("Name") = sns.dsname
             Dim strDesc = ""
@@ -256,18 +255,15 @@ Public Class ucSearchDatasets
         ' The placeholder text must not be applied as a filter.
         If Not filterTextBox.Text.Equals(grayedText) Then
             If mds.Tables.Count > 0 Then
-                Dim dv As DataView
-                dv = mdv
-
                 ' Empty text clears the filter, so every row shows again.
                 If Not filterTextBox.Text.Equals(grayedText) AndAlso filterTextBox.TextLength > 0 Then
                     Dim searchfilter As String = String.Format("Namespace like '%{0}%' Or Name like '%{0}%' Or Description like '%{0}%'", EscapeFilterText(filterTextBox.Text))
-                    dv.RowFilter = searchfilter
+                    mdv.RowFilter = searchfilter
                 Else
-                    dv.RowFilter = ""
+                    mdv.RowFilter = ""
                 End If
 
-                datasetsGridView.DataSource = dv
+                datasetsGridView.DataSource = mdv
             End If
         End If
 

@@ -597,13 +597,11 @@ Partial Public Class ucSelectTimeSeries
         End If
         ' The preview defaults to the first row, when there is one, and then moves to the first
         ' double or long row.
-        Dim sTypeU As String = ""
         For Each vRow As DataGridViewRow In VariablesDataGridView.Rows
             Dim sType As String = CType(vRow.Cells(2).Value, String)
             Dim sName As String = CType(vRow.Cells(1).Value, String)
             If sType.Equals("double") OrElse sType.Equals("long") Then
-                sTypeU = sName
-                mCurrentPreviewVariable = sTypeU
+                mCurrentPreviewVariable = sName
                 mCurrentPreviewVariableType = sType
                 Exit For
             End If

@@ -306,10 +306,8 @@ Public Class ucSelectVariables
         Dim ms As New System.IO.MemoryStream
         ' The array holds the icon's bytes as written by Icon.Save.
         icoSource.Save(ms)
-        Dim myarray() As Byte
-        myarray = ms.ToArray
 
-        Return myarray
+        Return ms.ToArray
     End Function
     ''' <summary>
     ''' This panel is hidden and the first ucSelectBatch among the parent's controls is shown.
