@@ -707,11 +707,10 @@ Public Class ucSelectBatch
     End Sub
 
     Private Sub filterTextBox_Click(sender As Object, e As EventArgs) Handles filterTextBox.Click
-        ' Only a click while the placeholder shows clears the box, and the skip value stays the placeholder.
+        ' Only a click while the placeholder shows clears the box.
         ' Clearing the box fires TextChanged, and with empty text no RowFilter is set, so all rows
         ' show.
         If filterTextBox.Text.Equals(grayedText) Then
-            grayedText = filterTextBox.Text
             filterTextBox.Text = ""
             filterTextBox.ForeColor = Color.Black
         End If

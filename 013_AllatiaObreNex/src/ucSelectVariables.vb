@@ -694,7 +694,6 @@ Public Class ucSelectVariables
         ' A click clears the box only while it shows the placeholder.
         ' Clearing raises TextChanged with "", which shows all rows.
         If filterTextBox.Text.Equals(grayedText) Then
-            grayedText = filterTextBox.Text
             filterTextBox.Text = ""
             filterTextBox.ForeColor = Color.Black
         End If
