@@ -735,9 +735,8 @@ Public Class clsJsonResponseReader
         Dim sContent As String = ""
         Dim sError As String = ""
         Dim sContentType As String = ""
-        Dim vURL1 As String = vURL
 
-        If clsDownloadCache.GetContent(vURL1, sContent) Then
+        If clsDownloadCache.GetContent(vURL, sContent) Then
             If sContentType IsNot Nothing Then
                 rsContentType = clsDownloadCache.GetContentType(vURL)
             End If
@@ -793,7 +792,7 @@ Public Class clsJsonResponseReader
 
         ' This is reached only after a download that was not cancelled. Later requests with an
         ' identical URL return this content.
-        clsDownloadCache.AddFile(vURL1, sContent, sContentType)
+        clsDownloadCache.AddFile(vURL, sContent, sContentType)
 
         Return sContent
 

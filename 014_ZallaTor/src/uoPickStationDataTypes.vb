@@ -292,11 +292,10 @@ Public Class uoPickStationDataTypes
 
         Dim frm As New FrmJobProgress(job)
         rJob = job
-        Dim frm2 As Form = frm
-        frm2.StartPosition = FormStartPosition.CenterParent
+        frm.StartPosition = FormStartPosition.CenterParent
 
-        Dim aa As DialogResult = frm2.ShowDialog(Me)
-        frm2.Dispose()
+        Dim aa As DialogResult = frm.ShowDialog(Me)
+        frm.Dispose()
 
         If aa = Windows.Forms.DialogResult.Cancel Then
             Return False
