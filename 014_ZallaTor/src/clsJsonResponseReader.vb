@@ -1072,9 +1072,9 @@ Public Class clsJsonResponseReader
                     Dim arrayitems As JArray = CType(itemsArray, JArray)
                     For Each item As JObject In arrayitems
                         Dim id = item("id")
-                        Dim s As String = CStr(id.ToString)
+                        Dim s As String = id.ToString
                         Dim name = item("name")
-                        Dim s1 As String = CStr(name.ToString)
+                        Dim s1 As String = name.ToString
                         'need to check for duplicate entries 
 
                         If mStationsAndProperty(s1) Is Nothing Then
