@@ -744,51 +744,51 @@ Public Class clsJsonResponseReader
             Return sContent
         End If
 
-        Dim frmWait As New frmWait(vDisplayMessage, vURL, mPrefs.APIKey)
+        Dim waitDialog As New frmWait(vDisplayMessage, vURL, mPrefs.APIKey)
 
         Dim qResult As DialogResult = System.Windows.Forms.DialogResult.OK
 
         If frmMain.sbDisplayed Then
             If rfrmParent IsNot Nothing Then
-                frmWait.StartPosition = FormStartPosition.CenterParent
-                qResult = frmWait.ShowDialog(rfrmParent)
+                waitDialog.StartPosition = FormStartPosition.CenterParent
+                qResult = waitDialog.ShowDialog(rfrmParent)
             Else
-                frmWait.StartPosition = FormStartPosition.CenterScreen
-                qResult = frmWait.ShowDialog()
+                waitDialog.StartPosition = FormStartPosition.CenterScreen
+                qResult = waitDialog.ShowDialog()
             End If
 
-            Dim msErrorMsg As String = frmWait.GetErrorMsg
+            Dim msErrorMsg As String = waitDialog.GetErrorMsg
 
             If qResult = DialogResult.Cancel Then
                 sError = "User cancelled"
                 rsErrorMsg = sError
-                frmWait.Dispose()
+                waitDialog.Dispose()
                 Return sError
             ElseIf qResult = DialogResult.No Then
-                sError = frmWait.GetErrorMsg
+                sError = waitDialog.GetErrorMsg
                 rsErrorMsg = sError
-                frmWait.Dispose()
+                waitDialog.Dispose()
                 Return sError
             End If
 
-            sContentType = frmWait.GetContentType()
+            sContentType = waitDialog.GetContentType()
             If sContentType IsNot Nothing Then
                 rsContentType = sContentType
             End If
 
-            sContent = frmWait.GetContent()
+            sContent = waitDialog.GetContent()
         Else
             ' Without a dialog, DownloadTask1 is called directly with the URL and key.
             Dim pInput As New DownloadInputData()
             pInput.surl = vURL
             pInput.vRegKey = mPrefs.APIKey
 
-            frmWait.DownloadTask1(pInput)
-            sContent = frmWait.GetContent()
-            sContentType = frmWait.GetContentType()
+            waitDialog.DownloadTask1(pInput)
+            sContent = waitDialog.GetContent()
+            sContentType = waitDialog.GetContentType()
             rsContentType = sContentType
         End If
-        frmWait.Dispose()
+        waitDialog.Dispose()
 
         ' This is reached only after a download that was not cancelled. Later requests with an
         ' identical URL return this content.
