@@ -90,13 +90,13 @@ Public Class jobDownloadStationData
         Dim mHashtable As New Hashtable
 
         For Each aUrl In murlList
-            ' locId holds the paging offset, not a location. It advances by Limit: 1, 1001, 2001.
-            Dim locId As Integer = 1
-            ' Counts the pages handled for the current URL and is compared with locIdMax to end
+            ' The paging offset. It advances by Limit: 1, 1001, 2001.
+            Dim offset As Integer = 1
+            ' Counts the pages handled for the current URL and is compared with iPageCount to end
             ' the Do loop.
-            Dim iTotalResults As Integer = 0
+            Dim iPagesDone As Integer = 0
             Dim sUrl2 As String = aUrl
-            Dim locIdMax As Integer = 1
+            Dim iPageCount As Integer = 1
             RaiseUpdateProgress()
 
             Do
@@ -113,9 +113,9 @@ Public Class jobDownloadStationData
                 Dim sContent As String = ""
                 Dim sShortContent As String = ""
                 Dim sContentType As String = ""
-                Dim bReadFromWeb As Boolean = False
+                Dim bReadFromCache As Boolean = False
 
-                ' bReadFromWeb set True here means the page came from the cache, and the request
+                ' bReadFromCache set True here means the page came from the cache, and the request
                 ' below is skipped. A URL already in mHashtable is fetched from the web again.
                 If clsDownloadCache.GetContent(sUrl, sContent) Then
                     If sContentType IsNot Nothing Then
@@ -125,14 +125,14 @@ Public Class jobDownloadStationData
                         If Not mHashtable.Contains(aUrl) Then
                             mHashtable.Add(aUrl, sContent)
                             msContents = sContent
-                            bReadFromWeb = True
+                            bReadFromCache = True
                         End If
 
                     End If
                 End If
 
 
-                If Not bReadFromWeb Then
+                If Not bReadFromCache Then
 
                     Try
                         Dim wRequest As WebRequest = Nothing
@@ -225,23 +225,23 @@ Public Class jobDownloadStationData
                 ' Page count is the result count divided by Limit, rounded up. Example: 2500
                 ' results give 2 full pages plus a remainder, so 3 pages. 0 results give 0 pages.
                 Dim resultCount As Integer = parser.GetResultSetCount(msContents)
-                locIdMax = resultCount \ Limit
+                iPageCount = resultCount \ Limit
                 Dim moduloCount As Integer = resultCount Mod Limit
                 If moduloCount > 0 Then
-                    locIdMax = locIdMax + 1
+                    iPageCount = iPageCount + 1
                 End If
 
                 ' This builds the next page's URL. Example with 3 pages: pass 1 sets offset 1001,
                 ' pass 2 sets 2001, and pass 3 sets 3001, which is never requested because
-                ' iTotalResults then equals locIdMax.
-                If locIdMax > iTotalResults Then
-                    locId = locId + Limit
-                    aUrl = sUrl2 & "&offset=" & locId
+                ' iPagesDone then equals iPageCount.
+                If iPageCount > iPagesDone Then
+                    offset = offset + Limit
+                    aUrl = sUrl2 & "&offset=" & offset
                 End If
-                ' With zero results iTotalResults stays 0, which equals locIdMax, so the Do loop
+                ' With zero results iPagesDone stays 0, which equals iPageCount, so the Do loop
                 ' ends after a single pass.
-                If locIdMax > 0 Then
-                    iTotalResults = iTotalResults + 1
+                If iPageCount > 0 Then
+                    iPagesDone = iPagesDone + 1
                 End If
 
 
@@ -327,7 +327,7 @@ Public Class jobDownloadStationData
                     Next
                 End If
 
-            Loop Until iTotalResults = locIdMax
+            Loop Until iPagesDone = iPageCount
 
         Next
 
