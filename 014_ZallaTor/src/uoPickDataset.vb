@@ -72,7 +72,7 @@ Public Class uoPickDataset
             Return False
         End If
 
-        Dim lastdatasetstationBasedId As String = clsUtil.myCStr(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\ZallaTor", "LastDatasetID", ""))
+        Dim lastDatasetId As String = clsUtil.myCStr(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\ZallaTor", "LastDatasetID", ""))
 
         If responseStr.Length > 0 And responseStr.Equals("{}") = False Then
             Dim selectedIndex As Integer = 0
@@ -84,7 +84,7 @@ Public Class uoPickDataset
                 Dim name As String = htValues("name")
                 Dim datasetStr As String = name & " - " & datasetid
                 Dim iteminserted As Integer = DataSetsCB.Items.Add(datasetStr)
-                If lastdatasetstationBasedId > "" AndAlso datasetid = lastdatasetstationBasedId Then
+                If lastDatasetId > "" AndAlso datasetid = lastDatasetId Then
                     selectedDatasetStr = datasetStr
                 End If
             Next
@@ -103,8 +103,8 @@ Public Class uoPickDataset
             ' harmless, but a hyphen inside the id would cut it short.
             Dim idx As Integer = selectedText.LastIndexOf("-")
             'Get the dataset id from the name-datasetid
-            Dim selecteddatasettationBasedId As String = selectedText.Substring(idx + 2)
-            mDataSetId = selecteddatasettationBasedId
+            Dim selectedDatasetId As String = selectedText.Substring(idx + 2)
+            mDataSetId = selectedDatasetId
         End If
         Return True
     End Function
@@ -281,13 +281,13 @@ Public Class uoPickDataset
             If StationIdsRichEditBox.Lines(Lines) = "" Then
                 Continue For
             End If
-            Dim zeile1 As String = StationIdsRichEditBox.Lines(Lines)
-            zeile1 = zeile1.Trim
-            listStationIdsArr = zeile1.Split(New Char() {" "c})
-            Dim slen As Integer = listStationIdsArr.Count
-            For sws As Integer = 0 To slen - 1
-                If listStationIdsArr(sws) <> "" Then
-                    allStationsList.Add(listStationIdsArr(sws))
+            Dim lineText As String = StationIdsRichEditBox.Lines(Lines)
+            lineText = lineText.Trim
+            listStationIdsArr = lineText.Split(New Char() {" "c})
+            Dim idCount As Integer = listStationIdsArr.Count
+            For idIndex As Integer = 0 To idCount - 1
+                If listStationIdsArr(idIndex) <> "" Then
+                    allStationsList.Add(listStationIdsArr(idIndex))
                 End If
             Next
         Next Lines
