@@ -25,7 +25,7 @@ Public Class uoPickDataset
     End Sub
 
 
-    Private Sub InitialSelection_Frm1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub uoPickDataset_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Timer1.Enabled = True
         StationIdsRichEditBox.ShortcutsEnabled = False
 
