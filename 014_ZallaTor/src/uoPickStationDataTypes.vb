@@ -222,16 +222,16 @@ Public Class uoPickStationDataTypes
                         Dim stationProperDataTypeKVPList As New List(Of KeyValuePair(Of String, String))
                         Dim myDataTypesHTenum As IDictionaryEnumerator = mAllDataTypesForStationsHT.GetEnumerator
                         While myDataTypesHTenum.MoveNext()
-                            Dim stationIdObj As Object = myDataTypesHTenum.Current
-                            Dim stationId As String = stationIdObj.key
+                            Dim dataTypeEntry As Object = myDataTypesHTenum.Current
+                            Dim dataTypeId As String = dataTypeEntry.key
                             Dim htDataTypes As New dataTypeInfo
-                            htDataTypes = stationIdObj.Value
-                            Dim datatypeNames As List(Of String) = htDataTypes.datatypeNotes
+                            htDataTypes = dataTypeEntry.Value
+                            Dim dataTypeLocationIds As List(Of String) = htDataTypes.datatypeNotes
 
-                            If datatypeNames.Contains(locationId) Then
-                                stationDataTypeKVPList.Add(New KeyValuePair(Of String, String)(stationId, htDataTypes.datatypeName))
+                            If dataTypeLocationIds.Contains(locationId) Then
+                                stationDataTypeKVPList.Add(New KeyValuePair(Of String, String)(dataTypeId, htDataTypes.datatypeName))
 
-                                URLStr = mPrefs.ServerURL & "/stations?limit=" & Limit.ToString & "&locationid=" & locationId & "&datatypeid=" & stationIdObj.Key & "&datasetid=" & datasetId
+                                URLStr = mPrefs.ServerURL & "/stations?limit=" & Limit.ToString & "&locationid=" & locationId & "&datatypeid=" & dataTypeEntry.Key & "&datasetid=" & datasetId
                                 urlList.Add(URLStr)
 
                             End If
