@@ -384,11 +384,11 @@ Public Class uoPickStationDataTypes
         Dim tooManyYears As Integer = CInt(mdatasetAttributes.Item("yrsPerQuery"))
 
         Dim datasethigh As Date = Date.Parse(mdatasetAttributes.Item("maxdate"))
-        Dim datasetloww As Date = Date.Parse(mdatasetAttributes.Item("mindate"))
+        Dim datasetlow As Date = Date.Parse(mdatasetAttributes.Item("mindate"))
 
         ' Only calendar years are compared. For example, mindate 2001-06-01 and maxdate 2010-01-01
         ' give a span of 9, so a yrsPerQuery of 10 shows no date dialog.
-        Dim datasetSpanYrs As Integer = datasethigh.Year - datasetloww.Year
+        Dim datasetSpanYrs As Integer = datasethigh.Year - datasetlow.Year
         Dim selectedStartDate As String = ""
         Dim selectedEndDate As String = ""
         Dim selectedEndDate2 As Date
@@ -447,8 +447,8 @@ Public Class uoPickStationDataTypes
             End If
 
         Else
-            selectedStartDate = datasetloww.ToString("yyyyMMdd")
-            selectedStartDate2 = datasetloww
+            selectedStartDate = datasetlow.ToString("yyyyMMdd")
+            selectedStartDate2 = datasetlow
             selectedEndDate2 = datasethigh
         End If
 
