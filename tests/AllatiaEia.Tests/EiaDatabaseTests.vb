@@ -28,6 +28,12 @@ Public Class EiaDatabaseTests
         Return mgr.OpenDb("EIA", OpenCreateMode.OC_OPEN, ReadWriteMode.ReadOnly, Server, "", "")
     End Function
 
+    Private Shared Function OpenFile(bulk As String) As IDatabase
+        Dim mgr As IDatabaseManager = New FileDatabaseManager()
+        mgr.GetAttributes(Client)
+        Return mgr.OpenDb(bulk, OpenCreateMode.OC_OPEN, ReadWriteMode.ReadOnly, "", "", "")
+    End Function
+
     Private Shared Function Attribute(attr As Object, name As String) As Object
         For r = 0 To UBound(attr, 1)
             If attr(r, 0) = name Then Return attr(r, 1)
@@ -242,9 +248,7 @@ Public Class EiaDatabaseTests
             Using client As New WebClient()
                 client.DownloadFile(Server & "/bulk/ELEC.txt", bulk)
             End Using
-            Dim mgr As IDatabaseManager = New FileDatabaseManager()
-            mgr.GetAttributes(Client)
-            db = mgr.OpenDb(bulk, OpenCreateMode.OC_OPEN, ReadWriteMode.ReadOnly, "", "", "")
+            db = OpenFile(bulk)
             Assert.Equal("22 series found" & vbCrLf & "4 categories found", db.GetAttributes()(0, 1))
             Dim attr As Object = Nothing
             Assert.Equal({"2014 69000", "2015 69000", "2016 69000", "2017 69000"}, Read("ELEC.SALES.CA-ALL.A", attr))
@@ -306,9 +310,7 @@ Public Class EiaDatabaseTests
         Dim category = "{""category_id"":""7"",""parent_category_id"":""0"",""name"":""Demand"",""childseries"":[""EBA.US.D.HL""]}"
         File.WriteAllText(bulk, "{""series_id"":""EBA.US.D.HL"",""name"":""Demand"",""f"":""HL"",""start"":""20180613T05-05"",""end"":""20180613T06-05"",""data"":[[""20180613T06-05"",2],[""20180613T05-05"",1]]}" & vbLf & category & vbLf & category & vbLf)
         Try
-            Dim mgr As IDatabaseManager = New FileDatabaseManager()
-            mgr.GetAttributes(Client)
-            db = mgr.OpenDb(bulk, OpenCreateMode.OC_OPEN, ReadWriteMode.ReadOnly, "", "", "")
+            db = OpenFile(bulk)
             Assert.EndsWith("1 duplicate categories found", CStr(db.GetAttributes()(0, 1)))
             Dim attr As Object = Nothing
             Assert.Equal({"2018-06-13 11:00 2", "2018-06-13 10:00 1"}, Read("EBA.US.D.HL", attr))
