@@ -38,11 +38,6 @@ Public Class ucTradingEconomics
 
         If vTabPage.Controls.Count > 0 Then
             bExists = True
-            Dim searchGrid As DD_DataGridView = FindControlRecursive(vTabPage, "DD_DataGridView1")
-
-            If searchGrid.Rows.Count > 0 Then
-                bExists = True
-            End If
         End If
 
         ' A panel is built only when the page holds no controls yet.
