@@ -35,8 +35,8 @@ Public Class DownloadData_Job
     Dim totalobs As Integer = 0
 
     ''' <summary>
-    ''' rColl and rJsonResponseList are filled in place and shared with the caller. Only the
-    ''' first series id goes into the cache key.
+    ''' rColl and rJsonResponseList are filled in place and shared with the caller. Every
+    ''' series id goes into the cache key.
     ''' </summary>
     Public Sub New(ByRef rColl As Hashtable, ByRef rJsonResponseList As List(Of JToken), ByVal workUnits As Integer,
                    ByVal vsJobTitle As String, ByVal vsURL As String, ByVal registrationKey As String,
@@ -78,9 +78,9 @@ Public Class DownloadData_Job
             RaiseUpdateProgress()
             RaiseChangeProgressText("Getting results starting at year " & msEndYear & "...")
             Dim uriString As String
-            ' The cache key is the base URL, the first series id, "/" and the end year. The
-            ' other series in the list are not part of the key.
-            uriString = downloadData.vURL & downloadData.lseriesList(0) & "/" & msEndYear
+            ' The cache key is the base URL, the series ids, "/" and the end year, so a reply
+            ' for other series is not taken for this list.
+            uriString = downloadData.vURL & String.Join(",", downloadData.lseriesList) & "/" & msEndYear
 
             Dim ok As Boolean
             ok = clsDownloadCache.GetContent(uriString, s)
@@ -91,10 +91,11 @@ Public Class DownloadData_Job
                 rc = ParseResponse(s, downloadData.lseriesList, mColl, mJsonResponseList, errorMsg)
                 If rc = 0 Then
                     ' ParseResponse returns 0 and sets this message when the server rejects
-                    ' the end year. Only this exact text triggers a retry one year earlier.
+                    ' the end year. A message holding the same phrase it matches triggers a
+                    ' retry one year earlier.
                     ' The year string is converted to a number, reduced, and stored back as a
                     ' string.
-                    If errorMsg.Equals("endyear is invalid.") Then
+                    If errorMsg.Contains("endyear is invalid") Then
                         'this isnt the best way to do it.
                         msEndYear = msEndYear - 1
                         ' rc is 0 but errorMsg is set, so the loop condition continues.
@@ -155,7 +156,7 @@ Public Class DownloadData_Job
                         msContentType = CType(resp, HttpWebResponse).ContentType
                         rc = ParseResponse(s, downloadData.lseriesList, mColl, mJsonResponseList, errorMsg)
                         If rc = 0 Then
-                            If errorMsg.Equals("endyear is invalid.") Then
+                            If errorMsg.Contains("endyear is invalid") Then
                                 'this isnt the best way to do it.
                                 msEndYear = msEndYear - 1
                                 GoTo nextIter

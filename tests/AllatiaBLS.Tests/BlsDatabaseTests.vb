@@ -60,6 +60,9 @@ Public Class BlsDatabaseTests
 
     <Fact>
     Public Sub BrowseHandsTheEnteredSeriesToSearchNext()
+        ' A series read just before is asked for again, along with one that was not.
+        Dim attr0 As Object = Nothing, vals0 As Object = Nothing, ids0 As Object = Nothing
+        OpenDb("ApiKey:TESTKEY").ReadObject("CUUR0000SA0", "", attr0, vals0, ids0)
         Dim db = OpenDb("ApiKey:TESTKEY")
         Dim typist As New Timer With {.Interval = 100, .Enabled = True}
         AddHandler typist.Tick, Sub()
@@ -81,6 +84,46 @@ Public Class BlsDatabaseTests
         Assert.Equal({"CUUR0000SA0", "PRS85006092"}, found.Keys.OrderBy(Function(k) k))
         Assert.Equal("1998M01", Attribute(found("CUUR0000SA0"), "start"))
         Assert.Equal("2024Q4", Attribute(found("PRS85006092"), "end"))
+    End Sub
+
+    <Fact>
+    Public Sub AnEndYearRefusedInMoreWordsIsAskedForOneYearEarlier()
+        ' A service of its own refuses 2030 with more text than the bare phrase; 2029 gets an
+        ' empty block, which ends the job.
+        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        probe.Start()
+        Dim url = "http://127.0.0.1:" & CType(probe.LocalEndpoint, Net.IPEndPoint).Port & "/"
+        probe.Stop()
+        Dim listener As New Net.HttpListener()
+        listener.Prefixes.Add(url)
+        listener.Start()
+        Dim years As New List(Of String)
+        Dim serve As New Threading.Thread(
+            Sub()
+                Try
+                    While True
+                        Dim ctx = listener.GetContext()
+                        Dim year = CStr(Newtonsoft.Json.Linq.JObject.Parse(New IO.StreamReader(ctx.Request.InputStream).ReadToEnd())("endyear"))
+                        years.Add(year)
+                        Dim reply = If(year = "2030", "{""status"":""REQUEST_FAILED_INVALID_PARAMETERS"",""message"":[""endyear is invalid. The latest year is 2029.""]}",
+                                       "{""status"":""REQUEST_SUCCEEDED"",""message"":[],""Results"":{""series"":[{""seriesID"":""X"",""data"":[]}]}}")
+                        Dim bytes = Text.Encoding.UTF8.GetBytes(reply)
+                        ctx.Response.OutputStream.Write(bytes, 0, bytes.Length)
+                        ctx.Response.Close()
+                    End While
+                Catch ex As Exception
+                End Try
+            End Sub) With {.IsBackground = True}
+        serve.Start()
+        Dim job As New DownloadData_Job(New Hashtable, New List(Of Newtonsoft.Json.Linq.JToken), 10, "", url, "TESTKEY", New List(Of String) From {"X"}, "2030", Nothing)
+        Dim run As New Threading.Thread(Sub() job.DownloadTask(Nothing))
+        run.Start()
+        Dim ended = run.Join(10000)
+        If Not ended Then run.Abort()
+        listener.Stop()
+        Assert.True(ended)
+        Assert.Equal({"2030", "2029"}, years)
+        Assert.Equal("", job.GetErrorMsg())
     End Sub
 
     <Fact>
