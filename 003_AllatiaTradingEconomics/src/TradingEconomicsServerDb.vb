@@ -102,7 +102,7 @@ Public Class TradingEconomicsServerDb
         Dim separators As Char() = {"_"c}
         Dim pos As Integer = objectId.IndexOf(":"c)
         Dim symbol As String() = objectId.Split(separators, System.StringSplitOptions.RemoveEmptyEntries)
-        Dim typeofseriesA As String = symbol(1).First
+        Dim typeofseriesA As String = UCase(symbol(1).First)
         If pos > -1 Then
             If typeofseriesA.Equals("F") Then
                 Dim errorMessage As String = ""
@@ -173,7 +173,7 @@ Public Class TradingEconomicsServerDb
         Dim tempvals As String = ""
         Dim separators As Char() = {"_"c}
         Dim symbol As String() = objectId.Split(separators, System.StringSplitOptions.RemoveEmptyEntries)
-        Dim typeofseries As String = symbol(1).First
+        Dim typeofseries As String = UCase(symbol(1).First)
         Dim freq As String = symbol(1).Substring(1)
         If objectId.IndexOf(":"c) > -1 Then
             If typeofseries.Equals("F") Then

@@ -919,6 +919,10 @@ Public Class jsonResponseReader
                     ElseIf words(1).Equals("DAILY") Then
                         startDate = DateTime.ParseExact(d1, "dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture).ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture)
                         endDate = DateTime.ParseExact(d3, "dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture).ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture)
+                    Else
+                        ' A forecast reply's row carries the date of the last close.
+                        startDate = CType(d1, Date).ToString("MM/dd/yyyy")
+                        endDate = CType(d3, Date).ToString("MM/dd/yyyy")
                     End If
                 Catch ex As FormatException
                     ' Dates that do not fit the expected pattern are converted with the current

@@ -82,6 +82,21 @@ Public Class TradingEconomicsTests
     End Sub
 
     <Fact>
+    Public Sub AMarketForecastIdReadsItsForecastInEitherCase()
+        Dim db = Open(Key)
+        Dim attr As Object = Nothing
+        Dim quarters = Read(db, "eurusd:cur_fquarterly", attr)
+        Assert.Equal({"06/15/2024", "09/15/2024", "12/15/2024", "03/15/2025"}, quarters.Keys.ToArray)
+        Assert.Equal("q", Attribute(attr, "freq"))
+
+        ' The market attribute read dates a forecast by its reply's date.
+        Dim msg As String = ""
+        Assert.True(DirectCast(db, TradingEconomicsServerDb).jreader.ReadMarketSeriesAttributes("EURUSD:CUR_FQuarterly", attr, msg))
+        Assert.Equal("03/15/2024", Attribute(attr, "start"))
+        Assert.Equal("currency", Attribute(attr, "mktType"))
+    End Sub
+
+    <Fact>
     Public Sub UnknownSymbolsGiveTheServicesMessage()
         Dim db = Open(Key)
         For Each id In {"NOSUCH_Monthly", "NOSUCH:CUR_Daily"}
