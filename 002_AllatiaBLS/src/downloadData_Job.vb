@@ -205,7 +205,7 @@ nextIter:
 
     ''' <summary>
     ''' Parses one response and appends it to rJsonResponse. It adds or updates one entry per
-    ''' series id in seriesInfoHT. It returns the observation count of the last series read, or
+    ''' series id in seriesInfoHT. It returns the observation count of all the series read, or
     ''' 0 when none had data or the end year was rejected. Other failure statuses throw a
     ''' COMException.
     ''' </summary>
@@ -216,6 +216,7 @@ nextIter:
         Dim message As String = ""
         Dim currentYear As String = Now.Year.ToString
         Dim obs As Integer = 0
+        Dim blockObs As Integer = 0
 
         Dim ser As JToken
         If rJsonResponse Is Nothing Then
@@ -315,6 +316,7 @@ setcontinuetrue:
                     Dim jobs As JArray = CType(data2, JArray)
                     obs = jobs.Count
                     totalobs += obs
+                    blockObs += obs
                     If obs > 0 Then
                         ' The first element is taken as the latest observation and the last
                         ' element as the earliest. With period "M01", "start" becomes the year
@@ -380,7 +382,7 @@ setcontinuetrue:
             End If
         End If
 
-        Return obs
+        Return blockObs
 
 
     End Function

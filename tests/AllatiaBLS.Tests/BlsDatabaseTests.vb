@@ -86,10 +86,11 @@ Public Class BlsDatabaseTests
         Assert.Equal("2024Q4", Attribute(found("PRS85006092"), "end"))
     End Sub
 
-    <Fact>
-    Public Sub AnEndYearRefusedInMoreWordsIsAskedForOneYearEarlier()
-        ' A service of its own refuses 2030 with more text than the bare phrase; 2029 gets an
-        ' empty block, which ends the job.
+    ''' <summary>
+    ''' Runs a download job for the ids from end year 2030 against a service of its own that
+    ''' answers each end year with replyFor's text, and returns the end years asked for.
+    ''' </summary>
+    Private Shared Function EndYearsAsked(replyFor As Func(Of String, String), ids As List(Of String), coll As Hashtable) As List(Of String)
         Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
         probe.Start()
         Dim url = "http://127.0.0.1:" & CType(probe.LocalEndpoint, Net.IPEndPoint).Port & "/"
@@ -105,9 +106,7 @@ Public Class BlsDatabaseTests
                         Dim ctx = listener.GetContext()
                         Dim year = CStr(Newtonsoft.Json.Linq.JObject.Parse(New IO.StreamReader(ctx.Request.InputStream).ReadToEnd())("endyear"))
                         years.Add(year)
-                        Dim reply = If(year = "2030", "{""status"":""REQUEST_FAILED_INVALID_PARAMETERS"",""message"":[""endyear is invalid. The latest year is 2029.""]}",
-                                       "{""status"":""REQUEST_SUCCEEDED"",""message"":[],""Results"":{""series"":[{""seriesID"":""X"",""data"":[]}]}}")
-                        Dim bytes = Text.Encoding.UTF8.GetBytes(reply)
+                        Dim bytes = Text.Encoding.UTF8.GetBytes(replyFor(year))
                         ctx.Response.OutputStream.Write(bytes, 0, bytes.Length)
                         ctx.Response.Close()
                     End While
@@ -115,15 +114,38 @@ Public Class BlsDatabaseTests
                 End Try
             End Sub) With {.IsBackground = True}
         serve.Start()
-        Dim job As New DownloadData_Job(New Hashtable, New List(Of Newtonsoft.Json.Linq.JToken), 10, "", url, "TESTKEY", New List(Of String) From {"X"}, "2030", Nothing)
+        Dim job As New DownloadData_Job(coll, New List(Of Newtonsoft.Json.Linq.JToken), 10, "", url, "TESTKEY", ids, "2030", Nothing)
         Dim run As New Threading.Thread(Sub() job.DownloadTask(Nothing))
         run.Start()
         Dim ended = run.Join(10000)
         If Not ended Then run.Abort()
         listener.Stop()
         Assert.True(ended)
-        Assert.Equal({"2030", "2029"}, years)
         Assert.Equal("", job.GetErrorMsg())
+        Return years
+    End Function
+
+    <Fact>
+    Public Sub AnEndYearRefusedInMoreWordsIsAskedForOneYearEarlier()
+        ' 2030 is refused with more text than the bare phrase; 2029 gets an empty block, which
+        ' ends the job.
+        Dim years = EndYearsAsked(Function(year) If(year = "2030", "{""status"":""REQUEST_FAILED_INVALID_PARAMETERS"",""message"":[""endyear is invalid. The latest year is 2029.""]}",
+                                       "{""status"":""REQUEST_SUCCEEDED"",""message"":[],""Results"":{""series"":[{""seriesID"":""X"",""data"":[]}]}}"),
+                                  New List(Of String) From {"X"}, New Hashtable)
+        Assert.Equal({"2030", "2029"}, years)
+    End Sub
+
+    <Fact>
+    Public Sub OlderBlocksAreAskedForWhileAnySeriesStillHasData()
+        ' Y has data only in the 2030 block while X goes on to 1990, so a block whose last
+        ' series has no data must not end the job.
+        Dim coll As New Hashtable
+        Dim years = EndYearsAsked(Function(year) "{""status"":""REQUEST_SUCCEEDED"",""message"":[],""Results"":{""series"":[" &
+                                      "{""seriesID"":""X"",""data"":[" & If(year = "1970", "", "{""year"":""" & year & """,""period"":""A01"",""value"":""1""}") & "]}," &
+                                      "{""seriesID"":""Y"",""data"":[" & If(year = "2030", "{""year"":""2030"",""period"":""A01"",""value"":""2""}", "") & "]}]}}",
+                                  New List(Of String) From {"X", "Y"}, coll)
+        Assert.Equal({"2030", "2010", "1990", "1970"}, years)
+        Assert.Equal("1990A01", CType(coll("X"), Hashtable)("start"))
     End Sub
 
     <Fact>
