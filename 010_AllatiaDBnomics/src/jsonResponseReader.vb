@@ -746,7 +746,7 @@ Public Class jsonResponseReader
             wResult = wForm.ShowDialog(rfrmParent)
         Else
             wForm.StartPosition = FormStartPosition.CenterParent
-            wForm.ShowDialog()
+            wResult = wForm.ShowDialog()
 
         End If
 
@@ -869,10 +869,11 @@ Public Class jsonResponseReader
         Dim vResponse As String = ""
         Dim vContentType As String = ""
 
-        ' No message box here; the error text goes back to the caller through rErrorMsg.
+        ' No message box here; the error text goes back to the caller through rErrorMsg, with empty
+        ' text returned on a cancel or a failure.
         vResponse = Me.DownloadData(Nothing, vURL, rErrorMsg, "Series metadata", vContentType)
 
-        If vResponse.Equals("User cancelled") Then Return Nothing
+        If vResponse.Equals("User cancelled") OrElse rErrorMsg.Length > 0 Then Return ""
 
         Return vResponse
 

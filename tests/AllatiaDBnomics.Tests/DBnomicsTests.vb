@@ -148,6 +148,9 @@ Public Class DBnomicsTests
         Dim unknown = Assert.Throws(Of COMException)(Sub() Read(db, "IMF__CPI__M.XX.PCPI_IX", attr))
         Assert.Equal(&H80040845, unknown.ErrorCode)
         Assert.Equal("Series not found: IMF/CPI/M.XX.PCPI_IX", unknown.Message)
+        ' A failed download is not kept, so reading the series again gives the same reason.
+        Dim again = Assert.Throws(Of COMException)(Sub() Read(db, "IMF__CPI__M.XX.PCPI_IX", attr))
+        Assert.Equal(unknown.Message, again.Message)
 
         Dim malformed = Assert.Throws(Of COMException)(Sub() Read(db, "IMF__CPI", attr))
         Assert.Equal("Invalid series name.", malformed.Message)
