@@ -247,14 +247,24 @@ Public Class ucSearchSeries
             Dim currentValues As String() = mDimDictionary.Item(dimLabel)
             Dim newArray As List(Of String) = mDimDictionary(dimLabel).ToList
 
+            ' A value already in the filter is unchecked, and a dimension left with no value is
+            ' dropped from the filter.
             If Not newArray.Contains(dimValue) Then
                 newArray.Add(dimValue)
-                arrValues = newArray.ToArray()
+            Else
+                newArray.Remove(dimValue)
             End If
-            mDimDictionary(dimLabel) = arrValues
+            arrValues = newArray.ToArray()
+            If arrValues.Length > 0 Then
+                mDimDictionary(dimLabel) = arrValues
+            Else
+                mDimDictionary.Remove(dimLabel)
+            End If
         End If
 
-
+        ' A changed filter starts again at the first page.
+        offset = 0
+        mPageNumber = 1
         Timer1.Enabled = True
     End Sub
     Private Sub Dimensions_Click(dimLabel As String, dimValues As String())
@@ -265,6 +275,8 @@ Public Class ucSearchSeries
         Else
             mDimDictionary.Remove(dimLabel)
         End If
+        offset = 0
+        mPageNumber = 1
         Timer1.Enabled = True
     End Sub
 
@@ -362,6 +374,8 @@ Public Class ucSearchSeries
     Private Sub ResetBT_Click(sender As Object, e As EventArgs) Handles ResetBT.Click
         ' Clearing the filters requeries the series and rebuilds the dimension list.
         mDimDictionary.Clear()
+        offset = 0
+        mPageNumber = 1
         Timer1.Enabled = True
         Timer2.Enabled = True
     End Sub
@@ -396,6 +410,9 @@ Public Class ucSearchSeries
     End Sub
     Private Sub btnFind_Click(sender As Object, e As EventArgs) Handles btnFind.Click
         mSearchText = SearchTB.Text
+        ' A new search starts at the first page.
+        offset = 0
+        mPageNumber = 1
         Timer1.Enabled = True
     End Sub
     Private Sub NextPage_Click(sender As Object, e As EventArgs) Handles NextPage.Click
@@ -668,6 +685,8 @@ Public Class ucSearchSeries
             ' The search text changes only on Enter or the Search button, so typing alone does not
             ' query.
             mSearchText = SearchTB.Text
+            offset = 0
+            mPageNumber = 1
             Timer1.Enabled = True
         End If
 

@@ -201,6 +201,15 @@ Public Class DBnomicsTests
                 Assert.Equal({"A.FR.PCPI_IX"}, Codes(grid))
                 Find(Of Button)(series, "FirstPage").PerformClick()
                 WaitFor(Function() grid.RowCount = 15, "page 1")
+                ' A search from page 2 lists its results from the first page on.
+                Find(Of Button)(series, "NextPage").PerformClick()
+                WaitFor(Function() grid.RowCount = 1, "page 2 again")
+                Find(Of TextBox)(series, "SearchTB").Text = "France"
+                Find(Of Button)(series, "btnFind").PerformClick()
+                WaitFor(Function() grid.RowCount = 4, "search from page 2")
+                Find(Of TextBox)(series, "SearchTB").Text = ""
+                Find(Of Button)(series, "btnFind").PerformClick()
+                WaitFor(Function() grid.RowCount = 15, "search cleared")
 
                 Check(series, "REF_AREA", "FR - France")
                 WaitFor(Function() grid.RowCount = 4, "France")
