@@ -71,6 +71,9 @@ Public Class jsonResponseReader
                         rstr = responseReader.ReadToEnd()
                         responseReader.Close()
                         rContentType = CType(response, HttpWebResponse).ContentType
+                        ' Only a reply read in full is cached; a failed download is tried again
+                        ' on the next call.
+                        clsDownloadCache.AddFile(vURL, rstr, rContentType)
 
                     Catch vwebexcp As WebException
                         ' ContentLength is -1 when the header is absent, so such error bodies are
@@ -98,8 +101,6 @@ Public Class jsonResponseReader
             ' into it.
             rError.errorMessage = ex.Message
         End Try
-
-        clsDownloadCache.AddFile(vURL, rstr, rContentType)
 
         Return rstr
 
@@ -258,7 +259,7 @@ Public Class jsonResponseReader
         ' An empty reply means the download failed. Only INVALID_API_KEY triggers a renewal and a
         ' single retry.
         If vResponsetr.Length <= 0 Then
-            If rError.errorCode.Equals("INVALID_API_KEY") Then
+            If rError.errorCode IsNot Nothing AndAlso rError.errorCode.Equals("INVALID_API_KEY") Then
                 mPrefs.apiKey = GetNewAPIKey(rError)
 
                 ' An empty key from the renewal ends the call with Nothing.
@@ -305,7 +306,7 @@ Public Class jsonResponseReader
         vResponsetr = DownloadData(Nothing, vMetaDataURL, rError, vDialogTitle, rsContentType)
 
         If vResponsetr.Length <= 0 Then
-            If rError.errorCode.Equals("INVALID_API_KEY") Then
+            If rError.errorCode IsNot Nothing AndAlso rError.errorCode.Equals("INVALID_API_KEY") Then
                 mPrefs.apiKey = GetNewAPIKey(rError)
 
                 If mPrefs.apiKey.Length = 0 Then
@@ -382,7 +383,7 @@ Public Class jsonResponseReader
         vResponsetr = DownloadData(Nothing, vMetaDataURL, rError, vDialogTitle, rsContentType)
 
         If vResponsetr.Length <= 0 Then
-            If rError.errorCode.Equals("INVALID_API_KEY") Then
+            If rError.errorCode IsNot Nothing AndAlso rError.errorCode.Equals("INVALID_API_KEY") Then
                 mPrefs.apiKey = GetNewAPIKey(rError)
 
                 If mPrefs.apiKey.Length = 0 Then
@@ -469,7 +470,7 @@ Public Class jsonResponseReader
         vResponsetr = DownloadData(Nothing, vMetaDataURL, rError, vDialogTitle, rsContentType)
 
         If vResponsetr.Length <= 0 Then
-            If rError.errorCode.Equals("INVALID_API_KEY") Then
+            If rError.errorCode IsNot Nothing AndAlso rError.errorCode.Equals("INVALID_API_KEY") Then
                 mPrefs.apiKey = GetNewAPIKey(rError)
 
                 If mPrefs.apiKey.Length = 0 Then
@@ -594,7 +595,7 @@ Public Class jsonResponseReader
         vResponsetr = DownloadData(Nothing, vFirstOrLastDateUrl, rError, vDialogTitle, rsContentType)
 
         If vResponsetr.Length <= 0 Then
-            If rError.errorCode.Equals("INVALID_API_KEY") Then
+            If rError.errorCode IsNot Nothing AndAlso rError.errorCode.Equals("INVALID_API_KEY") Then
                 mPrefs.apiKey = GetNewAPIKey(rError)
 
                 If mPrefs.apiKey.Length = 0 Then
@@ -661,7 +662,7 @@ Public Class jsonResponseReader
         vResponsetr = DownloadData(Nothing, vLatestURL, rError, vDialogTitle, rsContentType)
 
         If vResponsetr.Length <= 0 Then
-            If rError.errorCode.Equals("INVALID_API_KEY") Then
+            If rError.errorCode IsNot Nothing AndAlso rError.errorCode.Equals("INVALID_API_KEY") Then
                 mPrefs.apiKey = GetNewAPIKey(rError)
 
                 If mPrefs.apiKey.Length = 0 Then
@@ -879,7 +880,7 @@ Public Class jsonResponseReader
         ' rUrl holds the URL built before any key renewal.
         rUrl = vSeriesUrl
         vResponsetr = DownloadData(Nothing, vSeriesUrl, rError, "Get data for " + words(2), vErrBack)
-        If vResponsetr.Length <= 0 AndAlso Not rError Is Nothing AndAlso rError.errorCode.Equals("INVALID_API_KEY") Then
+        If vResponsetr.Length <= 0 AndAlso Not rError Is Nothing AndAlso rError.errorCode IsNot Nothing AndAlso rError.errorCode.Equals("INVALID_API_KEY") Then
             mPrefs.apiKey = GetNewAPIKey(rError)
 
             If mPrefs.apiKey.Length = 0 Then
@@ -1146,7 +1147,7 @@ Public Class jsonResponseReader
         vResponsetr = DownloadData(Nothing, vbatchRunURL1, rError, vDialogTitle, rsContentType)
 
         If vResponsetr.Length <= 0 Then
-            If rError.errorCode.Equals("INVALID_API_KEY") Then
+            If rError.errorCode IsNot Nothing AndAlso rError.errorCode.Equals("INVALID_API_KEY") Then
                 mPrefs.apiKey = GetNewAPIKey(rError)
 
                 If mPrefs.apiKey.Length = 0 Then
@@ -1264,7 +1265,7 @@ Public Class jsonResponseReader
         vResponsetr = DownloadData(Nothing, vLatestURL, rError, vDialogTitle, rsContentType)
 
         If vResponsetr.Length <= 0 Then
-            If rError.errorCode.Equals("INVALID_API_KEY") Then
+            If rError.errorCode IsNot Nothing AndAlso rError.errorCode.Equals("INVALID_API_KEY") Then
                 mPrefs.apiKey = GetNewAPIKey(rError)
 
                 If mPrefs.apiKey.Length = 0 Then
@@ -1353,7 +1354,7 @@ Public Class jsonResponseReader
         Dim vDialogTitle = "Get series names"
         vResponsetr = DownloadData(Nothing, vLatestURL1, rError, vDialogTitle, rsContentType)
         If vResponsetr.Length <= 0 Then
-            If rError.errorCode.Equals("INVALID_API_KEY") Then
+            If rError.errorCode IsNot Nothing AndAlso rError.errorCode.Equals("INVALID_API_KEY") Then
                 mPrefs.apiKey = GetNewAPIKey(rError)
 
                 If mPrefs.apiKey.Length = 0 Then

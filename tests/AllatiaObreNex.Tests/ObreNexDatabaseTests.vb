@@ -78,6 +78,24 @@ Public Class ObreNexDatabaseTests
         Assert.Equal(4, Read(first, "markets__Price__isin:XS0000000011__volume", attr).Count)
     End Sub
 
+    <Fact>
+    Public Sub ADownloadThatFailsGivesItsErrorAndIsTriedAgainWhenTheServerAnswers()
+        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        probe.Start()
+        Dim port = DirectCast(probe.LocalEndpoint, Net.IPEndPoint).Port
+        probe.Stop()
+        Dim prefs As New ObreNexPrefs With {.ServerURL = Server, .userName = User, .userPswd = Password}
+        Dim reader As New jsonResponseReader(prefs)
+        Dim apiError As New ObreNexAPIError
+        prefs.apiKey = reader.GetNewAPIKey(apiError)
+        ' Nothing listens on the port yet: the download fails with a network error.
+        prefs.ServerURL = "http://127.0.0.1:" & port & "/obrenex"
+        Assert.Null(reader.GetVariableMetadata("markets", "Price", apiError))
+        Assert.Equal("No data returned", apiError.errorMessage)
+        DataServices.Server.Start(port)
+        Assert.True(reader.GetVariableMetadata("markets", "Price", apiError).ContainsKey("close"))
+    End Sub
+
     Private Shared Function Find(Of T As Control)(parent As Control, name As String) As T
         Return parent.Controls.Find(name, True).OfType(Of T).First(Function(c) c.Visible)
     End Function
