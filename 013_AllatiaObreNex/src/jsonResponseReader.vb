@@ -131,7 +131,7 @@ Public Class jsonResponseReader
             vWaitDialogResult = frmWaitDialog.ShowDialog(rfrmParent)
         Else
             frmWaitDialog.StartPosition = FormStartPosition.CenterParent
-            frmWaitDialog.ShowDialog()
+            vWaitDialogResult = frmWaitDialog.ShowDialog()
         End If
 
         Dim vError As ObreNexAPIError = frmWaitDialog.GetErrorMsg()
