@@ -842,7 +842,12 @@ Public Class jsonResponseReader
         vObreNexObjectId.seriesKey = vObreNexObjectId.seriesKey.Replace(":", "=")
 
         Dim rEntityHT As Hashtable = GetNamespaceMetadata(vObreNexObjectId.providerCode, rError)
+        If rEntityHT Is Nothing Then Return False
         Dim lEntityHT As Dictionary(Of String, String) = rEntityHT(vObreNexObjectId.entityName)
+        If lEntityHT Is Nothing Then
+            rError.errorMessage = "No data returned"
+            Return False
+        End If
         Dim vIsTS As Boolean = CBool(lEntityHT("timeseries"))
         Dim vIsBatched As Boolean = CBool(lEntityHT("batched"))
         Dim vTStimeInsert As String = ""

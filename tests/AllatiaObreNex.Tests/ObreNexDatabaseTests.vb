@@ -71,6 +71,14 @@ Public Class ObreNexDatabaseTests
     End Sub
 
     <Fact>
+    Public Sub AnUnknownNamespaceOrEntityIsAReadError()
+        Dim attr As Object = Nothing
+        For Each id In {"nope__Price__isin:XS0000000011__close", "markets__Nope__isin:XS0000000011__close"}
+            Assert.Equal("No data returned", Assert.Throws(Of COMException)(Function() Read(Open(Password), id, attr)).Message)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub AnExpiredKeyIsRenewedAndTheReadSucceeds()
         Dim first = Open(Password)
         Open(Password) ' the second sign-in retires the first database's key
