@@ -88,6 +88,8 @@ Public Class ServerDatabase
                 End If
                 ' Reached when the reply parsed but was neither a series nor an error.
                 Throw New COMException("unexpected reply from server", -2147219387)
+            Else
+                Throw New COMException("unexpected reply from server", -2147219387)
             End If
         Else
             Throw New COMException("unable to fetch series from server", -2147219387)
@@ -115,6 +117,8 @@ Public Class ServerDatabase
                 ElseIf parser.lastObjectType = "error" Then
                     Throw New COMException(parser.lastErrorMessage, -2147219387)
                 End If
+                Throw New COMException("unexpected reply from server", -2147219387)
+            Else
                 Throw New COMException("unexpected reply from server", -2147219387)
             End If
         Else

@@ -127,6 +127,34 @@ Public Class EiaDatabaseTests
         Assert.Equal(-2147220491, ErrorCode(Sub() Read("ELEC.NOPE.A", attr)))
     End Sub
 
+    <Fact>
+    Public Sub AReplyTheParserCannotReadIsAnError()
+        ' A server that answers every request with a page that is no EIA reply.
+        Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        probe.Start()
+        Dim address = "http://127.0.0.1:" & DirectCast(probe.LocalEndpoint, IPEndPoint).Port & "/"
+        probe.Stop()
+        Dim listener As New HttpListener()
+        listener.Prefixes.Add(address)
+        listener.Start()
+        Dim serve As New Thread(Sub()
+                                    While listener.IsListening
+                                        Dim context = listener.GetContext()
+                                        Dim page = Text.Encoding.UTF8.GetBytes("<html>Service unavailable</html>")
+                                        context.Response.OutputStream.Write(page, 0, page.Length)
+                                        context.Response.Close()
+                                    End While
+                                End Sub) With {.IsBackground = True}
+        serve.Start()
+        Dim mgr As IDatabaseManager = New ServerDatabaseManager()
+        mgr.GetAttributes(Client)
+        mgr.SetPreferences("ApiKey:eia-test-key")
+        db = mgr.OpenDb("EIA", OpenCreateMode.OC_OPEN, ReadWriteMode.ReadOnly, address.TrimEnd("/"c), "", "")
+        Dim attr As Object = Nothing
+        Assert.Equal(-2147219387, ErrorCode(Sub() Read("ELEC.GEN.ALL-US-99.M", attr)))
+        Assert.Equal(-2147219387, ErrorCode(Sub() db.ReadObjectAttributes("ELEC.GEN.ALL-US-99.M", "", attr)))
+    End Sub
+
     ''' <summary>Shows the database's browser on a form, the host answering its messages.</summary>
     Private Function ShowBrowser() As Form
         browser = DirectCast(db.SearchByBrowser(Nothing, ""), CategoryBrowserControl)
