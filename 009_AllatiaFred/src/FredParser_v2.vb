@@ -490,7 +490,7 @@ Public Class FredParser_v2
       Dim arr As JToken = obj.Item("vintage_dates")
       If arr.Type = JTokenType.Array Then
 
-        If updates Is Nothing Then
+        If updates Is Nothing OrElse updates.Count = 0 Then
           ReDim updates(4)
         End If
 
@@ -520,7 +520,7 @@ Public Class FredParser_v2
       Dim arr As JToken = obj.Item("release_dates")
       If arr.Type = JTokenType.Array Then
 
-        If updates Is Nothing Then
+        If updates Is Nothing OrElse updates.Count = 0 Then
           ReDim updates(4)
         End If
 

@@ -1750,7 +1750,7 @@ Public Class FredParser
     Public Function ReadVintageDatesArray(ByRef updates() As String) As Boolean
         ' The array starts with 5 slots and doubles when full: 5, 10, 20. A caller-supplied array
         ' is overwritten from index 0.
-        If updates Is Nothing Then ReDim updates(4)
+        If updates Is Nothing OrElse updates.Count = 0 Then ReDim updates(4)
         ReadToken()
         ' Expect the open-bracket of the array.
         If (Not (t = JsonTokenType.ArrayStart)) Then
@@ -1811,7 +1811,7 @@ Public Class FredParser
     ' Return true if we find something that looks like a list of dates, return false if we find a parse error.
 
     Public Function ReadReleaseDatesArray(ByRef updates() As String) As Boolean
-        If updates Is Nothing Then ReDim updates(4)
+        If updates Is Nothing OrElse updates.Count = 0 Then ReDim updates(4)
         ReadToken()
         ' Expect the open-bracket of the array.
         If (Not (t = JsonTokenType.ArrayStart)) Then

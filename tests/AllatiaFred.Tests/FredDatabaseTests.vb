@@ -115,4 +115,15 @@ Public Class FredDatabaseTests
         parser.ReadSeriesAttributesFromCache(attr)
         Assert.Equal("Índice São Paulo", Attribute(attr, "description"))
     End Sub
+
+    <Fact>
+    Public Sub DateListsAreReadIntoTheEmptyArrayAnEmptyReplyLeft()
+        Dim parser As New FredParser_v2(), updates As String() = Nothing
+        Assert.True(parser.ReadSeriesVintagesReply(Text.Encoding.UTF8.GetBytes("{""vintage_dates"":[]}"), updates))
+        Assert.True(parser.ReadSeriesVintagesReply(Text.Encoding.UTF8.GetBytes("{""vintage_dates"":[""2024-01-25""]}"), updates))
+        Assert.Equal({"2024-01-25"}, updates)
+        updates = {}
+        Assert.True(parser.ReadReleaseDatesReply(Text.Encoding.UTF8.GetBytes("{""release_dates"":[{""date"":""2024-01-25""}]}"), updates))
+        Assert.Equal({"2024-01-25"}, updates)
+    End Sub
 End Class
