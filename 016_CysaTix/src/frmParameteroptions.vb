@@ -241,12 +241,13 @@ Public Class frmParameteroptions
                 If ParameterOptionsCLB.GetItemCheckState(i) = CheckState.Checked And Not mbSkipCheck Then
                     mbSkipCheck = True
                     ParameterOptionsCLB.SetItemCheckState(i, CheckState.Unchecked)
+                    If Not mbSkipCheckChange Then mselectedFiltersList.Remove(ParameterOptionsCLB.Items(i).ToString())
                 End If
             Next
         End If
         ' ItemCheck fires before the change, so this is the old state. Checked here means the item
         ' is being unchecked and is dropped from mselectedFiltersList.
-        Dim nCheckedState As CheckState = ParameterOptionsCLB.GetItemCheckState(e.Index)
+        Dim nCheckedState As CheckState = e.CurrentValue
         If Not mbSkipCheckChange Then
             Dim item As String = ParameterOptionsCLB.Items(e.Index).ToString()
             bFound = mselectedFiltersList.Contains(item)

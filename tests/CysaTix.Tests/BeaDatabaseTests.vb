@@ -161,6 +161,26 @@ Public Class BeaDatabaseTests
     End Sub
 
     <Fact>
+    Public Sub SingleChoiceItemsTheUserUncheckedStayUncheckedAfterAFilter()
+        Dim prefs As New BEADatabaseMgr.BEAPrefs With {.ServerURL = Server, .APIKey = "TESTKEY-BEA-0001"}
+        prefs.parser = New clsJsonResponseReader(prefs)
+        Dim param As New DatasetParameter With {.parameterName = "TableName", .multipleAcceptedFlag = "0"}
+        Using opt As New frmParameteroptions(Nothing, param, prefs, New DataSetInfo With {.dsName = "NIPA"}, New Hashtable(), "")
+            opt.Show()
+            Dim list = Find(Of CheckedListBox)(opt, "ParameterOptionsCLB")
+            Assert.Equal(2, list.Items.Count)
+            ' The second table is picked, then the first instead, then that pick is taken back.
+            list.SetItemChecked(1, True)
+            list.SetItemChecked(0, True)
+            list.SetItemChecked(0, False)
+            Find(Of TextBox)(opt, "FindTextBox").Text = "Table"
+            Find(Of Button)(opt, "btnFilter").PerformClick()
+            Assert.Equal(2, list.Items.Count)
+            Assert.Empty(list.CheckedItems)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub BrowsePicksDatasetAndParameterValuesAndHandsTheSeriesToTheHost()
         Dim db = OpenDb(Key)
         Dim stage = 0
