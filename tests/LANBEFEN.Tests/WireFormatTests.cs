@@ -1,5 +1,6 @@
 using System;
 using System.IO;
+using System.Runtime.Serialization;
 using System.Security.Cryptography;
 using DI.Classes;
 using LANBEFEN.Application;
@@ -64,6 +65,16 @@ namespace LANBEFEN.Tests
             Assert.Equal(new[] { (byte)EnumEncryptionType.None, (byte)comp, (byte)ser }, head);
 
             AssertSameMessage(Serializable.FromStream(stream, null, null, new Trace(false)));
+        }
+
+        [Fact]
+        public void BinaryMessageHoldingATypeOfAnotherLibraryIsRefused()
+        {
+            Serializable s = new Serializable(EnumEncryptionType.None, EnumCompressionType.None, EnumSerializationType.Binary);
+            s.ac.Result = new System.Collections.Specialized.StringCollection { "GDP" };
+            Stream stream = s.ToStream(null, null, new Trace(false));
+
+            Assert.Throws<SerializationException>(() => Serializable.FromStream(stream, null, null, new Trace(false)));
         }
 
         [Fact]

@@ -226,6 +226,28 @@ namespace DI.Classes
 			}
 		}
 
+		// only the message types of this library, and the framework types they hold, may be read
+		private sealed class WireTypesBinder : System.Runtime.Serialization.SerializationBinder
+		{
+			public override Type BindToType(string assemblyName, string typeName)
+			{
+				Type type = Type.GetType(typeName + ", " + assemblyName);
+				if (type == null || !IsWireType(type))
+					throw new System.Runtime.Serialization.SerializationException("Unexpected type in stream: " + typeName);
+				return type;
+			}
+
+			private static bool IsWireType(Type type)
+			{
+				if (type.IsArray)
+					return IsWireType(type.GetElementType());
+				if (type.IsGenericType)
+					return type.GetGenericTypeDefinition() == typeof(List<>) && IsWireType(type.GetGenericArguments()[0]);
+				return type.Assembly == typeof(Serializable).Assembly || type.IsPrimitive || type == typeof(string)
+					|| type == typeof(ArrayList) || type == typeof(Hashtable) || type == typeof(RSAParameters);
+			}
+		}
+
 		#region serializers
 
 		public Stream ToXmlStream()
@@ -279,6 +301,7 @@ namespace DI.Classes
 		public static Serializable FromBinaryStream(Stream streamInput)
 		{
 			BinaryFormatter binaryFormatter = new BinaryFormatter();
+			binaryFormatter.Binder = new WireTypesBinder();
 			object obj = binaryFormatter.Deserialize(streamInput);
 
 			return ((Serializable)obj);
@@ -619,6 +642,7 @@ namespace DI.Classes
 
 				start = DateTime.Now;
 				BinaryFormatter formatter = new BinaryFormatter();
+				formatter.Binder = new WireTypesBinder();
 				serializable.ac = ((Serializable)formatter.Deserialize(inputStream)).ac;
 				timeSpan = DateTime.Now - start;
 				trace.add("Deserialization/Binary: " + timeSpan.TotalSeconds);
