@@ -82,5 +82,14 @@ namespace LANBEFEN.Tests
             PeriodicDate b = new PeriodicDate(new Frequency(Code.BIMONTHLY_FEBRUARY), new CalendarDate(D("2020-01-20")));
             Assert.Equal(new[] { 2019, 6 }, new[] { b.year, b.period });
         }
+
+        [Fact]
+        public void ALoadedSeriesWithoutAVectorTakesTheFrequencyOfItsIdentifier()
+        {
+            Timeseries.Timeseries ts = new Timeseries.Timeseries();
+            ts.data.vector = null;
+            ts.metadata.identifier.galtavex = new GALTAVEXIdentifier("USECON", "GDP", new Frequency(Code.QUARTERLY));
+            Assert.Equal(Code.QUARTERLY, ts.FrequencyCode);
+        }
     }
 }

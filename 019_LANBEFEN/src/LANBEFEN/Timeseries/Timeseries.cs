@@ -352,6 +352,7 @@ namespace LANBEFEN.Timeseries
         {
             // If loaded, use loaded frequency.
             if (metadata.loadOK &&
+                data.vector != null &&
                 data.vector.interval != null &&
                 data.vector.interval.frequency != null)
                 return (data.vector.interval.frequency.frequencyCode);
