@@ -1,5 +1,6 @@
 using System;
 using System.Runtime.InteropServices;
+using System.Text.RegularExpressions;
 using GARRALIN.DataInsight.Database.Allatia.Configuration;
 using GARRALIN.DataInsight.Database.Allatia.Contracts;
 
@@ -30,9 +31,9 @@ namespace GARRALIN.DataInsight.Database.Allatia
                 if (credentials != null && !credentials.AreEmpty)
                 {
                     var inactiveArg = inactive ? "/inactive" : string.Empty;
-                    // Login and password are quoted so values containing spaces reach the program
-                    // as single arguments.
-                    var args = string.Format(" {0} {1} \"{2}\" {3} \"{4}\"", inactiveArg, "-u", credentials.Login, "-p", credentials.Password);
+                    // Login and password are quoted so values containing spaces or quotes reach the
+                    // program as single arguments.
+                    var args = string.Format(" {0} {1} {2} {3} {4}", inactiveArg, "-u", Quoted(credentials.Login), "-p", Quoted(credentials.Password));
                     _processStarter.Start(exePath, args);
                 }
                 else
@@ -48,6 +49,16 @@ namespace GARRALIN.DataInsight.Database.Allatia
                 // message.
                 throw new COMException("Cannot open EViews Data Navigation.\r\n" + exception.Message);
             }
+        }
+
+        /// <summary>
+        /// One argument in quotes by the Windows command-line rules: a quote inside gets a
+        /// backslash, and the backslashes before it or at the end are doubled.
+        /// </summary>
+        private static string Quoted(string value)
+        {
+            value = Regex.Replace(value ?? string.Empty, @"(\\*)""", @"$1$1\""");
+            return "\"" + Regex.Replace(value, @"(\\+)$", "$1$1") + "\"";
         }
 
         public void CloseExeIfNecessary()

@@ -1,5 +1,7 @@
 using System.Collections.Generic;
 using System.Diagnostics;
+using System.Linq;
+using System.Text.RegularExpressions;
 using GARRALIN.DataInsight.Database.Allatia.Contracts;
 
 namespace GARRALIN.DataInsight.Database.Allatia.Configuration
@@ -47,8 +49,9 @@ namespace GARRALIN.DataInsight.Database.Allatia.Configuration
         }
 
         /// <summary>
-        /// Takes the token after the last occurrence of the switch, with surrounding quotes
-        /// stripped, so "-u a -u b" gives "b".
+        /// Takes the token after the last occurrence of the switch, unquoted by the Windows
+        /// command-line rules (quotes drop, a backslash before a quote escapes it), so "-u a -u b"
+        /// gives "b".
         /// </summary>
         private string GetSwitchValue(List<string> commandLineParams, string commandSwitch)
         {
@@ -57,7 +60,8 @@ namespace GARRALIN.DataInsight.Database.Allatia.Configuration
             // A switch that is the last token has no value and yields an empty string.
             if (index >= 0 && index < commandLineParams.Count-1)
             {
-                return commandLineParams[index + 1].Trim('"');
+                return Regex.Replace(commandLineParams[index + 1], @"(\\*)""",
+                    m => new string('\\', m.Groups[1].Length / 2) + (m.Groups[1].Length % 2 == 1 ? "\"" : ""));
             }
 
             return "";
@@ -73,7 +77,7 @@ namespace GARRALIN.DataInsight.Database.Allatia.Configuration
 
         /// <summary>
         /// Drops the executable name, which may be quoted and contain spaces, and splits the rest
-        /// on single spaces.
+        /// on the spaces outside quotes.
         /// </summary>
         private static List<string> GetCommandLineParameters(string commandLine)
         {
@@ -86,9 +90,9 @@ namespace GARRALIN.DataInsight.Database.Allatia.Configuration
             // A command line with no space or no closing quote has no parameters, so the list is
             // empty.
             var parametersText = appFileNameEndIndex >= 0 ? commandLine.Substring(appFileNameEndIndex + 1) : string.Empty;
-            // Quoted values containing spaces are split into separate tokens here; only the first
-            // part is later taken as a switch value.
-            return new List<string>(parametersText.Split(new[] { " " }, System.StringSplitOptions.RemoveEmptyEntries));
+            // A quoted value stays one token with its spaces and escaped quotes; its quotes are
+            // removed when it is taken as a switch value.
+            return Regex.Matches(parametersText, @"(?:\\[\\""]|[^ ""]|""(?:\\[\\""]|[^""])*""?)+").Cast<Match>().Select(m => m.Value).ToList();
         }
     }
 }

@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
+using System.Diagnostics;
 using System.Globalization;
 using System.IO;
 using System.Reflection;
@@ -195,6 +196,30 @@ namespace GARRALIN.DataInsight.Database.Allatia.Tests
             Assert.NotNull(db.Show());
             Close(db);
             Assert.Equal(CommunicationState.Closed, host.State);
+        }
+
+        private class CommandLine : IProcessStarter, ICommandLineRetriever
+        {
+            public string Text;
+            public Process Start(string filePath, string arguments) { Text = "\"" + filePath + "\" " + arguments; return null; }
+            public string GetCommandLine(Process process) { return Text; }
+        }
+
+        [Fact]
+        public void TheBrowserProgramReadsTheLoginItIsStartedWith()
+        {
+            const string password = "no \"rth 7\\";
+            var commandLine = new CommandLine();
+            var currentDirectory = Environment.CurrentDirectory;
+            Directory.CreateDirectory(PathRetriever.GetExeDir());
+            new BrowserOpener(commandLine).OpenExeIfNecessary(new Credentials { Login = "anna lee", Password = password }, true);
+            Environment.CurrentDirectory = currentDirectory;
+
+            var read = new CommandLineParser(commandLine).CurrentParameters;
+            Assert.Equal("anna lee", read.Credentials.Login);
+            Assert.Equal(password, read.Credentials.Password);
+            Assert.True(read.RunApplicationAsInactive);
+            Assert.False(read.CloseApplication);
         }
 
         [Fact]
