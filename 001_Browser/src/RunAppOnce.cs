@@ -26,6 +26,9 @@ namespace Browser
         [DllImport("user32.dll")]
         private static extern bool SetForegroundWindow(IntPtr hWnd);
 
+        [DllImport("user32.dll")]
+        private static extern bool IsIconic(IntPtr hWnd);
+
         private const int SW_HIDE = 0;
         private const int SW_SHOWNORMAL = 1;
         private const int SW_SHOW = 5;
@@ -78,14 +81,14 @@ namespace Browser
             IntPtr handle = instance.MainWindowHandle;
 
             // An inactive start shows the other window minimized without activating it. Otherwise
-            // the window is shown and brought to the foreground.
+            // the window is shown (restored when minimized) and brought to the foreground.
             if (runAsInactive)
             {
                 ShowWindowAsync(handle, SW_SHOWMINNOACTIVE);
             }
             else
             {
-                ShowWindowAsync(handle, SW_SHOW);
+                ShowWindowAsync(handle, IsIconic(handle) ? SW_RESTORE : SW_SHOW);
                 SetForegroundWindow(handle);
             }
         }
