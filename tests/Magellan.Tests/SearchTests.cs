@@ -88,6 +88,10 @@ namespace Magellan.Tests
             Assert.Equal("USIP", rows[1008].GaltavexSeriesName);
             rows[1001].UpdateSeriesName(MnemonicPreference.GALTAVEX);
             Assert.Equal("GDP", rows[1001].SeriesName);
+            // A forecast's name carries its type; its mnemonic does not.
+            rows[1009].UpdateSeriesName(MnemonicPreference.GALTAVEX);
+            Assert.NotEqual("GDPF", rows[1009].SeriesName);
+            Assert.Equal("GDPF", rows[1009].SeriesMnemonic);
         }
 
         [Fact]

@@ -149,20 +149,20 @@ namespace Models.Timeseries
         }
 
         /// <summary>
-        /// Auto takes GaltavexSeriesName. Every other preference takes BelrobexSeriesName. SeriesName and
-        /// SeriesMnemonic both receive the same string, and only SeriesName raises a change notice.
+        /// Auto takes GaltavexSeriesName and GaltavexMnemonic. Every other preference takes
+        /// BelrobexSeriesName and BelrobexMnemonic. Only SeriesName raises a change notice.
         /// </summary>
         public void UpdateSeriesName(MnemonicPreference mnemonicPreference)
         {
             if(mnemonicPreference.Equals(MnemonicPreference.Auto))
             {
                 SeriesName = GaltavexSeriesName;
-                SeriesMnemonic = GaltavexSeriesName;
+                SeriesMnemonic = GaltavexMnemonic;
             }
             else
             {
                 SeriesName = BelrobexSeriesName;
-                SeriesMnemonic = BelrobexSeriesName;
+                SeriesMnemonic = BelrobexMnemonic;
             }
         }
     }
