@@ -32,8 +32,11 @@ namespace Models.Classification
                 // recomputed.
                 if (Keyboard.Modifiers == ModifierKeys.Control)
                 {
-                    if (!value) CheckDescendants();
-                    if (Parent != null) Parent.CheckDescendantsRecursive();
+                    lock (TreeLock)
+                    {
+                        if (!value) CheckDescendants();
+                        if (Parent != null) Parent.CheckDescendantsRecursive();
+                    }
                     return;
                 }
 
@@ -41,10 +44,14 @@ namespace Models.Classification
                 {
                     bgWorker.DoWork += (s, e) =>
                     {
-                        // Children are updated first so that CheckDescendants reads their new
-                        // state.
-                        _treeHelper.SetIsCheckedRecursive(Children,_isChecked);
-                        CheckDescendantsRecursive();
+                        // One walk at a time, so the workers of quick clicks do not interleave.
+                        lock (TreeLock)
+                        {
+                            // Children are updated first so that CheckDescendants reads their new
+                            // state.
+                            _treeHelper.SetIsCheckedRecursive(Children,_isChecked);
+                            CheckDescendantsRecursive();
+                        }
                     };
 
                     // Raised once the whole branch and its ancestors have been updated.
@@ -165,6 +172,7 @@ namespace Models.Classification
         // after hiding some children, they will be backed up here
         public ObservableCollection<ClassificationItemModel> Children_Hidden { get; set; }
 
+        private static readonly object TreeLock = new object();
         private bool _isChecked;
         private EDescendantsChecked _descendantsChecked;
         private Visibility _visibility;
