@@ -86,11 +86,9 @@ Public Class ServerDatabase
                 ElseIf parser.lastObjectType = "error" Then
                     Throw New COMException(parser.lastErrorMessage, -2147219387)
                 End If
-                ' Reached when the reply parsed but was neither a series nor an error.
-                Throw New COMException("unexpected reply from server", -2147219387)
-            Else
-                Throw New COMException("unexpected reply from server", -2147219387)
             End If
+            ' Reached when the reply did not parse, or parsed but was neither a series nor an error.
+            Throw New COMException("unexpected reply from server", -2147219387)
         Else
             Throw New COMException("unable to fetch series from server", -2147219387)
         End If
@@ -117,10 +115,8 @@ Public Class ServerDatabase
                 ElseIf parser.lastObjectType = "error" Then
                     Throw New COMException(parser.lastErrorMessage, -2147219387)
                 End If
-                Throw New COMException("unexpected reply from server", -2147219387)
-            Else
-                Throw New COMException("unexpected reply from server", -2147219387)
             End If
+            Throw New COMException("unexpected reply from server", -2147219387)
         Else
             Throw New COMException("unable to fetch series information from server", -2147219387)
         End If
