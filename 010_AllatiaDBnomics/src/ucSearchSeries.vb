@@ -263,9 +263,7 @@ Public Class ucSearchSeries
         End If
 
         ' A changed filter starts again at the first page.
-        offset = 0
-        mPageNumber = 1
-        Timer1.Enabled = True
+        FirstPage_Click(Nothing, EventArgs.Empty)
     End Sub
     Private Sub Dimensions_Click(dimLabel As String, dimValues As String())
         ' when selecting all the dimension values
@@ -275,9 +273,7 @@ Public Class ucSearchSeries
         Else
             mDimDictionary.Remove(dimLabel)
         End If
-        offset = 0
-        mPageNumber = 1
-        Timer1.Enabled = True
+        FirstPage_Click(Nothing, EventArgs.Empty)
     End Sub
 
     Private Sub btnBack_Click(sender As Object, e As EventArgs) Handles btnBack.Click
@@ -374,9 +370,7 @@ Public Class ucSearchSeries
     Private Sub ResetBT_Click(sender As Object, e As EventArgs) Handles ResetBT.Click
         ' Clearing the filters requeries the series and rebuilds the dimension list.
         mDimDictionary.Clear()
-        offset = 0
-        mPageNumber = 1
-        Timer1.Enabled = True
+        FirstPage_Click(sender, e)
         Timer2.Enabled = True
     End Sub
     Private Sub SeriesGridView_CellContentClick(sender As Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles SeriesGridView.CellContentClick
@@ -411,9 +405,7 @@ Public Class ucSearchSeries
     Private Sub btnFind_Click(sender As Object, e As EventArgs) Handles btnFind.Click
         mSearchText = SearchTB.Text
         ' A new search starts at the first page.
-        offset = 0
-        mPageNumber = 1
-        Timer1.Enabled = True
+        FirstPage_Click(sender, e)
     End Sub
     Private Sub NextPage_Click(sender As Object, e As EventArgs) Handles NextPage.Click
         ' A plain integer in TotalPagesTB sets the page, which is why Timer1_Tick leaves only the
@@ -685,9 +677,7 @@ Public Class ucSearchSeries
             ' The search text changes only on Enter or the Search button, so typing alone does not
             ' query.
             mSearchText = SearchTB.Text
-            offset = 0
-            mPageNumber = 1
-            Timer1.Enabled = True
+            FirstPage_Click(sender, e)
         End If
 
     End Sub
