@@ -114,7 +114,8 @@ namespace DataServices
             trusted.GetType().GetMethod("Import", new[] { certificateType }).Invoke(trusted, new[] { certificate });
         }
 
-        static int FreePort()
+        /// <summary>A port on 127.0.0.1 that nothing listens on at the moment.</summary>
+        public static int FreePort()
         {
             var probe = new TcpListener(IPAddress.Loopback, 0);
             probe.Start();

@@ -91,10 +91,7 @@ Public Class BlsDatabaseTests
     ''' answers each end year with replyFor's text, and returns the end years asked for.
     ''' </summary>
     Private Shared Function EndYearsAsked(replyFor As Func(Of String, String), ids As List(Of String), coll As Hashtable) As List(Of String)
-        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        probe.Start()
-        Dim url = "http://127.0.0.1:" & CType(probe.LocalEndpoint, Net.IPEndPoint).Port & "/"
-        probe.Stop()
+        Dim url = "http://127.0.0.1:" & DataServices.Server.FreePort() & "/"
         Dim listener As New Net.HttpListener()
         listener.Prefixes.Add(url)
         listener.Start()

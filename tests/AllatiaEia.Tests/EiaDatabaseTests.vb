@@ -130,10 +130,7 @@ Public Class EiaDatabaseTests
     <Fact>
     Public Sub AReplyTheParserCannotReadIsAnError()
         ' A server that answers every request with a page that is no EIA reply.
-        Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
-        probe.Start()
-        Dim address = "http://127.0.0.1:" & DirectCast(probe.LocalEndpoint, IPEndPoint).Port & "/"
-        probe.Stop()
+        Dim address = "http://127.0.0.1:" & DataServices.Server.FreePort() & "/"
         Dim listener As New HttpListener()
         listener.Prefixes.Add(address)
         listener.Start()

@@ -88,10 +88,7 @@ Public Class ObreNexDatabaseTests
 
     <Fact>
     Public Sub ADownloadThatFailsGivesItsErrorAndIsTriedAgainWhenTheServerAnswers()
-        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        probe.Start()
-        Dim port = DirectCast(probe.LocalEndpoint, Net.IPEndPoint).Port
-        probe.Stop()
+        Dim port = DataServices.Server.FreePort()
         Dim prefs As New ObreNexPrefs With {.ServerURL = Server, .userName = User, .userPswd = Password}
         Dim reader As New jsonResponseReader(prefs)
         Dim apiError As New ObreNexAPIError
