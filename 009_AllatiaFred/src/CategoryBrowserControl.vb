@@ -1300,10 +1300,11 @@ Partial Public Class CategoryBrowserControl
             Dim changesMade As Boolean = False
             Dim isActive As Boolean
 
-            ' Reconciles the dialog with the active set. Active tags left unticked are removed;
-            ' ticked tags not yet active are added; the view reloads once at the end.
+            ' Reconciles the dialog with the active set. Active tags offered and left unticked are
+            ' removed (related tags leave the active ones out, so those stay); ticked tags not yet
+            ' active are added; the view reloads once at the end.
             For Each oldTag As String In activetagitems
-                If ticks Is Nothing OrElse Not ticks.Contains(oldTag) Then
+                If tagitems.Contains(oldTag) AndAlso (ticks Is Nothing OrElse Not ticks.Contains(oldTag)) Then
                     Me.RemoveActiveTag(oldTag)
                     changesMade = True
                 End If

@@ -1033,7 +1033,7 @@ Public Class ServerDatabase
             Else
                 Dim tagText As String = Join(EscapeParameterValues(activeTags), ";")
                 url = "https://" & serverUrl &
-                    "/release/tags?" &
+                    "/release/related_tags?" &
                     "release_id=" & releaseId &
                     "&tag_names=" & tagText &
                     "&limit=" & fetchLimit &

@@ -134,6 +134,13 @@ namespace DataServices
                         var names = req.TagNames;
                         return TagList(req, ReleaseSeries(req).ToList(), names.Length > 0 ? names : null, false);
                     }
+                case "release/related_tags":
+                    {
+                        var names = req.TagNames;
+                        if (names.Length == 0) throw new BadRequest("Variable tag_names is not set.");
+                        var series = ReleaseSeries(req).Where(s => names.All(Tags(s).Contains)).ToList();
+                        return TagList(req, series, names, true);
+                    }
                 case "releases/dates":
                     return ReleaseDates(req, data["releases"], true);
                 case "release/dates":

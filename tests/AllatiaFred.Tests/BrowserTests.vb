@@ -131,4 +131,23 @@ Public Class BrowserTests
         Assert.True(nextDate > Date.Today AndAlso nextDate <= Date.Today.AddMonths(1))
         Assert.Equal(nextDate.AddMonths(-2), picker.Value.Date)
     End Sub
+
+    <Fact>
+    Public Sub FilteringAReleaseByASecondTagNarrowsItFurther()
+        Pick("200000000", "Open")
+        Dim offered As String() = Nothing
+        For Each tag In {"monthly", "nsa"}
+            WhenDialogShows(Sub(dialog, tags)
+                                offered = tags.Items.Cast(Of String)().ToArray()
+                                If offered.Contains(tag) Then CType(tags, CheckedListBox).SetItemChecked(tags.Items.IndexOf(tag), True)
+                                CType(dialog.AcceptButton, Button).PerformClick()
+                            End Sub)
+            Pick("200000050", "Filter by Tags...")
+        Next
+        ' With "monthly" active the release offers the tags its monthly series hold, not "daily".
+        Assert.DoesNotContain("daily", offered)
+        Assert.Equal({"monthly", "nsa"}, browser.GetActiveTagIds())
+        Pick("200000050", "Open")
+        Assert.Equal({"UNRATENSA"}, Rows())
+    End Sub
 End Class
