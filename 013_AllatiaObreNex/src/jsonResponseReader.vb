@@ -911,6 +911,7 @@ Public Class jsonResponseReader
         Else
             vParseState = ParseData(vResponsetr, vObreNexObjectId.fieldName, vTStimeInsert, vals, ids, rError, rObsCount, attributeDict)
         End If
+        If Not vParseState Then Return False
 
 
         ' "start" and "end" are the first and last dates after the ascending sort done by the
@@ -1010,13 +1011,14 @@ Public Class jsonResponseReader
         Try
             token = JToken.Parse(vsResponse)
         Catch ex As Exception
-            rError = Nothing
+            rError.errorMessage = ex.Message
         End Try
 
         If token Is Nothing OrElse token.Type <> JTokenType.Array Then
-            ' If the text is not a JSON array, this returns True and leaves vals and ids
-            ' untouched.
-            Return True
+            ' If the text is not a JSON array, this returns False with the parse error or "No data
+            ' returned", and leaves vals and ids untouched.
+            If token IsNot Nothing Then rError.errorMessage = "No data returned"
+            Return False
         End If
         For Each jo As JObject In token
 
@@ -1731,8 +1733,14 @@ Public Class jsonResponseReader
         Try
             token = JToken.Parse(vsResponse)
         Catch ex As Exception
-            rError = Nothing
+            rError.errorMessage = ex.Message
         End Try
+
+        ' As in ParseData, a reply that is not a JSON array is a read error.
+        If token Is Nothing OrElse token.Type <> JTokenType.Array Then
+            If token IsNot Nothing Then rError.errorMessage = "No data returned"
+            Return False
+        End If
 
         If token Is Nothing Then
             'data empty

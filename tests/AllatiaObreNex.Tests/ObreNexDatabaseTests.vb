@@ -101,6 +101,24 @@ Public Class ObreNexDatabaseTests
         Assert.True(reader.GetVariableMetadata("markets", "Price", apiError).ContainsKey("close"))
     End Sub
 
+    ''' <summary>A reader signed in to the stand-in, as OpenDb makes one.</summary>
+    Private Shared Function SignedInReader() As jsonResponseReader
+        Dim prefs As New ObreNexPrefs With {.ServerURL = Server, .userName = User, .userPswd = Password}
+        Dim reader As New jsonResponseReader(prefs)
+        prefs.apiKey = reader.GetNewAPIKey(New ObreNexAPIError)
+        Return reader
+    End Function
+
+    <Fact>
+    Public Sub ASeriesReplyThatIsNotAJsonArrayIsAReadError()
+        Dim reader = SignedInReader()
+        Dim vals As Object = Nothing, ids As Object = Nothing, count As Integer, apiError As New ObreNexAPIError
+        Assert.False(reader.ParseData("{""asOf"":""2024-01-02"",""close"":99.12}", "close", "asOf", vals, ids, apiError, count, New Hashtable))
+        Assert.Equal("No data returned", apiError.errorMessage)
+        Assert.False(reader.ParseForStructData("markets", "Yield", "<html>", vals, ids, count, New Hashtable, apiError, {"curve", "5Y", "rate"}))
+        Assert.NotEmpty(apiError.errorMessage)
+    End Sub
+
     Private Shared Function Find(Of T As Control)(parent As Control, name As String) As T
         Return parent.Controls.Find(name, True).OfType(Of T).First(Function(c) c.Visible)
     End Function
