@@ -452,7 +452,8 @@ Public Class jsonResponseReader
 
     ''' <summary>
     ''' Also adds fields whose lookupField is true to rlookupFieldsHT, which must not be Nothing.
-    ''' Existing entries in that table are kept.
+    ''' Existing entries in that table are kept. A failed or empty reply gives an empty table, with
+    ''' the reason in rError.
     ''' </summary>
     Public Function GetEntityMetadata(vdsNamespace As String, vEntity As String, ByRef rError As ObreNexAPIError, ByRef rlookupFieldsHT As Hashtable) As Hashtable
 
@@ -474,7 +475,7 @@ Public Class jsonResponseReader
                 mPrefs.apiKey = GetNewAPIKey(rError)
 
                 If mPrefs.apiKey.Length = 0 Then
-                    Return Nothing
+                    Return rHT
                 End If
 
                 vMetaDataURL = mPrefs.ServerURL + "/" + vdsNamespace + "/" + vEntity + "/meta?apikey=" + mPrefs.apiKey + "&format=json"
@@ -486,11 +487,11 @@ Public Class jsonResponseReader
 
         If vResponsetr.Length <= 0 OrElse vResponsetr.Equals("[]") Then
             rError.errorMessage = "No data returned"
-            Return Nothing
+            Return rHT
         End If
         If vResponsetr.Equals("User cancelled") Then
 
-            Return Nothing
+            Return rHT
         End If
 
         rHT = ParseTSEntityMetadata(vResponsetr, rError, rlookupFieldsHT)
