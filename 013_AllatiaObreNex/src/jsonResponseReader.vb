@@ -1792,7 +1792,8 @@ Public Class jsonResponseReader
                     If Not vSortHT.ContainsKey(vDateValueOBJ.sDate) Then
                         vSortHT.Add(vDateValueOBJ.sDate, vDateValueOBJ.sValue)
                     End If
-                    ' rObsCount counts rows, not distinct dates, and it sizes the arrays below.
+                    ' rObsCount counts rows here; after the sort it is set to the number of
+                    ' distinct dates, which sizes the arrays below.
                     rObsCount = rObsCount + 1    ''for testing
                 Next
 
@@ -1804,6 +1805,7 @@ Public Class jsonResponseReader
                                  Return CDate(firstPair.Key).CompareTo(CDate(nextPair.Key))
                              End Function)
 
+            rObsCount = vSortedList.Count
             ids = New Object(rObsCount - 1) {}
             vals = New Object(rObsCount - 1) {}
             'set the array indices of r variables

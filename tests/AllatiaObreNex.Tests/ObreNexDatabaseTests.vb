@@ -68,6 +68,10 @@ Public Class ObreNexDatabaseTests
         Dim series = Read(Open(Password), "markets__Yield__isin:XS0000000011__curve.5Y.rate", attr)
         Assert.Equal({2.75, 2.71, 2.69}, series.Values)
         Assert.Equal("5Y", Attribute(attr, "tenor"))
+        ' Two curves on one date: the first is kept, and the last date is the end.
+        series = Read(Open(Password), "markets__Yield__isin:US0000000029__curve.5Y.rate", attr)
+        Assert.Equal({4.05, 4.02}, series.Values)
+        Assert.Equal("2024-01-03", Attribute(attr, "end"))
     End Sub
 
     <Fact>
