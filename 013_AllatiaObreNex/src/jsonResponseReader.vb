@@ -1061,8 +1061,9 @@ Public Class jsonResponseReader
         Dim vSortedList As List(Of KeyValuePair(Of String, String)) = vSortHT.ToList()
 
         ' Sorting uses CDate, which parses ISO dates such as "2020-01-31" under any culture.
+        ' Period ids that CDate cannot read, such as "2020", "2020-M03" or "2020Q1", sort as text.
         vSortedList.Sort(Function(firstPair, nextPair)
-                             Return CDate(firstPair.Key).CompareTo(CDate(nextPair.Key))
+                             Return If(IsDate(firstPair.Key) AndAlso IsDate(nextPair.Key), CDate(firstPair.Key).CompareTo(CDate(nextPair.Key)), String.CompareOrdinal(firstPair.Key, nextPair.Key))
                          End Function)
 
         rObsCount = vSortedList.Count
@@ -1802,7 +1803,7 @@ Public Class jsonResponseReader
             Dim vSortedList As List(Of KeyValuePair(Of String, String)) = vSortHT.ToList()
 
             vSortedList.Sort(Function(firstPair, nextPair)
-                                 Return CDate(firstPair.Key).CompareTo(CDate(nextPair.Key))
+                                 Return If(IsDate(firstPair.Key) AndAlso IsDate(nextPair.Key), CDate(firstPair.Key).CompareTo(CDate(nextPair.Key)), String.CompareOrdinal(firstPair.Key, nextPair.Key))
                              End Function)
 
             rObsCount = vSortedList.Count

@@ -123,6 +123,16 @@ Public Class ObreNexDatabaseTests
         Assert.NotEmpty(apiError.errorMessage)
     End Sub
 
+    <Fact>
+    Public Sub PeriodDatesAreSortedAsText()
+        Dim reader = SignedInReader()
+        Dim vals As Object = Nothing, ids As Object = Nothing, count As Integer
+        Assert.True(reader.ParseData("[{""asOf"":""2024Q1"",""close"":2},{""asOf"":""2023Q4"",""close"":1}]", "close", "asOf", vals, ids, New ObreNexAPIError, count, New Hashtable))
+        Assert.Equal(New Object() {"2023Q4", "2024Q1"}, CType(ids, Object()))
+        Assert.True(reader.ParseForStructData("markets", "Yield", "[{""asOf"":""2024-M01"",""curve"":[{""tenor"":""5Y"",""rate"":2}]},{""asOf"":""2023-M12"",""curve"":[{""tenor"":""5Y"",""rate"":1}]}]", vals, ids, count, New Hashtable, New ObreNexAPIError, {"curve", "5Y", "rate"}))
+        Assert.Equal(New Object() {"2023-M12", "2024-M01"}, CType(ids, Object()))
+    End Sub
+
     Private Shared Function Find(Of T As Control)(parent As Control, name As String) As T
         Return parent.Controls.Find(name, True).OfType(Of T).First(Function(c) c.Visible)
     End Function
