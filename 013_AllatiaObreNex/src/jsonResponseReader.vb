@@ -190,7 +190,7 @@ Public Class jsonResponseReader
                         .Method = "POST"
                         .KeepAlive = True
 
-                        Dim data As String = "username=" & mPrefs.userName & "&" & "password=" & mPrefs.userPswd
+                        Dim data As String = "username=" & WebUtility.UrlEncode(mPrefs.userName) & "&" & "password=" & WebUtility.UrlEncode(mPrefs.userPswd)
                         Dim bytesToSend() As Byte = Encoding.UTF8.GetBytes(data)
                         Dim requestStream As Stream = req.GetRequestStream
                         requestStream.Write(bytesToSend, 0, bytesToSend.Length) '=== writes the content here

@@ -14,10 +14,10 @@ Public Class ObreNexDatabaseTests
         Thread.CurrentThread.CurrentCulture = CultureInfo.InvariantCulture
     End Sub
 
-    Private Shared Function Open(pwd As String) As IDatabase
+    Private Shared Function Open(pwd As String, Optional name As String = User) As IDatabase
         Dim mgr As IDatabaseManager = New ObreNexDbMgr()
         mgr.GetAttributes("EViews13 2024-01-15")
-        Return mgr.OpenDb("ObreNex", OpenCreateMode.OC_OPEN, ReadWriteMode.ReadOnly, Server, User, pwd)
+        Return mgr.OpenDb("ObreNex", OpenCreateMode.OC_OPEN, ReadWriteMode.ReadOnly, Server, name, pwd)
     End Function
 
     Private Shared Function Attribute(attr As Object, name As String) As Object
@@ -42,6 +42,7 @@ Public Class ObreNexDatabaseTests
         Dim refused = Assert.Throws(Of COMException)(Function() Open("wrong"))
         Assert.Equal("Invalid user name or password.", refused.Message)
         Assert.NotNull(Open(Password))
+        Assert.NotNull(Open("n0rth+w1nd=&5", "trader"))
     End Sub
 
     <Fact>
