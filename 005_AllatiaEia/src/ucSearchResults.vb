@@ -95,7 +95,7 @@ Public Class ucSearchResults
                 Call mfrmParent.source.SearchBy(mSearchTerm, vsearchText, mPageNumber - 1, mTotalPages, mSeriesHT, mTotalResults)
                 LoadResults()
                 PageCountLB.Text = "Total pages: " & mTotalPages
-            Else
+            ElseIf IsNumeric(vsearchText) Then
                 ' This searches by category.  Find a category search page and show it
                 For Each matchedItem As Control In mfrmParent.ucPanel.Controls
                     If TypeOf (matchedItem) Is ucCategoryResults Then

@@ -227,6 +227,12 @@ Public Class EiaDatabaseTests
         db = OpenServer()
         Using form = ShowBrowser()
             ClickRows("ChildListView", "Search By")
+            ' a category search for text that is no number finds nothing
+            Find(Of ComboBox)("searchByCB").SelectedItem = "Category ID"
+            Find(Of TextBox)("searchTB").Text = "electricity"
+            Find(Of Button)("SearchBtn").PerformClick()
+            Until(Function() Find(Of Button)("NextPage").Enabled)
+            Find(Of ComboBox)("searchByCB").SelectedItem = "Keyword(s)"
             Find(Of TextBox)("searchTB").Text = "retail  SALES"
             Find(Of Button)("SearchBtn").PerformClick()
             Until(Function() Find(Of ListView)("SearchListView").Items.Count > 0)
