@@ -173,7 +173,9 @@ Public Class ucSearchResults
     End Sub
 
     Private Sub NextPage_Click(sender As Object, e As EventArgs) Handles NextPage.Click
-        mPageNumber = TotalPagesTB.Text
+        ' A whole number in TotalPagesTB sets the page; other text keeps the current page.
+        Dim typedPage As Integer
+        If Integer.TryParse(TotalPagesTB.Text, typedPage) Then mPageNumber = typedPage
 
         If mPageNumber < mTotalPages Then
             mPageNumber += 1
@@ -182,7 +184,8 @@ Public Class ucSearchResults
     End Sub
 
     Private Sub PreviousPage_Click(sender As Object, e As EventArgs) Handles PreviousPage.Click
-        mPageNumber = TotalPagesTB.Text
+        Dim typedPage As Integer
+        If Integer.TryParse(TotalPagesTB.Text, typedPage) Then mPageNumber = typedPage
         If mPageNumber > 1 Then
             mPageNumber -= 1
             Timer2.Enabled = True
@@ -202,9 +205,9 @@ Public Class ucSearchResults
 
     Private Sub TotalPagesTB_KeyPress(sender As Object, e As KeyPressEventArgs) Handles TotalPagesTB.KeyPress
         If e.KeyChar = ChrW(Keys.Enter) Then ' Process the key stroke, test on the client aspect...
-            ' An out-of-range page resets the box to 1 without searching. Non-numeric text fails
-            ' in CInt.
-            If CInt(TotalPagesTB.Text) > 0 And CInt(TotalPagesTB.Text) <= mTotalPages Then
+            Dim enteredPage As Integer
+            ' An out-of-range page or non-numeric text resets the box to 1 without searching.
+            If Integer.TryParse(TotalPagesTB.Text, enteredPage) AndAlso (enteredPage > 0 And enteredPage <= mTotalPages) Then
                 mPageNumber = TotalPagesTB.Text
                 Timer2.Enabled = True
             Else

@@ -239,6 +239,9 @@ Public Class EiaDatabaseTests
             Dim results = Find(Of ListView)("SearchListView")
             Assert.Equal(16, results.Items.Count)
             Assert.Equal("Total pages: 2", Find(Of Label)("PageCountLB").Text)
+            ' a page box without a number pages on from the page shown
+            Dim pageBox = Find(Of TextBox)("TotalPagesTB")
+            pageBox.Text = ""
             Find(Of Button)("NextPage").PerformClick()
             Until(Function() results.Items.Count = 3)
             Assert.Equal({"ELEC.SALES.TX-ALL.A", "ELEC.SALES.VA-ALL.A", "ELEC.SALES.WA-ALL.A"}, results.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text).ToArray())
@@ -246,6 +249,13 @@ Public Class EiaDatabaseTests
             results.ContextMenuStrip.Items("OpenToolStripMenuItem").PerformClick()
             Assert.Contains(MessageId.PreviewSelected, messages)
             Assert.Equal({"ELEC.SALES.VA-ALL.A"}, selected.ToArray())
+            pageBox.Text = "x"
+            Find(Of Button)("PreviousPage").PerformClick()
+            Until(Function() results.Items.Count = 16)
+            ' Enter on it goes back to page 1 without searching
+            pageBox.Text = "x"
+            GetType(Control).GetMethod("OnKeyPress", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(pageBox, {New KeyPressEventArgs(ChrW(Keys.Enter))})
+            Assert.Equal("1", pageBox.Text)
         End Using
     End Sub
 
