@@ -322,9 +322,9 @@ Public Class ucSearchSeries
         Dim seriesCodeVar As String
         Dim seriesList As New List(Of String)
         Dim dbcodes_ht As New Hashtable
-        ' mds gets its table only after the first non-empty result, so this needs at least one
-        ' series to have been listed.
-        Dim colCount As Integer = mds.Tables(0).Columns.Count
+        ' dt is the table that mds gets after the first non-empty result, and it has its columns
+        ' from Load on, so this also works before any series has been listed.
+        Dim colCount As Integer = dt.Columns.Count
 
         Cursor = System.Windows.Forms.Cursors.WaitCursor
         ' Lets the wait cursor paint before the selection work starts.

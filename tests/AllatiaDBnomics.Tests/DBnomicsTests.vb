@@ -255,6 +255,32 @@ Public Class DBnomicsTests
                         End Function, "empty datasets screen")
                 Find(Of Button)(datasets, "btnNext").PerformClick()
                 Find(Of Button)(datasets, "btnBack").PerformClick()
+                ' Export from a dataset whose series hold none of the words says that none is selected.
+                Find(Of TextBox)(main, "SearchTB").Text = "Eurostat unemployment"
+                Find(Of Button)(main, "btnSearch").PerformClick()
+                WaitFor(Function()
+                            datasets = Screen(Of ucSearchDatasets)(browser)
+                            Return datasets IsNot Nothing AndAlso Find(Of DataGridView)(datasets, "ResultsGridView").RowCount = 1
+                        End Function, "the provider's dataset")
+                Find(Of Button)(datasets, "btnNext").PerformClick()
+                Dim none As ucSearchSeries = Nothing
+                WaitFor(Function()
+                            none = Screen(Of ucSearchSeries)(browser)
+                            Return none IsNot Nothing AndAlso Find(Of Label)(none, "TotalFoundLabel").Text.StartsWith("0 series")
+                        End Function, "no series")
+                Dim boxes = 0
+                Using closer As New Windows.Forms.Timer With {.Interval = 100, .Enabled = True}
+                    AddHandler closer.Tick, Sub()
+                                                For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
+                                                    boxes += 1
+                                                    box.Close()
+                                                Next
+                                            End Sub
+                    Find(Of Button)(none, "btnSelect").PerformClick()
+                End Using
+                Assert.Equal(1, boxes)
+                Find(Of Button)(none, "btnBack").PerformClick()
+                Find(Of Button)(datasets, "btnBack").PerformClick()
                 Find(Of TextBox)(main, "SearchTB").Text = "unemployment"
                 Find(Of Button)(main, "btnSearch").PerformClick()
 
