@@ -598,9 +598,9 @@ Public Class ucSearchSeries
             Next
 
             If values.Count > 0 Then
-                Dim x As Long = CLng(values.Max)
-                Dim n As Long = CLng(values.Min)
-                ' The axis spans the data range rounded to whole numbers, in about five steps.
+                Dim x As Long = CLng(Math.Ceiling(values.Max))
+                Dim n As Long = CLng(Math.Floor(values.Min))
+                ' The axis spans the data range rounded out to whole numbers, in about five steps.
                 ' Values from 2.4 to 13.6 give 2 to 14 with an interval of CLng(12 / 5) = 2.
                 Dim range As Long = CLng(CLng(x - n) / 5)
 
