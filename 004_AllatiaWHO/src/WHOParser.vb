@@ -231,9 +231,10 @@ Public Class WHOParser
         Dim valuesList As New List(Of KeyValuePair(Of String, String))
         Dim vFreq As String = "A"
         Dim values As JToken = contentObject("fact")
-        ' An empty fact array returns True with vals and ids left as passed in.
-        If values.Count = 0 Then
-            Return True
+        ' An empty fact array goes on to the all-missing series built from start and end below;
+        ' without any year there is no such series, and False is returned.
+        If values.Count = 0 AndAlso Not attrsInfo.ContainsKey("start") Then
+            Return False
         End If
         'for annual data, pull values by year and display
         If values.Type = JTokenType.Array Then
@@ -305,15 +306,14 @@ Public Class WHOParser
         ' add the first one from before the loop
         Dim wholeSeries As Dictionary(Of String, String)
         wholeSeries = New Dictionary(Of String, String)
-        ' Keys here come from Date.ToString in the current culture, so they hold a full date
-        ' and time rather than the four-digit year AddMissingData uses.
-        wholeSeries.Add(firstDate.ToString, "NA")
+        ' Keys are four-digit years, as AddMissingData gives, in the calendar they were read in.
+        wholeSeries.Add(firstDate.ToString("yyyy", DateTimeFormatInfo.InvariantInfo), "NA")
         While firstDate < lastDate
             ' Only frequency A advances the date, compared without case under Option Compare
             ' Text. ReadDataReply always passes A.
             If (vFreq = "A") Then
                 Dim newDate As Date = firstDate.AddYears(1)
-                wholeSeries.Add(newDate.ToString, "NA")
+                wholeSeries.Add(newDate.ToString("yyyy", DateTimeFormatInfo.InvariantInfo), "NA")
                 firstDate = newDate
             End If
         End While

@@ -106,6 +106,14 @@ Public Class WhoDatabaseTests
         Assert.True(Double.IsNaN(series("2016")))
         Assert.Equal(319.0, series("2017"))
         Assert.Equal("Lower middle income", Attribute(attr, "WORLD_BANK_INCOME_GROUP"))
+
+        ' A reply without facts gives every listed year as NaN, and without any year an error.
+        Dim vals As Object = Nothing, ids As Object = Nothing
+        Assert.True(New WHOParser().ReadDataReply(Text.Encoding.ASCII.GetBytes(
+            "{""dimension"":[{""label"":""YEAR"",""code"":[{""label"":""2015"",""attr"":[]},{""label"":""2017"",""attr"":[]}]}],""fact"":[]}"), attr, vals, ids))
+        Assert.Equal({"2015", "2016", "2017"}, DirectCast(ids, String()))
+        Assert.True(Double.IsNaN(vals(1)))
+        Assert.Throws(Of Runtime.InteropServices.COMException)(Sub() Read("LIFE_EXPECT__REGION:AFR__SEX:NONE", attr))
     End Sub
 
     <Fact>
