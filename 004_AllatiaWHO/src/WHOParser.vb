@@ -386,14 +386,14 @@ Public Class WHOParser
         Dim dimCount As Integer = seriesObservationInfo.Count
         ' ids and vals are filled in the same enumeration pass, so each year stays beside its
         ' value. A value that is neither numeric nor NA leaves its slot at 0, the default for
-        ' Double.
+        ' Double. Values come as the service writes them, with a decimal point in any locale.
         ids = New String(dimCount - 1) {}
         vals = New Double(dimCount - 1) {}
         For Each kv As KeyValuePair(Of String, String) In seriesObservationInfo
             'add dates, values
             ids(i) = kv.Key
             If IsNumeric(kv.Value) Then
-                vals(i) = CDbl(kv.Value)
+                vals(i) = Double.Parse(kv.Value, CultureInfo.InvariantCulture)
             ElseIf kv.Value.Equals("NA") Then
                 vals(i) = Double.NaN
             End If

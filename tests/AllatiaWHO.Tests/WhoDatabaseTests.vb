@@ -107,6 +107,15 @@ Public Class WhoDatabaseTests
         Assert.Equal(319.0, series("2017"))
         Assert.Equal("Lower middle income", Attribute(attr, "WORLD_BANK_INCOME_GROUP"))
 
+        ' A locale with a decimal comma reads the same values.
+        Thread.CurrentThread.CurrentCulture = New CultureInfo("de-DE")
+        Try
+            series = Read("LIFE_EXPECT__REGION:AFR__SEX:FMLE", attr)
+        Finally
+            Thread.CurrentThread.CurrentCulture = CultureInfo.InvariantCulture
+        End Try
+        Assert.Equal(64.2, series("2016"))
+
         ' A reply without facts gives every listed year as NaN, and without any year an error.
         Dim vals As Object = Nothing, ids As Object = Nothing
         Assert.True(New WHOParser().ReadDataReply(Text.Encoding.ASCII.GetBytes(
