@@ -601,8 +601,13 @@ Public Class WHOParser
                 ' Ids grow by 1000 plus the running count of accepted items, so for parent P
                 ' the k-th accepted item gets P + 1000k + k(k-1)/2: P+1000, P+2001, P+3003,
                 ' P+4006. Items skipped by the search filter do not advance the id, so an id
-                ' depends on the item's position in this reply and on the search text.
+                ' depends on the item's position in this reply and on the search text. An id
+                ' that another parent's entry holds is another category, so the next free id
+                ' is taken instead, and the ids after it follow on from that one.
                 categoryId = categoryId + 1000
+                While cachedCategoryInfo(categoryId) IsNot Nothing AndAlso cachedCategoryInfo(categoryId).parent <> parentId
+                    categoryId += 1
+                End While
                 Dim categoryInfo As GHOCategoryInfo = cachedCategoryInfo(categoryId)
                 If categoryInfo Is Nothing Then
                     ' The category information isn't in the cache - create a new category.
@@ -706,6 +711,11 @@ Public Class WHOParser
                 ElseIf categoryType.Equals("DATASOURCE") Then
                 Else
                     categoryId += 10000
+                    ' Sibling indicators' dimension ids can meet: one held under another parent
+                    ' is passed over for the next free id.
+                    While cachedCategoryInfo(categoryId) IsNot Nothing AndAlso cachedCategoryInfo(categoryId).parent <> parentId
+                        categoryId += 1
+                    End While
                     Dim categoryLabel As String = item.Item("display").ToString
                     Dim categoryInfo As GHOCategoryInfo = cachedCategoryInfo(categoryId)
                     If categoryInfo Is Nothing Then
@@ -746,11 +756,14 @@ Public Class WHOParser
                     If countries.Type = JTokenType.Array Then
                         For Each country In countries
                             regionId += 1
+                            While cachedCategoryInfo(regionId) IsNot Nothing AndAlso cachedCategoryInfo(regionId).parent <> categoryId
+                                regionId += 1
+                            End While
                             Dim regionType As String = country.Item("label").ToString
                             Dim regionDescription As String = country.Item("display").ToString
 
-                            ' Existing country entries are left as they are; unlike the
-                            ' dimension nodes above, they are not re-parented.
+                            ' Existing country entries of this dimension are left as they are;
+                            ' ids held under another dimension were passed over above.
                             Dim regionInfo As GHOCategoryInfo = cachedCategoryInfo(regionId)
                             If regionInfo Is Nothing Then
                                 ' The category information isn't in the cache - create a new category.

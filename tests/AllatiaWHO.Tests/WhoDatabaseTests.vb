@@ -152,6 +152,34 @@ Public Class WhoDatabaseTests
     End Sub
 
     <Fact>
+    Public Sub SiblingIndicatorsKeepTheirOwnDimensionsAndValues()
+        ' In a list of 1003 indicators, the 998th's second dimension and the 1003rd's first fall
+        ' on the same generated id, its first on that of the 1003rd row under Search By, and
+        ' their values' ids meet too.
+        Dim parser As New WHOParser, listed As New ArrayList
+        Dim list = Text.Encoding.ASCII.GetBytes("{""dimension"":[{""code"":[" & String.Join(",",
+            Enumerable.Range(1, 1003).Select(Function(i) "{""label"":""I" & i & """,""display"":""Indicator " & i & """}")) & "]}]}")
+        parser.ReadGetCategoriesReply(list, 100000000, New Hashtable, "", listed)
+        Dim parentId As Integer, description As String = Nothing, path As String = Nothing
+        Dim dims As Integer() = Nothing, dimNames As String() = Nothing, names As String() = Nothing, descriptions As String() = Nothing
+        Dim children = Function(id As Integer) As String()
+                           parser.GetCategoryInfo(id, parentId, description, path, dims, dimNames, names, descriptions)
+                           Return dimNames.OrderBy(Function(d) d).ToArray
+                       End Function
+        For Each reply In {"{""label"":""REGION"",""display"":""WHO region"",""code"":[{""label"":""AFR"",""display"":""Africa""}]},{""label"":""SEX"",""display"":""Sex"",""code"":[{""label"":""MLE"",""display"":""Male""},{""label"":""FMLE"",""display"":""Female""}]}",
+                           "{""label"":""COUNTRY"",""display"":""Country"",""code"":[{""label"":""KEN"",""display"":""Kenya""}]}"}
+            parser.ReadGetCategoriesReply1(Text.Encoding.ASCII.GetBytes("{""dimension"":[" & reply & "]}"), listed(If(reply.Contains("SEX"), 997, 1002)), 0, "")
+        Next
+        parser.AddCategory(900000000, "World Health Organization")
+        parser.AddCategory(300000000, "Search By")
+        parser.GetSearchGhoIndicators(list, "indicator")
+        Assert.Contains("Indicator 1003 (I1003)", children(300000000))
+        Assert.Equal({"By region (REGION)", "By sex (SEX)"}, children(listed(997)))
+        Assert.Equal({"By country (COUNTRY)"}, children(listed(1002)))
+        Assert.Equal({"Kenya (KEN)"}, children(dims(0)))
+    End Sub
+
+    <Fact>
     Public Sub KeywordSearchFindsIndicatorsAndLeadsToTheirSeries()
         Using form = ShowBrowser()
             ClickRow("Search By")
