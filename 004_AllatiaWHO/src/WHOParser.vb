@@ -924,10 +924,15 @@ Public Class WHOParser
             objSeriesInfo.startText = yearArray(0)
             objSeriesInfo.endText = yearArray(yearArray.Count - 1)
 
-            ' An existing key keeps its first parent and years, and the new object is dropped.
+            ' An existing key keeps its first years, and the new object is dropped. Reached through
+            ' another value, it moves there, and the value it leaves is read again on its next
+            ' visit, as a category with several parents is.
             If cachedSeriesInfo(tempString) Is Nothing Then
                 objSeriesInfo.parent = parentId
                 cachedSeriesInfo.Add(tempString, objSeriesInfo)
+            ElseIf cachedSeriesInfo(tempString).parent <> parentId Then
+                SetCategoryState(cachedSeriesInfo(tempString).parent, -1)
+                cachedSeriesInfo(tempString).parent = parentId
             End If
         Next
         Return True
