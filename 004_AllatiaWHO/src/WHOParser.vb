@@ -1079,6 +1079,10 @@ Public Class WHOParser
 
             End If
         Next
+        ' Series listed under a removed entry go too, since the next search reuses its id.
+        For Each name As Object In New ArrayList(cachedSeriesInfo.Keys)
+            If Not cachedCategoryInfo.ContainsKey(cachedSeriesInfo(name).parent) Then cachedSeriesInfo.Remove(name)
+        Next
     End Sub
 
 

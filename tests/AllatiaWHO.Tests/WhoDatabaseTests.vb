@@ -199,6 +199,8 @@ Public Class WhoDatabaseTests
             search.PerformClick()
             Assert.Equal({"Adult mortality rate (per 1000 population) (ADULT_MORT)"}, Rows())
             ClickRow("Adult mortality")
+            ClickRow("By region")
+            ClickRow("Africa")
 
             ' A new search replaces the last one's entries, though they share ids.
             box.Text = "TUBERCULOSIS"
@@ -207,6 +209,9 @@ Public Class WhoDatabaseTests
             ClickRow("Tuberculosis")
             Assert.Equal({"..", "By country (COUNTRY)"}, Rows())
             ClickRow("By country")
+            ClickRow("Germany")
+            Assert.Equal({"..", "TB_INCID___COUNTRY:DEU"}, Rows())
+            ClickRow("..")
             ClickRow("Norway")
             SelectRows("TB_INCID")
             Menu("CopyToolStripMenuItem")
