@@ -605,9 +605,7 @@ Public Class WHOParser
                 ' that another parent's entry holds is another category, so the next free id
                 ' is taken instead, and the ids after it follow on from that one.
                 categoryId = categoryId + 1000
-                While cachedCategoryInfo(categoryId) IsNot Nothing AndAlso cachedCategoryInfo(categoryId).parent <> parentId
-                    categoryId += 1
-                End While
+                categoryId = FreeCategoryId(categoryId, parentId)
                 Dim categoryInfo As GHOCategoryInfo = cachedCategoryInfo(categoryId)
                 If categoryInfo Is Nothing Then
                     ' The category information isn't in the cache - create a new category.
@@ -713,9 +711,7 @@ Public Class WHOParser
                     categoryId += 10000
                     ' Sibling indicators' dimension ids can meet: one held under another parent
                     ' is passed over for the next free id.
-                    While cachedCategoryInfo(categoryId) IsNot Nothing AndAlso cachedCategoryInfo(categoryId).parent <> parentId
-                        categoryId += 1
-                    End While
+                    categoryId = FreeCategoryId(categoryId, parentId)
                     Dim categoryLabel As String = item.Item("display").ToString
                     Dim categoryInfo As GHOCategoryInfo = cachedCategoryInfo(categoryId)
                     If categoryInfo Is Nothing Then
@@ -756,9 +752,7 @@ Public Class WHOParser
                     If countries.Type = JTokenType.Array Then
                         For Each country In countries
                             regionId += 1
-                            While cachedCategoryInfo(regionId) IsNot Nothing AndAlso cachedCategoryInfo(regionId).parent <> categoryId
-                                regionId += 1
-                            End While
+                            regionId = FreeCategoryId(regionId, categoryId)
                             Dim regionType As String = country.Item("label").ToString
                             Dim regionDescription As String = country.Item("display").ToString
 
@@ -1030,6 +1024,16 @@ Public Class WHOParser
             ' Return an enumerator that loops through the new series ids hash table.
             Return selectedSeries.GetEnumerator
         End If
+    End Function
+
+    ''' <summary>
+    ''' The first id from categoryId on that no entry of another parent holds.
+    ''' </summary>
+    Private Function FreeCategoryId(ByVal categoryId As Integer, ByVal parentId As Integer) As Integer
+        While cachedCategoryInfo(categoryId) IsNot Nothing AndAlso cachedCategoryInfo(categoryId).parent <> parentId
+            categoryId += 1
+        End While
+        Return categoryId
     End Function
 
     ''' <summary>
