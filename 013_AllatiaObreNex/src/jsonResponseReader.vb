@@ -335,6 +335,14 @@ Public Class jsonResponseReader
     End Function
 
     ''' <summary>
+    ''' Orders date keys by date; period ids that CDate cannot read, such as "2020", "2020-M03" or
+    ''' "2020Q1", by their text.
+    ''' </summary>
+    Private Shared Function CompareDateKeys(firstPair As KeyValuePair(Of String, String), nextPair As KeyValuePair(Of String, String)) As Integer
+        Return If(IsDate(firstPair.Key) AndAlso IsDate(nextPair.Key), CDate(firstPair.Key).CompareTo(CDate(nextPair.Key)), String.CompareOrdinal(firstPair.Key, nextPair.Key))
+    End Function
+
+    ''' <summary>
     ''' Maps namespace to ObreNexDataset. For a repeated namespace, the first entry is kept.
     ''' </summary>
     Public Function ParseDataSets(ByVal vsResponse As String, ByRef rError As ObreNexAPIError) As Hashtable
@@ -1062,9 +1070,7 @@ Public Class jsonResponseReader
 
         ' Sorting uses CDate, which parses ISO dates such as "2020-01-31" under any culture.
         ' Period ids that CDate cannot read, such as "2020", "2020-M03" or "2020Q1", sort as text.
-        vSortedList.Sort(Function(firstPair, nextPair)
-                             Return If(IsDate(firstPair.Key) AndAlso IsDate(nextPair.Key), CDate(firstPair.Key).CompareTo(CDate(nextPair.Key)), String.CompareOrdinal(firstPair.Key, nextPair.Key))
-                         End Function)
+        vSortedList.Sort(AddressOf CompareDateKeys)
 
         rObsCount = vSortedList.Count
 
@@ -1739,13 +1745,9 @@ Public Class jsonResponseReader
         End Try
 
         ' As in ParseData, a reply that is not a JSON array is a read error.
-        If token Is Nothing OrElse token.Type <> JTokenType.Array Then
-            If token IsNot Nothing Then rError.errorMessage = "No data returned"
-            Return False
-        End If
-
         If token Is Nothing Then
             'data empty
+            Return False
         Else
             If token.Type = JTokenType.Array Then
                 ''For multiple series key, the series data starts with second propObj
@@ -1797,14 +1799,14 @@ Public Class jsonResponseReader
                     ' distinct dates, which sizes the arrays below.
                     rObsCount = rObsCount + 1    ''for testing
                 Next
-
+            Else
+                rError.errorMessage = "No data returned"
+                Return False
             End If
 
             Dim vSortedList As List(Of KeyValuePair(Of String, String)) = vSortHT.ToList()
 
-            vSortedList.Sort(Function(firstPair, nextPair)
-                                 Return If(IsDate(firstPair.Key) AndAlso IsDate(nextPair.Key), CDate(firstPair.Key).CompareTo(CDate(nextPair.Key)), String.CompareOrdinal(firstPair.Key, nextPair.Key))
-                             End Function)
+            vSortedList.Sort(AddressOf CompareDateKeys)
 
             rObsCount = vSortedList.Count
             ids = New Object(rObsCount - 1) {}
